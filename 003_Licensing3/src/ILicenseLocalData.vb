@@ -1,0 +1,7 @@
+Public Interface ILicenseLocalData
+
+  Sub ReadData()
+
+  Sub DeleteLicenseFile()
+
+End Interface

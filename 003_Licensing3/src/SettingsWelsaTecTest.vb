@@ -1,0 +1,3 @@
+Friend Module SettingsWelsaTecTest
+    Friend Const ApiKey As String = "<STRIPE_TEST_RESTRICTED_KEY>"
+End Module
