@@ -11,5 +11,7 @@ Public Interface ILicense
 
   ReadOnly Property StatusText() As String
   ReadOnly Property LicenseLocalData() As ILicenseLocalData
+  ReadOnly Property LicenseInfo As String
+  ReadOnly Property IsActive() As Boolean
 
 End Interface

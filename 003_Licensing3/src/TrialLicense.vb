@@ -57,13 +57,13 @@ Public Class TrialLicense
         End Get
     End Property
 
-    Public ReadOnly Property IsActive() As Boolean
+    Public ReadOnly Property IsActive() As Boolean Implements ILicense.IsActive
         Get
             Return Me._LicenseLocalData.IsActive()
         End Get
     End Property
 
-    Public ReadOnly Property LicenseInfo As String
+    Public ReadOnly Property LicenseInfo As String Implements ILicense.LicenseInfo
         Get
             Return "Trial license " & Me._LicenseLocalData.LicenseFileContent
         End Get

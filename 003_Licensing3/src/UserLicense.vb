@@ -56,7 +56,7 @@ Public Class UserLicense
         Return iUserLicense.CanBeActivated
     End Function
 
-    Friend ReadOnly Property LicenseInfo As String
+    Friend ReadOnly Property LicenseInfo As String Implements ILicense.LicenseInfo
         Get
             Return "License " & Key & " used by " & User & " on " & HardwareId
         End Get
@@ -147,7 +147,7 @@ Public Class UserLicense
         End Get
     End Property
 
-    Public ReadOnly Property IsLicensed As Boolean Implements ILicense.IsLicensed
+    Public ReadOnly Property IsLicensed As Boolean Implements ILicense.IsLicensed, ILicense.IsActive
         Get
             If LicenseManager.Today > CheckDate Then
                 Dim result As Boolean

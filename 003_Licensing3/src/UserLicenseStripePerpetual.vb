@@ -266,7 +266,7 @@ Friend Class UserLicenseStripePerpetual
       Return "FAILED - " + ex.Message
     End Try
 
-    Dim priceID = invoiceItem.Price.Id
+    Dim priceID = invoiceItem.Pricing.PriceDetails.PriceId
     Dim price As Price
     Dim priceService As PriceService
     Try
