@@ -1,10 +1,10 @@
 Imports ExceptionManager
 
-Friend Class Helper
+Public Class Helper
 
     Private Shared _prevException As Exception = Nothing
 
-    Friend Shared Sub ReportError(ex As Exception,
+    Public Shared Sub ReportError(ex As Exception,
                                               Optional strWhatHappened As String = _
                                                            "There was an error in {0}. This may be due to a programming bug.",
                                               Optional strWhatUserCanDo As String = "",

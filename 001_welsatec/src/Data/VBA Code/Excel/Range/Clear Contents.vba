@@ -1,0 +1,2 @@
+<ToolTipText:Clears the values of a range and keeps its formats>
+<Range>.ClearContents<cursor>

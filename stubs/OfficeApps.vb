@@ -1,0 +1,244 @@
+' Stand-in for the running Office application behind the VBA editor (Excel, Word, Access, PowerPoint through COM,
+' reached late-bound), which can't be had here, and for Visual Basic's GetObject, whose running-object lookup fails on
+' this machine ("Cannot create ActiveX component"). The editor stand-in (stubs/Host) starts one application with the
+' contents of a small XML file (--data; its <Excel>, <Word>, <Access> or <PowerPoint> element), opens the VBA project
+' of each of its documents, and registers it as running, so that GetObject(, "Excel.Application") answers it.
+' The welsatec project reaches this GetObject unchanged through the project-level import of the type
+' OfficeApps.RunningApplications (a type import wins over the Microsoft.VisualBasic namespace import).
+Imports System.Reflection
+Imports System.Xml.Linq
+
+Namespace OfficeApps
+
+    ''' <summary>The running applications by ProgId (what the running object table holds), and GetObject over them.</summary>
+    Public Module RunningApplications
+        Private ReadOnly _running As New Dictionary(Of String, OfficeApplication)(StringComparer.OrdinalIgnoreCase)
+
+        Public Sub Register(progId As String, application As OfficeApplication)
+            _running(progId) = application
+        End Sub
+
+        Public Sub Unregister(application As OfficeApplication)
+            For Each key In _running.Where(Function(p) p.Value Is application).Select(Function(p) p.Key).ToList()
+                _running.Remove(key)
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' Visual Basic's GetObject: with only a class, the running application of that ProgId; with a path, the open
+        ''' document of that file. Anything else goes on to Interaction.GetObject.
+        ''' </summary>
+        Public Function GetObject(Optional PathName As String = Nothing, Optional [Class] As String = Nothing) As Object
+            If String.IsNullOrEmpty(PathName) Then
+                Dim application As OfficeApplication = Nothing
+                If Not String.IsNullOrEmpty([Class]) AndAlso _running.TryGetValue([Class], application) Then Return application
+            Else
+                For Each application In _running.Values
+                    Dim document = application.CodeDocuments().FirstOrDefault(Function(d) String.Equals(d.FullName, PathName, StringComparison.OrdinalIgnoreCase))
+                    If document IsNot Nothing Then Return document
+                Next
+            End If
+            Return Interaction.GetObject(PathName, [Class])
+        End Function
+    End Module
+
+    ''' <summary>A document-type module of a document's VBA project (ThisWorkbook, Sheet1, ThisDocument) and its properties.</summary>
+    Public Class DocumentModule
+        Public Sub New(codeName As String, ParamArray properties As Object())
+            Me.CodeName = codeName
+            For i = 0 To properties.Length - 2 Step 2
+                Me.Properties(CStr(properties(i))) = properties(i + 1)
+            Next
+        End Sub
+
+        Public ReadOnly Property CodeName As String
+        Public ReadOnly Property Properties As New Dictionary(Of String, Object)
+    End Class
+
+    ''' <summary>A document that holds a VBA project: a workbook, a document or template, a database, a presentation.</summary>
+    Public MustInherit Class OfficeDocument
+        Public Property Application As OfficeApplication
+        Public Property Parent As Object
+        Public Property Name As String = ""
+        Public Property Path As String = ""
+        ''' <summary>The VBA project the editor opened for the document (set by the editor stand-in).</summary>
+        Public Property VBProject As Object
+        Public Overridable ReadOnly Property ProjectName As String = "VBAProject"
+
+        Public ReadOnly Property FullName As String
+            Get
+                Return If(Path = "", Name, IO.Path.Combine(Path, Name))
+            End Get
+        End Property
+
+        Public Overridable Function DocumentModules() As List(Of DocumentModule)
+            Return New List(Of DocumentModule)
+        End Function
+    End Class
+
+    ''' <summary>A named object of an application (sheet, field, slide ...).</summary>
+    Public Class OfficeItem
+        Public Property Name As String = ""
+        Public Property Parent As Object
+    End Class
+
+    ''' <summary>A collection as Office's: Count, Item by 1-based index or by name (the default member), For Each.</summary>
+    Public Class OfficeCollection(Of T As Class)
+        Implements IEnumerable
+
+        Protected ReadOnly Items As New List(Of T)
+
+        Public Property Parent As Object
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return Items.Count
+            End Get
+        End Property
+
+        Default Public ReadOnly Property Item(Index As Object) As T
+            Get
+                If TypeOf Index Is String Then
+                    Dim found = Items.FirstOrDefault(Function(x) String.Equals(CStr(CallByName(x, "Name", CallType.Get)), CStr(Index), StringComparison.OrdinalIgnoreCase))
+                    If found Is Nothing Then Throw New ArgumentException("Item not found in this collection: " & CStr(Index))
+                    Return found
+                End If
+                Dim n = CInt(Index)
+                If n < 1 OrElse n > Items.Count Then Throw New IndexOutOfRangeException("Subscript out of range")
+                Return Items(n - 1)
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return Items.ToList().GetEnumerator()
+        End Function
+
+        Public Function Append(value As T) As T
+            Items.Add(value)
+            Return value
+        End Function
+
+        Public Sub Remove(value As T)
+            Items.Remove(value)
+        End Sub
+    End Class
+
+    ''' <summary>Application.LanguageSettings: the language of each part of Office (msoLanguageIDUI = 2 ...).</summary>
+    Public Class LanguageSettings
+        Public ReadOnly Property LanguageID(Id As Integer) As Integer
+            Get
+                ' The invariant culture (127) has no Office language: English (1033) then.
+                Dim lcid = Globalization.CultureInfo.CurrentUICulture.LCID
+                Return If(lcid = 127, 1033, lcid)
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>A window of the application; its caption names the active document.</summary>
+    Public Class OfficeWindow
+        Private ReadOnly _application As OfficeApplication
+
+        Public Sub New(application As OfficeApplication)
+            _application = application
+        End Sub
+
+        Public ReadOnly Property Caption As String
+            Get
+                Dim document = _application.ActiveCodeDocument
+                Return If(document Is Nothing, _application.Name, document.Name & " - " & _application.Name)
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>
+    ''' What every Office application has: Name, Version, ProductCode, LanguageSettings, its command bars (with the
+    ''' macro recorder's controls, which record and stop), the active window; and the documents whose VBA projects the
+    ''' editor shows.
+    ''' </summary>
+    Public MustInherit Class OfficeApplication
+        Private _recording As Boolean
+
+        ''' <summary>Raised when a document opens (Documents.Add ...), so the editor opens its VBA project.</summary>
+        Public Event DocumentOpened(document As OfficeDocument)
+
+        Protected Sub New(name As String, menuBarName As String)
+            Me.Name = name
+            CommandBars = Microsoft.Office.Core.CommandBars.ForApplication(menuBarName)
+            For Each id In {184, 2186}
+                AddHandler DirectCast(CommandBars.FindControl(, id), Microsoft.Office.Core.CommandBarButton).Click, AddressOf RecorderClick
+            Next
+            ActiveWindow = New OfficeWindow(Me)
+        End Sub
+
+        Public ReadOnly Property Name As String
+        Public Property Version As String = "16.0"
+        Public ReadOnly Property ProductCode As String
+            Get
+                Return If(Environment.Is64BitProcess, "{90160000-0011-0000-1000-0000000FF1CE}", "{90160000-0011-0000-0000-0000000FF1CE}")
+            End Get
+        End Property
+        Public ReadOnly Property LanguageSettings As New LanguageSettings()
+        Public ReadOnly Property CommandBars As Microsoft.Office.Core.CommandBars
+        Public ReadOnly Property ActiveWindow As OfficeWindow
+        Public ReadOnly Property ActiveProtectedViewWindow As Object = Nothing
+        Public ReadOnly Property Application As OfficeApplication
+            Get
+                Return Me
+            End Get
+        End Property
+
+        ''' <summary>True between Record New Macro and Stop Recording.</summary>
+        Public ReadOnly Property Recording As Boolean
+            Get
+                Return _recording
+            End Get
+        End Property
+
+        ''' <summary>The documents with VBA projects, in the order the editor opens them (the first becomes active).</summary>
+        Public MustOverride Function CodeDocuments() As List(Of OfficeDocument)
+
+        Public Overridable ReadOnly Property ActiveCodeDocument As OfficeDocument
+            Get
+                Return CodeDocuments().FirstOrDefault()
+            End Get
+        End Property
+
+        Protected Sub OnDocumentOpened(document As OfficeDocument)
+            RaiseEvent DocumentOpened(document)
+        End Sub
+
+        Private Sub RecorderClick(ctrl As Microsoft.Office.Core.CommandBarButton, ByRef cancelDefault As Boolean)
+            _recording = ctrl.Id = 184
+            CommandBars.FindControl(, 184).Enabled = Not _recording
+            CommandBars.FindControl(, 2186).Enabled = _recording
+        End Sub
+
+        ''' <summary>
+        ''' Starts the application the editor plays with the contents of the data file's element of that name
+        ''' (none: an empty document), and registers it as running.
+        ''' </summary>
+        Public Shared Function Start(appName As String, dataFile As String) As OfficeApplication
+            Dim contents As XElement = Nothing
+            If Not String.IsNullOrEmpty(dataFile) Then
+                contents = XDocument.Load(dataFile).Root.Elements().FirstOrDefault(Function(e) String.Equals(e.Name.LocalName, appName, StringComparison.OrdinalIgnoreCase))
+            End If
+            If contents Is Nothing Then contents = New XElement(appName)
+            Dim application As OfficeApplication
+            Select Case appName.ToLowerInvariant()
+                Case "excel" : application = New Excel.Application(contents)
+                Case "word" : application = New Word.Application(contents)
+                Case "access" : application = New Access.Application(contents)
+                Case "powerpoint" : application = New PowerPoint.Application(contents)
+                Case Else : Throw New ArgumentException("No stand-in for the Office application " & appName)
+            End Select
+            Register(appName & ".Application", application)
+            Return application
+        End Function
+
+        Friend Shared Function Attr(element As XElement, name As String, Optional [default] As String = "") As String
+            Dim a = element.Attribute(name)
+            Return If(a Is Nothing, [default], a.Value)
+        End Function
+    End Class
+
+End Namespace

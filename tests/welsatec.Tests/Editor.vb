@@ -1,0 +1,50 @@
+Imports Extensibility
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' The stand-in editor with one project, started as the host starts it: a fresh AppData/LocalAppData for the
+''' process, the add-in created by its ProgId and connected.
+''' </summary>
+Public Module Editor
+    Private ReadOnly Home As String = Path.Combine(Path.GetTempPath(), "welsatec-tests-" & Guid.NewGuid().ToString("N"))
+    Friend Vbe As VBE
+    Friend AddIn As IDTExtensibility2
+
+    Sub New()
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Home, "roaming"))
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Home, "local"))
+        Environment.SetEnvironmentVariable("HOME", Home)
+    End Sub
+
+    ''' <summary>A new editor holding Module1 with the given code, its pane active; the add-in connected.</summary>
+    Friend Function Start(Optional code As String = "", Optional app As String = "Excel") As CodeModule
+        [Stop]()
+        Vbe = New VBE(app)
+        Dim project = Vbe.VBProjects.Add()
+        Dim component = project.VBComponents.Add(vbext_ComponentType.vbext_ct_StdModule)
+        If code <> "" Then component.CodeModule.AddFromString(code)
+        component.Activate()
+        AddIn = DirectCast(CreateObject("welsatec.Connect"), IDTExtensibility2)
+        AddIn.OnConnection(Vbe, ext_ConnectMode.ext_cm_Startup, Nothing, {})
+        AddIn.OnStartupComplete({})
+        Return component.CodeModule
+    End Function
+
+    Friend Sub [Stop]()
+        If AddIn Is Nothing Then Return
+        AddIn.OnBeginShutdown({})
+        AddIn.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, {})
+        AddIn = Nothing
+    End Sub
+
+    ''' <summary>Puts the caret at line/column (1-based) and refreshes the add-in's view of it.</summary>
+    Friend Sub Caret(line As Integer, column As Integer)
+        Vbe.ActiveCodePane.SetSelection(line, column, line, column)
+        welsatec.CodeContext.CodeContext.Refresh(True, True, False, True)
+    End Sub
+
+    Friend Function Text(cm As CodeModule) As String
+        Return If(cm.CountOfLines = 0, "", cm.Lines(1, cm.CountOfLines))
+    End Function
+End Module
