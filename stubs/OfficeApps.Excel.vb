@@ -133,9 +133,9 @@ Namespace OfficeApps.Excel
         End Property
 
         Public Overrides Function DocumentModules() As List(Of DocumentModule)
-            Dim modules As New List(Of DocumentModule) From {New DocumentModule(CodeName, "FullName", FullName, "Path", Path)}
+            Dim modules As New List(Of DocumentModule) From {New DocumentModule(CodeName, "Name", Name, "FullName", FullName, "Path", Path)}
             For Each sheet As Worksheet In Worksheets
-                modules.Add(New DocumentModule(sheet.CodeName, "UsedRange", sheet.UsedRange, "Index", sheet.Index))
+                modules.Add(New DocumentModule(sheet.CodeName, "Name", sheet.Name, "UsedRange", sheet.UsedRange, "Index", sheet.Index))
             Next
             Return modules
         End Function

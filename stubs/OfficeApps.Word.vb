@@ -124,7 +124,7 @@ Namespace OfficeApps.Word
         End Function
 
         Public Overrides Function DocumentModules() As List(Of DocumentModule)
-            Return New List(Of DocumentModule) From {New DocumentModule(CodeName, "FullName", FullName, "Path", Path)}
+            Return New List(Of DocumentModule) From {New DocumentModule(CodeName, "Name", Name, "FullName", FullName, "Path", Path)}
         End Function
     End Class
 

@@ -14,11 +14,11 @@ Namespace OfficeApps
     Public Module RunningApplications
         Private ReadOnly _running As New Dictionary(Of String, OfficeApplication)(StringComparer.OrdinalIgnoreCase)
 
-        Public Sub Register(progId As String, application As OfficeApplication)
+        Friend Sub Register(progId As String, application As OfficeApplication)
             _running(progId) = application
         End Sub
 
-        Public Sub Unregister(application As OfficeApplication)
+        Friend Sub Unregister(application As OfficeApplication)
             For Each key In _running.Where(Function(p) p.Value Is application).Select(Function(p) p.Key).ToList()
                 _running.Remove(key)
             Next
@@ -152,8 +152,8 @@ Namespace OfficeApps
 
     ''' <summary>
     ''' What every Office application has: Name, Version, ProductCode, LanguageSettings, its command bars (with the
-    ''' macro recorder's controls, which record and stop), the active window; and the documents whose VBA projects the
-    ''' editor shows.
+    ''' macro recorder's controls: Record New Macro writes an empty macro and enables Stop Recording), the active
+    ''' window; and the documents whose VBA projects the editor shows.
     ''' </summary>
     Public MustInherit Class OfficeApplication
         Private _recording As Boolean
@@ -203,14 +203,30 @@ Namespace OfficeApps
             End Get
         End Property
 
+        ''' <summary>Closes the application: it is no longer running.</summary>
+        Public Sub Quit()
+            Unregister(Me)
+        End Sub
+
         Protected Sub OnDocumentOpened(document As OfficeDocument)
             RaiseEvent DocumentOpened(document)
         End Sub
 
+        ''' <summary>Record New Macro starts a macro (MacroN, in a new module of the active document's project); Stop Recording ends it.</summary>
         Private Sub RecorderClick(ctrl As Microsoft.Office.Core.CommandBarButton, ByRef cancelDefault As Boolean)
             _recording = ctrl.Id = 184
             CommandBars.FindControl(, 184).Enabled = Not _recording
             CommandBars.FindControl(, 2186).Enabled = _recording
+            Dim project = TryCast(ActiveCodeDocument?.VBProject, Microsoft.Vbe.Interop.VBProject)
+            If Not _recording OrElse project Is Nothing Then Return
+            Dim code = String.Join(vbCrLf, From c In project.VBComponents.Cast(Of Microsoft.Vbe.Interop.VBComponent)()
+                                           Select c.CodeModule.Lines(1, c.CodeModule.CountOfLines))
+            Dim n = 1
+            While Text.RegularExpressions.Regex.IsMatch(code, "\bSub\s+Macro" & n & "\b", Text.RegularExpressions.RegexOptions.IgnoreCase)
+                n += 1
+            End While
+            project.VBComponents.Add(Microsoft.Vbe.Interop.vbext_ComponentType.vbext_ct_StdModule).CodeModule.AddFromString(
+                "Sub Macro" & n & "()" & vbCrLf & "'" & vbCrLf & "' Macro" & n & " Macro" & vbCrLf & "'" & vbCrLf & vbCrLf & "End Sub")
         End Sub
 
         ''' <summary>

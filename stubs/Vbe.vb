@@ -1160,19 +1160,22 @@ Namespace Microsoft.Vbe.Interop
             End Get
         End Property
 
-        ''' <summary>By name or by 1-based index.</summary>
-        Public Function Item(index As Object) As [Property]
-            If TypeOf index Is String Then
-                Dim prop = _properties.Find(Function(p) String.Equals(p.Name, CStr(index), StringComparison.OrdinalIgnoreCase))
-                If prop Is Nothing Then Throw New ArgumentException("Invalid procedure call or argument: " & CStr(index))
-                Return prop
-            End If
-            Return _properties(CInt(index) - 1)
-        End Function
+        ''' <summary>By name or by 1-based index; the default member (component.Properties("Name")).</summary>
+        Default Public ReadOnly Property Item(index As Object) As [Property]
+            Get
+                If TypeOf index Is String Then
+                    Dim prop = _properties.Find(Function(p) String.Equals(p.Name, CStr(index), StringComparison.OrdinalIgnoreCase))
+                    If prop Is Nothing Then Throw New ArgumentException("Invalid procedure call or argument: " & CStr(index))
+                    Return prop
+                End If
+                Return _properties(CInt(index) - 1)
+            End Get
+        End Property
 
-        ''' <summary>The host's part: adds a property that the component's object has (a document's FullName ...).</summary>
+        ''' <summary>The host's part: adds (or replaces) a property that the component's object has (a document's FullName, its own Name ...).</summary>
         Public Function Add(name As String, value As Object) As [Property]
             Dim prop As New [Property](Me, name, value)
+            _properties.RemoveAll(Function(p) String.Equals(p.Name, name, StringComparison.OrdinalIgnoreCase))
             _properties.Add(prop)
             Return prop
         End Function
@@ -1195,14 +1198,14 @@ Namespace Microsoft.Vbe.Interop
         Public ReadOnly Property Parent As Properties
         Public ReadOnly Property Name As String
 
-        ''' <summary>The value; "Name" is the component's name.</summary>
+        ''' <summary>The value; "Name" is the component's name, unless the host gave the document's own name.</summary>
         Public Property Value As Object
             Get
-                If Name = "Name" Then Return Parent.Parent.Name
+                If Name = "Name" AndAlso _value Is Nothing Then Return Parent.Parent.Name
                 Return _value
             End Get
             Set(value As Object)
-                If Name = "Name" Then
+                If Name = "Name" AndAlso _value Is Nothing Then
                     Parent.Parent.Name = CStr(value)
                 Else
                     _value = value

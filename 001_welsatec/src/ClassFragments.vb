@@ -45,15 +45,18 @@ Friend Class ClassFragments
     ''' (with the FragmentInserter dialog when there are several and useInsertionController is
     ''' set), variables are declared and references added. lastObjectNameInVariableMarkerIsCursor
     ''' tells that the caret marker took the place of a variable; the fragment then already holds
-    ''' the caret where the inserter places it.
+    ''' the caret where the inserter places it. variablesToDeclare (names the FragmentInserter dialog
+    ''' chose) are declared with the fragment's own.
     ''' </summary>
     Friend Shared Sub InsertFragmentCode(fragment As String, menuItem As MenuItem, fragmentFile As String,
-                                         lastObjectNameInVariableMarkerIsCursor As Boolean, Optional useInsertionController As Boolean = True)
+                                         lastObjectNameInVariableMarkerIsCursor As Boolean, Optional useInsertionController As Boolean = True,
+                                         Optional variablesToDeclare As List(Of Variable) = Nothing)
         _fragmentCodeBuilder = Nothing
         Dim button As CommandBarButtonInsertFragment = NewInsertButton(fragment, menuItem, fragmentFile)
         Dim builder As FragmentCodeBuilder = button.CreateCodeBlock(False, useInsertionController)
         If builder Is Nothing OrElse builder.CodeBlock Is Nothing OrElse builder.CodeBlock.Count = 0 Then Return
         _fragmentCodeBuilder = builder
+        If variablesToDeclare IsNot Nothing Then builder.VariablesToDeclare.AddRange(variablesToDeclare)
         builder.InsertFragment(button.Procedure)
     End Sub
 

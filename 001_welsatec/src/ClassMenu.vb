@@ -322,7 +322,7 @@ Friend Class ClassMenu
         Dim compact As CompactMenuType = GetCompactMenuType()
 
         If Not OnlyLet Then
-            items.AddRange(ClassMethods.MenuItems(Me, compact <> CompactMenuType.Methods AndAlso compact <> CompactMenuType.Both, Nothing))
+            AddGroup(items, ClassMethods.MenuItems(Me, compact <> CompactMenuType.Methods AndAlso compact <> CompactMenuType.Both, Nothing))
         End If
         AddGroup(items, New ClassProperties(ObjectVariable(), UseWith, UseNewSet).MenuItems(Me))
         If onlyMembers OrElse _procedureNames IsNot Nothing Then Return items
@@ -344,14 +344,19 @@ Friend Class ClassMenu
     End Function
 
     ''' <summary>
-    ''' Adds a part after a separator, when it has entries.
+    ''' Adds a part after a separator, when it has entries; the first part gets none.
     ''' </summary>
     Private Shared Sub AddGroup(items As List(Of ToolStripItem), part As List(Of ToolStripItem))
         If part Is Nothing OrElse part.Count = 0 Then Exit Sub
-        If items.Count > 0 AndAlso Not TypeOf items(items.Count - 1) Is ToolStripSeparator AndAlso Not TypeOf part(0) Is ToolStripSeparator Then
+        Dim first As Integer = 0
+        If items.Count = 0 Then
+            While first < part.Count AndAlso TypeOf part(first) Is ToolStripSeparator
+                first += 1
+            End While
+        ElseIf Not TypeOf items(items.Count - 1) Is ToolStripSeparator AndAlso Not TypeOf part(0) Is ToolStripSeparator Then
             items.Add(New ToolStripSeparator)
         End If
-        items.AddRange(part)
+        items.AddRange(part.Skip(first))
     End Sub
 
     ''' <summary>

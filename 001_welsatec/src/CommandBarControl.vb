@@ -228,7 +228,11 @@ Friend Class CommandBarControl
         tip.Hide()
         tip.Clear()
         tip.MenuItem = MenuItem
-        Dim source As CommandBarControl = If(Inherited, Me)
+        ' The deepest Inherited is the control that does the work (a button's action).
+        Dim source As CommandBarControl = Me
+        While source.Inherited IsNot Nothing
+            source = source.Inherited
+        End While
         Try
             If TypeOf source Is ICommandBarButtonWithGetCode Then
                 tip.Code = DirectCast(source, ICommandBarButtonWithGetCode).GetCode(True)

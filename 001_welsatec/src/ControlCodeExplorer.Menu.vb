@@ -354,6 +354,9 @@ Partial Friend Class ControlCodeExplorer
         Dim component As VBComponent = VBComponentGet(node)
         Dim builder As FragmentCodeBuilder = BuildFragment(File.ReadAllText(headerFile), procedure, component)
         Dim lines As List(Of String) = builder.CodeBlock
+        While lines.Count > 0 AndAlso lines.Last.Trim.Length = 0
+            lines.RemoveAt(lines.Count - 1)
+        End While
         If lines.Count = 0 Then Return
         Dim cursorLine As Integer = lines.FindIndex(Function(l) l.Contains("<cursor>"))
         Dim cursorColumn As Integer = If(cursorLine >= 0, lines(cursorLine).IndexOf("<cursor>") + 1, 1)
@@ -432,6 +435,11 @@ Partial Friend Class ControlCodeExplorer
         Dim topLines As List(Of String) = block.GetRange(0, If(builder.TopLine > 0, builder.TopLine, block.Count))
         Dim bottomLines As New List(Of String)
         If builder.BottomLine > 0 Then bottomLines = block.GetRange(builder.BottomLine - 1, block.Count - builder.BottomLine + 1)
+        For Each part As List(Of String) In {topLines, bottomLines}
+            While part.Count > 0 AndAlso part.Last.Trim.Length = 0
+                part.RemoveAt(part.Count - 1)
+            End While
+        Next
         Dim codeModule As CodeModule = component.CodeModule
         ' The bottom part goes in first, so the line numbers of the top part stay valid.
         If bottomLines.Count > 0 Then codeModule.InsertLines(procedure.ProcBodyEndLine, String.Join(vbCrLf, bottomLines).Replace("<cursor>", ""))

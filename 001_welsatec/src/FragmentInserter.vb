@@ -3,7 +3,7 @@ Imports System.ComponentModel
 ''' <summary>
 ''' Binds the variable markers of a fragment that has more than one: for each marker the user
 ''' picks an existing variable of its type or types a new name. OK inserts the fragment with the
-''' chosen variables, declaring the new ones. In demo mode the form is not shown: the load handler
+''' chosen names, declaring the new variables. In demo mode the form is not shown: the load handler
 ''' picks the defaults and GetCode gives the code for the preview.
 ''' </summary>
 Public Class FragmentInserter
@@ -29,8 +29,7 @@ Public Class FragmentInserter
     End Sub
 
     ''' <summary>
-    ''' One row a marker: the marker's type (and role) and a list of the candidate variables,
-    ''' with the first candidate chosen, or a new name when there is none.
+    ''' One row a marker: the marker's type (and role) and a list of the candidate variables.
     ''' </summary>
     Friend Sub FragmentInserter_Load(sender As Object, e As EventArgs) Handles Me.Load
         If _choices.Count > 0 Then Return
@@ -43,12 +42,24 @@ Public Class FragmentInserter
             _possibleVariables.TryGetValue(marker, candidates)
             Dim combo As New ComboBox With {.Dock = DockStyle.Fill, .DropDownStyle = ComboBoxStyle.DropDown}
             If candidates IsNot Nothing Then combo.Items.AddRange(candidates.Select(Function(v) CObj(v.Name)).ToArray)
-            If candidates Is Nothing OrElse candidates.Count = 0 Then
-                Dim newName As String = ProposeName(marker, takenNames)
-                combo.Items.Add(newName)
-                takenNames.Add(newName)
+            ' A marker with a role ("<String:fileName>") proposes a new variable of that name unless
+            ' one exists; a marker without one takes the first candidate.
+            Dim hasRole As Boolean = marker.Contains(":")
+            Dim roleVariable As Variable = Nothing
+            If hasRole AndAlso candidates IsNot Nothing Then
+                Dim role As String = marker.TrimStart("<"c).TrimEnd(">"c).Split(":"c)(1)
+                roleVariable = candidates.FirstOrDefault(Function(v) v.Name.Equals(role, StringComparison.OrdinalIgnoreCase))
             End If
-            combo.SelectedIndex = 0
+            If roleVariable IsNot Nothing Then
+                combo.SelectedItem = roleVariable.Name
+            ElseIf candidates Is Nothing OrElse candidates.Count = 0 OrElse hasRole Then
+                Dim newName As String = ProposeName(marker, takenNames)
+                If Not combo.Items.Contains(newName) Then combo.Items.Insert(0, newName)
+                takenNames.Add(newName)
+                combo.SelectedItem = newName
+            Else
+                combo.SelectedIndex = 0
+            End If
             AddHandler combo.TextChanged, AddressOf Choice_Changed
             _choices.Add(marker, combo)
             tlpVariables.RowStyles.Add(New RowStyle(SizeType.AutoSize))
@@ -57,7 +68,7 @@ Public Class FragmentInserter
             tlpVariables.RowCount += 1
         Next
         tlpVariables.ResumeLayout()
-        txtCode.Text = BuildCode(True).Replace("<cursor>", "")
+        txtCode.Text = GetCode().Replace("<cursor>", "")
         If Not _demo Then Localizer.Instance.LocalizeControlCaptions(Me.Controls)
     End Sub
 
@@ -65,29 +76,42 @@ Public Class FragmentInserter
     ''' The fragment with each marker replaced by the chosen variable name.
     ''' </summary>
     Friend Function GetCode() As String
-        Return BuildCode(_demo)
+        Dim code As String = _fragment
+        For Each choice As KeyValuePair(Of String, ComboBox) In _choices
+            Dim name As String = ChosenName(choice.Value)
+            If name.Length > 0 Then code = code.Replace(choice.Key, name)
+        Next
+        Return code
+    End Function
+
+    Private Shared Function ChosenName(combo As ComboBox) As String
+        Dim name As String = combo.Text.Trim
+        ' Without a window handle (demo mode) the text may not follow the selection yet.
+        If name.Length = 0 AndAlso combo.SelectedItem IsNot Nothing Then name = combo.SelectedItem.ToString
+        Return name
     End Function
 
     ''' <summary>
-    ''' With plainNames every marker becomes the chosen name. Otherwise a name that is not an
-    ''' existing variable becomes the marker "&lt;Type:name&gt;", so the fragment builder declares
-    ''' it: "&lt;Range:target&gt;" with "rngTarget" typed gives "&lt;Range:rngTarget&gt;".
+    ''' The chosen names that are no existing variable, as variables of their marker's type:
+    ''' "&lt;Excel.RangeArray:target&gt;" with "cells" gives cells, an array of Excel.Range.
     ''' </summary>
-    Private Function BuildCode(plainNames As Boolean) As String
-        Dim code As String = _fragment
+    Private Function NewVariables() As List(Of Variable)
+        Dim variables As New List(Of Variable)
         For Each choice As KeyValuePair(Of String, ComboBox) In _choices
-            Dim name As String = choice.Value.Text.Trim
-            ' Without a window handle (demo mode) the text may not follow the selection yet.
-            If name.Length = 0 AndAlso choice.Value.SelectedItem IsNot Nothing Then name = choice.Value.SelectedItem.ToString
-            If name.Length = 0 Then Continue For
-            If plainNames OrElse IsExistingVariable(choice.Key, name) OrElse
-                    choice.Key.Equals(FragmentCodeBuilder.ClassMarker, StringComparison.OrdinalIgnoreCase) Then
-                code = code.Replace(choice.Key, name)
-            Else
-                code = code.Replace(choice.Key, "<" & choice.Key.TrimStart("<"c).TrimEnd(">"c).Split(":"c)(0) & ":" & name & ">")
-            End If
+            Dim name As String = ChosenName(choice.Value)
+            If name.Length = 0 OrElse IsExistingVariable(choice.Key, name) OrElse
+                    choice.Key.Equals(FragmentCodeBuilder.ClassMarker, StringComparison.OrdinalIgnoreCase) Then Continue For
+            Dim typeName As String = choice.Key.TrimStart("<"c).TrimEnd(">"c).Split(":"c)(0)
+            Dim isArray As Boolean = typeName.EndsWith("Array") AndAlso typeName <> "Array"
+            If isArray Then typeName = typeName.Substring(0, typeName.Length - "Array".Length)
+            Dim variable As New Variable(name, typeName)
+            variable.IsArray = isArray
+            ' As FragmentCodeBuilder.Parse does: a variable the fragment assigns gets no assignment.
+            Dim code As String = GetCode()
+            variable.UseAssignment = Not (code.Contains("For Each " & name) OrElse code.Contains(name & " =") OrElse code.Contains(name & "="))
+            variables.Add(variable)
         Next
-        Return code
+        Return variables
     End Function
 
     Private Function IsExistingVariable(marker As String, name As String) As Boolean
@@ -118,12 +142,12 @@ Public Class FragmentInserter
     End Function
 
     Private Sub Choice_Changed(sender As Object, e As EventArgs)
-        txtCode.Text = BuildCode(True).Replace("<cursor>", "")
+        txtCode.Text = GetCode().Replace("<cursor>", "")
     End Sub
 
     Private Sub OK_Button_Click(sender As Object, e As EventArgs) Handles OK_Button.Click
         DialogResult = System.Windows.Forms.DialogResult.OK
-        ClassFragments.InsertFragmentCode(BuildCode(False), TryCast(_menuItem, MenuItem), FileFragment, False, False)
+        ClassFragments.InsertFragmentCode(GetCode(), TryCast(_menuItem, MenuItem), FileFragment, False, False, NewVariables())
         Close()
     End Sub
 

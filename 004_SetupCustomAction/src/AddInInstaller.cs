@@ -51,7 +51,7 @@ namespace SetupCustomAction
         {
             // Only the part before the first dot is kept, so "8.3.1" gives 8. A missing or
             // non-numeric Version parameter throws here, before anything is logged. The value is
-            // only written to the log.
+            // written to the log and decides whether FileOperations backs up the installed folders.
             _version = int.Parse(Context.Parameters["Version"].Split('.')[0]);
 
             // Must be set before the first WriteLogText call, which builds the log path from this
@@ -208,6 +208,17 @@ namespace SetupCustomAction
             catch (Exception ex)
             {
                 WriteLogText("Error setting flag: " + ex.Message);
+            }
+
+            try
+            {
+                // vbacode.zip and vbalearn.zip in TargetDir go to the documents folder; same log file.
+                new FileOperations { AppFolder = _appFolder, AppName = _appName, Version = _version, WriteLog = true,
+                    MyDocumentsFolder = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments) }.Execute();
+            }
+            catch (Exception ex)
+            {
+                WriteLogText("Error copying VBA Code and VBA Learn: " + ex.Message);
             }
 
             WriteLogText("Setup finished");

@@ -51,7 +51,7 @@ Class EditorForm
     Private ReadOnly _status As New StatusStrip()
     Private ReadOnly _strips As New Dictionary(Of Office.CommandBar, ToolStrip)
     Private ReadOnly _toolPanels As New Dictionary(Of Window, Panel)
-    Private _barsDirty As Boolean = True, _syncing As Boolean
+    Private _barsDirty As Boolean = True, _syncing As Boolean, _moduleDirty As Boolean
     Private _pane As CodePane, _modulesKey As String = ""
     Private _paneSel As Integer() = {}, _boxSel As Integer() = {}
 
@@ -60,6 +60,7 @@ Class EditorForm
         Size = New Size(1200, 760)
         _body.Controls.Add(_code)
         _body.Controls.Add(New Splitter With {.Dock = DockStyle.Bottom})
+        _body.Controls.Add(New Label With {.Text = "Immediate", .Dock = DockStyle.Bottom, .Height = 18})
         _body.Controls.Add(_immediate)
         _body.Controls.Add(New Splitter With {.Dock = DockStyle.Left})
         _body.Controls.Add(_modules)
@@ -167,7 +168,7 @@ Class EditorForm
             End Try
         Next
         _addIns.Clear()
-        OfficeApps.RunningApplications.Unregister(_officeApp)
+        _officeApp.Quit()
         MyBase.OnFormClosing(e)
     End Sub
 
@@ -298,10 +299,8 @@ Class EditorForm
             _modules.Items.Clear()
             _modules.Items.AddRange(names.ToArray())
         End If
-        If _pane IsNot Nothing Then
-            Dim index = _modules.Items.IndexOf(_pane.CodeModule.Parent.Collection.Parent.Name & "." & _pane.CodeModule.Name)
-            If index <> _modules.SelectedIndex Then _modules.SelectedIndex = index
-        End If
+        Dim index = If(_pane Is Nothing, -1, _modules.Items.IndexOf(_pane.CodeModule.Parent.Collection.Parent.Name & "." & _pane.CodeModule.Name))
+        If index <> _modules.SelectedIndex Then _modules.SelectedIndex = index
     End Sub
 
     Private Sub ModuleChosen(sender As Object, e As EventArgs)
@@ -322,6 +321,8 @@ Class EditorForm
         End If
         _pane = _vbe.ActiveCodePane
         _paneSel = {} : _boxSel = {}
+        _moduleDirty = True
+        Text = "Microsoft Visual Basic for Applications" & If(_pane Is Nothing, "", " - " & _pane.Window.Caption)
         _code.ReadOnly = _pane Is Nothing
         If _pane IsNot Nothing Then
             _pane.Window.Control = _code
@@ -332,6 +333,7 @@ Class EditorForm
     End Sub
 
     Private Sub PaneChanged(sender As Object, e As EventArgs)
+        If TypeOf sender Is CodeModule Then _moduleDirty = True
         OnUi(AddressOf SyncPane)
     End Sub
 
@@ -354,10 +356,13 @@ Class EditorForm
                 Return
             End If
             _pane.CountOfVisibleLines = Math.Max(1, _code.ClientSize.Height \ _code.Font.Height)
-            Dim lines = ModuleLines()
-            If Not lines.SequenceEqual(SplitLines(_code.Text)) Then
-                _code.Text = String.Join(vbCrLf, lines)
-                _paneSel = {}
+            If _moduleDirty Then
+                _moduleDirty = False
+                Dim lines = ModuleLines()
+                If Not lines.SequenceEqual(SplitLines(_code.Text)) Then
+                    _code.Text = String.Join(vbCrLf, lines)
+                    _paneSel = {}
+                End If
             End If
             Dim sl, sc, el, ec As Integer
             _pane.GetSelection(sl, sc, el, ec)
