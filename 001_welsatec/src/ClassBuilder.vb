@@ -29,26 +29,32 @@ Friend Class ClassBuilder
                     Exit Sub
                 End If
             End Using
-
-            Dim vbaClass As New VBAClass With {.Name = VBAHelper.NormalizeVBAName(Name, 31)}
-            For Each item As BuilderItem In Fields
-                Dim prop As New VBAProperty With {
-                    .Name = VBAHelper.NormalizeVBAName(item.Name, 255),
-                    .DataType = If(String.IsNullOrEmpty(item.DataType), "Variant", item.DataType),
-                    .AccessibleType = If(String.IsNullOrEmpty(item.Scope), "Public", item.Scope)
-                }
-                ' "Get&Set" (or no choice) keeps both parts; "Get" makes the property read-only and
-                ' "Set" write-only.
-                Select Case item.GetSet
-                    Case "Get" : prop.SetPart = False
-                    Case "Set" : prop.GetPart = False
-                End Select
-                vbaClass.Properties.TryAdd(prop.Name, prop)
-            Next
-            vbaClass.Create()
+            Create()
         Catch ex As Exception
             Helper.ReportError(ex, "There was an error in WelsaTec. This may be due to a programming bug.", "", "The action you requested was not performed.", "")
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The class module from Name and Fields, as the dialog left them.
+    ''' </summary>
+    Friend Sub Create()
+        Dim vbaClass As New VBAClass With {.Name = VBAHelper.NormalizeVBAName(Name, 31)}
+        For Each item As BuilderItem In Fields
+            Dim prop As New VBAProperty With {
+                .Name = VBAHelper.NormalizeVBAName(item.Name, 255),
+                .DataType = If(String.IsNullOrEmpty(item.DataType), "Variant", item.DataType),
+                .AccessibleType = If(String.IsNullOrEmpty(item.Scope), "Public", item.Scope)
+            }
+            ' "Get&Set" (or no choice) keeps both parts; "Get" makes the property read-only and
+            ' "Set" write-only.
+            Select Case item.GetSet
+                Case "Get" : prop.SetPart = False
+                Case "Set" : prop.GetPart = False
+            End Select
+            vbaClass.Properties.TryAdd(prop.Name, prop)
+        Next
+        vbaClass.Create()
     End Sub
 
 End Class

@@ -48,9 +48,11 @@ Public Class Connect
             Automation.Initialize()
             AppSettings.GetFile(Preferences.BooleanPreferencesFileName)
             AppSettings.GetFile(Preferences.StringPreferencesFileName)
+            AppSettings.GetFile("conditions.txt")
             Preferences.Initialize()
             Preferences.Compare(IO.Path.Combine(AppSettings.AppPath, Preferences.BooleanPreferencesFileName))
             Preferences.Compare(IO.Path.Combine(AppSettings.AppPath, Preferences.StringPreferencesFileName))
+            Call New FileOperations With {.AppFolder = AppSettings.AppPath, .VBACodeParentFolder = AppSettings.LibraryFolderLocation}.Execute()
             AppSettings.GenerateUnitTests = IO.File.Exists(IO.Path.Combine(AppSettings.AppDataFolder, AppSettings.UnitTestFileName))
             AppSettings.GenerateIndentTests = IO.File.Exists(IO.Path.Combine(AppSettings.AppDataFolder, AppSettings.IndentUnitTestFileName))
 
@@ -72,6 +74,7 @@ Public Class Connect
             _projectsEvents = New VBProjectsEventsSink()
             AddHandler _projectsEvents.ProjectAdded, AddressOf ProjectAdded
             CurrentVBE.VBProjects.AddSink(_projectsEvents)
+            If Not Preferences.PreferenceIsTrue(Preferences.DisableHotkeys) Then KeyboardHook.Start()
 
             Initialized = True
         Catch ex As Exception
@@ -116,6 +119,7 @@ Public Class Connect
         IsAlive = False
         If AppSettings.IsTraceClosingMode Then Helper.WriteTraceClosingText("Connect.OnDisconnection started", True)
         Try
+            KeyboardHook.Stop()
             If _projectsEvents IsNot Nothing Then CurrentVBE.VBProjects.RemoveSink(_projectsEvents)
             _projectsEvents = Nothing
             If _appToolbar IsNot Nothing Then _appToolbar.Terminate()

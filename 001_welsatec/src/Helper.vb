@@ -121,7 +121,8 @@ Friend Module Helper
         Try
             Return GetForegroundWindowNative()
         Catch ex As Exception When TypeOf ex Is EntryPointNotFoundException OrElse TypeOf ex Is DllNotFoundException
-            Dim active As Form = Form.ActiveForm
+            ' Without a window manager no form is active: the one holding the focus is in front.
+            Dim active As Form = If(Form.ActiveForm, Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.ContainsFocus))
             If active IsNot Nothing Then Return active.Handle
             Return IntPtr.Zero
         End Try
@@ -628,6 +629,7 @@ Friend Module Helper
             result.Insert(0, If(cbc.MenuItem IsNot Nothing, cbc.MenuItem.Text, cbc.Caption))
             current = cbc.Parent
         End While
+        result.Insert(0, If(TryCast(current, MenuControl)?.Caption, String.Empty))
         Return result
     End Function
 

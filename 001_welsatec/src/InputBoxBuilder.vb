@@ -35,7 +35,7 @@ Friend Class InputBoxBuilder
     Friend Sub InsertCode()
         Dim ci As New CodeInserter With {
             .CodeBlock = New List(Of String) From {Code},
-            .VariablesToDeclare = New List(Of Variable) From {New Variable With {.Name = TextBoxVariable.Text.Trim(), .Type = "String"}}
+            .VariablesToDeclare = New List(Of Variable) From {New Variable With {.Name = TextBoxVariable.Text.Trim(), .Type = "String", .UseAssignment = False}}
         }
         ci.Execute()
     End Sub

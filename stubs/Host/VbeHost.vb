@@ -15,7 +15,7 @@ Module Program
         Dim i = 0
         While i < args.Length
             Select Case args(i).ToLowerInvariant()
-                Case "--app" : i += 1 : appName = args(i)
+                Case "--app" : i += 1 : appName = If({"Excel", "Word", "Access", "PowerPoint"}.FirstOrDefault(Function(a) a.Equals(args(i), StringComparison.OrdinalIgnoreCase)), args(i))
                 Case "--addin" : i += 1 : addIn = args(i)
                 Case "--data" : i += 1 : dataFile = args(i)
                 Case Else : files.Add(args(i))
@@ -127,6 +127,12 @@ Class EditorForm
             Return
         End If
         Try
+            ' The add-in's own dependencies are found in its folder, as the editor finds them through its registration.
+            AddHandler AppDomain.CurrentDomain.AssemblyResolve,
+                Function(sender, e)
+                    Dim dependency = Path.Combine(Path.GetDirectoryName(Path.GetFullPath(addInPath)), New System.Reflection.AssemblyName(e.Name).Name & ".dll")
+                    Return If(File.Exists(dependency), System.Reflection.Assembly.LoadFrom(dependency), Nothing)
+                End Function
             Dim assembly = System.Reflection.Assembly.LoadFrom(addInPath)
             Dim custom As Array = New Object() {}
             If appName.Equals("Access", StringComparison.OrdinalIgnoreCase) Then

@@ -10,8 +10,8 @@ using Xunit;
 // The tests set process-wide environment variables (MONO_REGISTRY_PATH, XDG_CONFIG_HOME): one at a time.
 [assembly: CollectionBehavior(DisableTestParallelization = true)]
 
-// AddInInstaller run as installutil runs it, with the parameters "/TargetDir= /Version= /NonAdmin=1 /UserName=" give
-// (filled in directly: Mono's InstallContext keeps the "/" in the names and lowercases the values).
+// AddInInstaller as installutil runs it: Context.Parameters hold what "/TargetDir= /Version= /NonAdmin=1 /UserName="
+// give on Windows (set directly: Mono's InstallContext keeps the "/" in the names and lowercases the values).
 // Mono keeps HKEY_USERS in files under MONO_REGISTRY_PATH, read once per process: a temp folder here. Mono maps only
 // well-known account names to a SID, so the user is NT AUTHORITY\LOCAL SERVICE (S-1-5-19).
 public class AddInInstallerTests : IDisposable
@@ -38,7 +38,6 @@ public class AddInInstallerTests : IDisposable
     public void Dispose()
     {
         Registry.Users.DeleteSubKeyTree(Sid, false);
-        Directory.Delete(Store, true);
         Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", _oldStore);
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", _oldConfig);
         Directory.Delete(_target, true);
