@@ -3,6 +3,7 @@
 set -eo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
+for p in stubs/Host/VbeHost.vbproj stubs/InstallHost/InstallHost.csproj; do dotnet build "$p" -nologo -v q -clp:ErrorsOnly; done
 projects=$(ls tests/*/*.vbproj tests/*/*.csproj)
 for p in $projects; do dotnet build "$p" -nologo -v q -clp:ErrorsOnly; done
 dlls=$(for p in $projects; do n=$(basename "${p%.*}"); echo "$(dirname "$p")/bin/Debug/net48/$n.dll"; done)

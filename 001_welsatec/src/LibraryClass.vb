@@ -144,7 +144,7 @@ Friend Class LibraryClass
     ''' <summary>
     ''' Builds RelatedClasses from the "rc" elements: for each related class, the procedures of this
     ''' class that return it (SetsProcedures) and those that return a collection of it, or the
-    ''' related collection itself or one holding the same classes (CollectionProcedures).
+    ''' related collection itself or another one holding the same classes (CollectionProcedures).
     ''' </summary>
     Friend Sub LinkRelatedClasses(classes As Dictionary(Of String, LibraryClass))
         RelatedClasses = New List(Of RelatedClass)
@@ -161,7 +161,7 @@ Friend Class LibraryClass
                 Dim returned As LibraryClass = Nothing
                 If classes.TryGetValue(proc.ReturnType, returned) AndAlso returned.IsCollection AndAlso
                         (returned.Name = relatedName OrElse returned.Members.Contains(relatedName, StringComparer.OrdinalIgnoreCase) OrElse
-                         (relatedLibraryClass IsNot Nothing AndAlso returned.Members.Intersect(relatedLibraryClass.Members, StringComparer.OrdinalIgnoreCase).Any())) Then
+                         (relatedLibraryClass IsNot Nothing AndAlso returned.Name <> Name AndAlso returned.Members.Intersect(relatedLibraryClass.Members, StringComparer.OrdinalIgnoreCase).Any())) Then
                     related.CollectionProcedures.TryAdd(proc.Name, proc)
                 End If
             Next
