@@ -143,6 +143,8 @@ Class EditorForm
             Dim addIn = CreateAddIn(assembly, "welsatec.Connect", "welsatec.Connect")
             addIn.OnConnection(_vbe, Extensibility.ext_ConnectMode.ext_cm_Startup, Nothing, custom)
             _addIns.Add(addIn)
+            ' Billing answers unpaid here: no licence check reaches Stripe's servers.
+            StripeBilling.Unpaid.Install()
             For Each a In _addIns
                 a.OnStartupComplete(custom)
             Next

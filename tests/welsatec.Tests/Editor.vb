@@ -28,6 +28,7 @@ Public Module Editor
         AddIn = DirectCast(CreateObject("welsatec.Connect"), IDTExtensibility2)
         AddIn.OnConnection(Vbe, ext_ConnectMode.ext_cm_Startup, Nothing, {})
         AddIn.OnStartupComplete({})
+        StripeBilling.Unpaid.Install()
         Return component.CodeModule
     End Function
 

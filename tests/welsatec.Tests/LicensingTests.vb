@@ -64,4 +64,17 @@ Public Class LicensingTests
             File.Delete(Path.Combine(AppSettings.LocalAppDataFolder(), "excellic.xml"))
         End Try
     End Sub
+    <Fact>
+    Public Sub KeyActivation_RefusedByTheBilling_RecordsNoUserLicence()
+        Editor.Start()
+        Dim license = Licensing3.LicenseManager.SetUserLicense("sub_1NoSuchSubscription")
+
+        license.Activate()
+
+        Assert.False(license.CanBeActivated())
+        Assert.Contains("No such object", license.ReasonLicenseNotUsable)
+        Dim userFile = Path.Combine(AppSettings.AppDataFolder, "license.txt")
+        Assert.DoesNotContain("sub_", If(File.Exists(userFile), File.ReadAllText(userFile), ""))
+        Assert.IsType(Of Licensing3.TrialLicense)(Licensing3.LicenseManager.License)
+    End Sub
 End Class
