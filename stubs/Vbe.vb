@@ -139,9 +139,8 @@ Namespace Microsoft.Vbe.Interop
     End Class
 
     Public Class VBProjects
-        Implements IEnumerable
+        Inherits Stubs.ItemList(Of VBProject)
 
-        Private ReadOnly _projects As New List(Of VBProject)
         Private ReadOnly _sinks As New List(Of _dispVBProjectsEvents)
 
         Friend Sub New(vbe As VBE)
@@ -155,26 +154,15 @@ Namespace Microsoft.Vbe.Interop
             End Get
         End Property
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _projects.Count
-            End Get
-        End Property
-
         ''' <summary>By 1-based index or by project name.</summary>
         Public Function Item(index As Object) As VBProject
-            If TypeOf index Is String Then
-                Dim project = _projects.Find(Function(p) String.Equals(p.Name, CStr(index), StringComparison.OrdinalIgnoreCase))
-                If project Is Nothing Then Throw New IndexOutOfRangeException("Subscript out of range: " & CStr(index))
-                Return project
-            End If
-            Return _projects(CInt(index) - 1)
+            Return ItemOf(index, Function(p) p.Name)
         End Function
 
         ''' <summary>Opens a new project (the host's part: a document or add-in being loaded). The first becomes active.</summary>
         Public Function Add(Optional Name As String = "VBAProject", Optional FileName As String = "") As VBProject
             Dim project As New VBProject(Me, Name, FileName)
-            _projects.Add(project)
+            Items.Add(project)
             For Each sink In _sinks.ToList()
                 sink.ItemAdded(project)
             Next
@@ -184,14 +172,14 @@ Namespace Microsoft.Vbe.Interop
 
         ''' <summary>Closes a project (its document was closed).</summary>
         Public Sub Remove(project As VBProject)
-            If Not _projects.Remove(project) Then Return
+            If Not Items.Remove(project) Then Return
             For Each component As VBComponent In project.VBComponents
                 component.CodeModule.ClosePane()
             Next
             For Each sink In _sinks.ToList()
                 sink.ItemRemoved(project)
             Next
-            If VBE.ActiveVBProject Is project Then VBE.ActiveVBProject = _projects.FirstOrDefault()
+            If VBE.ActiveVBProject Is project Then VBE.ActiveVBProject = Items.FirstOrDefault()
         End Sub
 
         ''' <summary>Registers an event sink (what IConnectionPoint.Advise does with the real editor).</summary>
@@ -202,10 +190,6 @@ Namespace Microsoft.Vbe.Interop
         Public Sub RemoveSink(sink As _dispVBProjectsEvents)
             _sinks.Remove(sink)
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _projects.ToList().GetEnumerator()
-        End Function
 
         Friend Sub RaiseRenamed(project As VBProject, oldName As String)
             For Each sink In _sinks.ToList()
@@ -256,9 +240,7 @@ Namespace Microsoft.Vbe.Interop
     End Class
 
     Public Class VBComponents
-        Implements IEnumerable
-
-        Private ReadOnly _components As New List(Of VBComponent)
+        Inherits Stubs.ItemList(Of VBComponent)
 
         Friend Sub New(parent As VBProject)
             Me.Parent = parent
@@ -271,20 +253,9 @@ Namespace Microsoft.Vbe.Interop
             End Get
         End Property
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _components.Count
-            End Get
-        End Property
-
         ''' <summary>By component name or by 1-based index.</summary>
         Public Function Item(index As Object) As VBComponent
-            If TypeOf index Is String Then
-                Dim component = Find(CStr(index))
-                If component Is Nothing Then Throw New IndexOutOfRangeException("Subscript out of range: " & CStr(index))
-                Return component
-            End If
-            Return _components(CInt(index) - 1)
+            Return ItemOf(index, Function(c) c.Name)
         End Function
 
         ''' <summary>Adds Module1, Class1, UserForm1 ... (the first free number).</summary>
@@ -356,20 +327,16 @@ Namespace Microsoft.Vbe.Interop
                 Throw New InvalidOperationException("Can't remove a document module")
             End If
             VBComponent.CodeModule.ClosePane()
-            _components.Remove(VBComponent)
+            Items.Remove(VBComponent)
         End Sub
 
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _components.ToList().GetEnumerator()
-        End Function
-
         Friend Function Find(name As String) As VBComponent
-            Return _components.Find(Function(c) String.Equals(c.Name, name, StringComparison.OrdinalIgnoreCase))
+            Return Items.Find(Function(c) String.Equals(c.Name, name, StringComparison.OrdinalIgnoreCase))
         End Function
 
         Private Function AddNamed(componentType As vbext_ComponentType, name As String, code As String) As VBComponent
             Dim component As New VBComponent(Me, componentType, name)
-            _components.Add(component)
+            Items.Add(component)
             If code.Length > 0 Then component.CodeModule.InsertLines(1, code)
             Return component
         End Function
@@ -811,9 +778,7 @@ Namespace Microsoft.Vbe.Interop
     End Class
 
     Public Class CodePanes
-        Implements IEnumerable
-
-        Private ReadOnly _panes As New List(Of CodePane)
+        Inherits Stubs.ItemList(Of CodePane)
 
         Friend Sub New(vbe As VBE)
             Me.VBE = vbe
@@ -826,33 +791,21 @@ Namespace Microsoft.Vbe.Interop
             End Get
         End Property
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _panes.Count
-            End Get
-        End Property
-
         Public Function Item(index As Object) As CodePane
-            Return _panes(CInt(index) - 1)
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _panes.ToList().GetEnumerator()
+            Return Items(CInt(index) - 1)
         End Function
 
         Friend Sub Add(pane As CodePane)
-            _panes.Add(pane)
+            Items.Add(pane)
         End Sub
 
         Friend Sub Remove(pane As CodePane)
-            _panes.Remove(pane)
+            Items.Remove(pane)
         End Sub
     End Class
 
     Public Class Windows
-        Implements IEnumerable
-
-        Private ReadOnly _windows As New List(Of Window)
+        Inherits Stubs.ItemList(Of Window)
 
         ''' <summary>Raised when a window opens (a code window, a tool window), so a host can show it.</summary>
         Public Event WindowAdded(window As Window)
@@ -869,20 +822,9 @@ Namespace Microsoft.Vbe.Interop
             End Get
         End Property
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _windows.Count
-            End Get
-        End Property
-
         ''' <summary>By 1-based index or by caption.</summary>
         Public Function Item(index As Object) As Window
-            If TypeOf index Is String Then
-                Dim window = _windows.Find(Function(w) String.Equals(w.Caption, CStr(index), StringComparison.OrdinalIgnoreCase))
-                If window Is Nothing Then Throw New IndexOutOfRangeException("Subscript out of range: " & CStr(index))
-                Return window
-            End If
-            Return _windows(CInt(index) - 1)
+            Return ItemOf(index, Function(w) w.Caption)
         End Function
 
         ''' <summary>
@@ -901,17 +843,13 @@ Namespace Microsoft.Vbe.Interop
             Return window
         End Function
 
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _windows.ToList().GetEnumerator()
-        End Function
-
         Friend Sub Add(window As Window)
-            _windows.Add(window)
+            Items.Add(window)
             RaiseEvent WindowAdded(window)
         End Sub
 
         Friend Sub Remove(window As Window)
-            If _windows.Remove(window) Then RaiseEvent WindowRemoved(window)
+            If Items.Remove(window) Then RaiseEvent WindowRemoved(window)
             If VBE.ActiveWindow Is window Then VBE.SetActiveWindow(Nothing)
         End Sub
 
@@ -1021,14 +959,12 @@ Namespace Microsoft.Vbe.Interop
     End Class
 
     Public Class References
-        Implements IEnumerable
-
-        Private ReadOnly _references As New List(Of Reference)
+        Inherits Stubs.ItemList(Of Reference)
 
         Friend Sub New(parent As VBProject)
             Me.Parent = parent
             ' Every VBA project refers to VBA itself and to the host's library.
-            _references.Add(New Reference(Me, "VBA", "{000204EF-0000-0000-C000-000000000046}", 4, 2, "VBE7.DLL", True))
+            Items.Add(New Reference(Me, "VBA", "{000204EF-0000-0000-C000-000000000046}", 4, 2, "VBE7.DLL", True))
         End Sub
 
         Public ReadOnly Property Parent As VBProject
@@ -1038,26 +974,15 @@ Namespace Microsoft.Vbe.Interop
             End Get
         End Property
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _references.Count
-            End Get
-        End Property
-
         ''' <summary>By 1-based index or by name.</summary>
         Public Function Item(index As Object) As Reference
-            If TypeOf index Is String Then
-                Dim ref = _references.Find(Function(r) String.Equals(r.Name, CStr(index), StringComparison.OrdinalIgnoreCase))
-                If ref Is Nothing Then Throw New IndexOutOfRangeException("Subscript out of range: " & CStr(index))
-                Return ref
-            End If
-            Return _references(CInt(index) - 1)
+            Return ItemOf(index, Function(r) r.Name)
         End Function
 
         ''' <summary>Adds a type library by GUID and version. Its name comes from TypeLibraries (the host registers the ones it knows).</summary>
         Public Function AddFromGuid(Guid As String, Major As Integer, Minor As Integer) As Reference
             Dim key = NormalizeGuid(Guid)
-            If _references.Exists(Function(r) NormalizeGuid(r.Guid) = key) Then
+            If Items.Exists(Function(r) NormalizeGuid(r.Guid) = key) Then
                 Throw New InvalidOperationException("Name conflicts with existing module, project, or object library")
             End If
             Dim name As String = Nothing
@@ -1066,35 +991,31 @@ Namespace Microsoft.Vbe.Interop
                 Throw New COMException("Object library not registered: " & Guid)
             End If
             Dim ref As New Reference(Me, name, Guid, Major, Minor, fullPath, False)
-            _references.Add(ref)
+            Items.Add(ref)
             Return ref
         End Function
 
         Public Function AddFromFile(FileName As String) As Reference
             If Not File.Exists(FileName) Then Throw New FileNotFoundException("Error loading DLL", FileName)
             Dim name = Path.GetFileNameWithoutExtension(FileName)
-            If _references.Exists(Function(r) String.Equals(r.Name, name, StringComparison.OrdinalIgnoreCase)) Then
+            If Items.Exists(Function(r) String.Equals(r.Name, name, StringComparison.OrdinalIgnoreCase)) Then
                 Throw New InvalidOperationException("Name conflicts with existing module, project, or object library")
             End If
             Dim ref As New Reference(Me, name, "", 0, 0, FileName, False)
-            _references.Add(ref)
+            Items.Add(ref)
             Return ref
         End Function
 
         Public Sub Remove(Reference As Reference)
             If Reference.BuiltIn Then Throw New InvalidOperationException("Can't remove control or reference; in use")
-            _references.Remove(Reference)
+            Items.Remove(Reference)
         End Sub
 
         ''' <summary>The host's part: adds a reference the project holds when it opens (the host's object library).</summary>
         Public Function AddBuiltIn(name As String, guid As String, major As Integer, minor As Integer, fullPath As String) As Reference
             Dim ref As New Reference(Me, name, guid, major, minor, fullPath, True)
-            _references.Add(ref)
+            Items.Add(ref)
             Return ref
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _references.ToList().GetEnumerator()
         End Function
 
         ''' <summary>The type libraries known on this machine, by GUID (the registry's TypeLib key).</summary>
@@ -1144,9 +1065,7 @@ Namespace Microsoft.Vbe.Interop
     End Class
 
     Public Class Properties
-        Implements IEnumerable
-
-        Private ReadOnly _properties As New List(Of [Property])
+        Inherits Stubs.ItemList(Of [Property])
 
         Friend Sub New(parent As VBComponent)
             Me.Parent = parent
@@ -1154,34 +1073,19 @@ Namespace Microsoft.Vbe.Interop
 
         Public ReadOnly Property Parent As VBComponent
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _properties.Count
-            End Get
-        End Property
-
         ''' <summary>By name or by 1-based index; the default member (component.Properties("Name")).</summary>
         Default Public ReadOnly Property Item(index As Object) As [Property]
             Get
-                If TypeOf index Is String Then
-                    Dim prop = _properties.Find(Function(p) String.Equals(p.Name, CStr(index), StringComparison.OrdinalIgnoreCase))
-                    If prop Is Nothing Then Throw New ArgumentException("Invalid procedure call or argument: " & CStr(index))
-                    Return prop
-                End If
-                Return _properties(CInt(index) - 1)
+                Return ItemOf(index, Function(p) p.Name, Function(name) New ArgumentException("Invalid procedure call or argument: " & name))
             End Get
         End Property
 
         ''' <summary>The host's part: adds (or replaces) a property that the component's object has (a document's FullName, its own Name ...).</summary>
         Public Function Add(name As String, value As Object) As [Property]
             Dim prop As New [Property](Me, name, value)
-            _properties.RemoveAll(Function(p) String.Equals(p.Name, name, StringComparison.OrdinalIgnoreCase))
-            _properties.Add(prop)
+            Items.RemoveAll(Function(p) String.Equals(p.Name, name, StringComparison.OrdinalIgnoreCase))
+            Items.Add(prop)
             Return prop
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _properties.ToList().GetEnumerator()
         End Function
     End Class
 
@@ -1228,23 +1132,15 @@ Namespace Microsoft.Vbe.Interop.Forms
     End Class
 
     Public Class DesignerControls
-        Implements IEnumerable
-
-        Private ReadOnly _controls As New List(Of DesignerControl)
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _controls.Count
-            End Get
-        End Property
+        Inherits Stubs.ItemList(Of DesignerControl)
 
         Public Function Item(index As Object) As DesignerControl
             If TypeOf index Is String Then
-                Dim control = _controls.Find(Function(c) String.Equals(c.Name, CStr(index), StringComparison.OrdinalIgnoreCase))
+                Dim control = Items.Find(Function(c) String.Equals(c.Name, CStr(index), StringComparison.OrdinalIgnoreCase))
                 If control Is Nothing Then Throw New ArgumentException("Could not find the specified object: " & CStr(index))
                 Return control
             End If
-            Return _controls(CInt(index))
+            Return Items(CInt(index))
         End Function
 
         ''' <summary>Adds a control by ProgId ("Forms.TextBox.1"), named TextBox1, TextBox2 ..., with MSForms' default size.</summary>
@@ -1263,7 +1159,7 @@ Namespace Microsoft.Vbe.Interop.Forms
                 controlName = CStr(Name)
             Else
                 Dim n As Integer = 1
-                While _controls.Exists(Function(c) String.Equals(c.Name, kind & n, StringComparison.OrdinalIgnoreCase))
+                While Items.Exists(Function(c) String.Equals(c.Name, kind & n, StringComparison.OrdinalIgnoreCase))
                     n += 1
                 End While
                 controlName = kind & n
@@ -1274,16 +1170,12 @@ Namespace Microsoft.Vbe.Interop.Forms
                kind.Equals("Frame", StringComparison.OrdinalIgnoreCase) OrElse kind.Equals("ToggleButton", StringComparison.OrdinalIgnoreCase) Then
                 control.Caption = controlName
             End If
-            _controls.Add(control)
+            Items.Add(control)
             Return control
         End Function
 
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _controls.ToList().GetEnumerator()
-        End Function
-
         Friend Function Exists(name As String, except As DesignerControl) As Boolean
-            Return _controls.Exists(Function(c) c IsNot except AndAlso String.Equals(c.Name, name, StringComparison.OrdinalIgnoreCase))
+            Return Items.Exists(Function(c) c IsNot except AndAlso String.Equals(c.Name, name, StringComparison.OrdinalIgnoreCase))
         End Function
     End Class
 
