@@ -224,10 +224,18 @@ Friend Class ClassMenu
     End Property
 
     ''' <summary>
-    ''' The variable whose members the menu inserts.
+    ''' The variable whose members the menu inserts: the class variable, or for a class reached
+    ''' through a member (ClassReturningProcedure) that member of it, e.g. "rng.Cells", or just
+    ''' "ActiveSheet" on the library's root class.
     ''' </summary>
     Friend Function ObjectVariable() As Variable
-        Return ClassVariable
+        If ClassReturningProcedure Is Nothing OrElse ClassVariable Is Nothing Then Return ClassVariable
+        Dim name As String = ClassReturningProcedure.Name
+        If ClassReturningProcedure.HasSingleArgument AndAlso ClassReturningProcedure.Arguments(0).Value IsNot Nothing Then
+            name &= "(" & CStr(ClassReturningProcedure.Arguments(0).Value) & ")"
+        End If
+        If Not ClassVariable.IsPseudoLibraryRootClassVariable Then name = ClassVariable.Name & "." & name
+        Return New Variable With {.Name = name, .Type = ClassName, .Library = ClassVariable.Library}
     End Function
 
     Friend ReadOnly Property ObjectVariableName As String

@@ -394,6 +394,7 @@ Public Class AccessBuilderTests
     Private ReadOnly _module As CodeModule
 
     Public Sub New()
+        If CodeContext.Office.ThisApplication Is Nothing Then Editor.Start() ' the process's host stays Excel
         _accessAddIn = DirectCast(CreateObject("welsatec7.AccessConnect"), Extensibility.IDTExtensibility2)
         _accessAddIn.OnConnection(New OfficeApps.Access.Application(Database), Extensibility.ext_ConnectMode.ext_cm_Startup, Nothing, {})
         _module = Editor.Start(String.Join(vbCrLf, "Option Compare Database", "", "Sub Main()", "    ", "End Sub"), "Access")

@@ -1,5 +1,6 @@
     On Error GoTo HandleError
 <top>
+    <cursor>
 <bottom>
 HandleExit:
     Exit <proceduretype>

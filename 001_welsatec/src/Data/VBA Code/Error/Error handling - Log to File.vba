@@ -1,6 +1,7 @@
 <include ErrorLog.bas>
     On Error GoTo HandleError
 <top>
+    <cursor>
 <bottom>
 HandleExit:
     Exit <proceduretype>

@@ -1,0 +1,118 @@
+Imports System.Reflection
+
+' The code library (fragments) and the Learn VBA pane: fragments inserted as their menu items insert them
+' (ClassFragments.InsertFragmentCode), and a lesson module imported from the pane.
+Public Class FragmentTests
+    Implements IDisposable
+
+    Private Shared ReadOnly Code As String = String.Join(vbCrLf,
+        "Sub Main()",
+        "    ",
+        "End Sub",
+        "")
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Editor.Stop()
+    End Sub
+
+    Private Shared Function Lines(cm As CodeModule) As String()
+        Return Editor.Text(cm).Split({vbCrLf}, StringSplitOptions.None)
+    End Function
+
+    ''' <summary>
+    ''' Runs the action as outside a test runner: under a runner CodeInserter leaves the caret where it was, so the flag
+    ''' that CodeContext.ExecutedFromTest keeps is cleared for the action, then given back.
+    ''' </summary>
+    Private Shared Sub AsInTheEditor(action As Action)
+        Dim flag = GetType(AppSettings).Assembly.GetType("welsatec.CodeContext.CodeContext").
+            GetField("_executedFromTest", BindingFlags.Static Or BindingFlags.NonPublic)
+        Dim underTest = flag.GetValue(Nothing)
+        flag.SetValue(Nothing, False)
+        Try
+            action()
+        Finally
+            flag.SetValue(Nothing, underTest)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FragmentWithATypedMarker_DeclaresItsVariable_AndPutsTheCaretAtTheCursorMarker()
+        Dim cm = Editor.Start(Code)
+        Editor.Caret(2, 5)
+        Dim item As New MenuItem("Greeting") With {.Type = MenuItem.MenuItemType.FragmentCode,
+            .Fragment = "<String:Message> = ""Hello""" & vbCrLf & "Debug.Print <String:Message><cursor>"}
+
+        AsInTheEditor(Sub() ClassFragments.InsertFragmentCode(item.Fragment, item, Nothing, False))
+
+        Assert.Equal({"Sub Main()", "    Dim strMessage As String", "    strMessage = ""Hello""", "    Debug.Print strMessage", "    ", "End Sub", ""}, Lines(cm))
+        Dim startLine, startColumn, endLine, endColumn As Integer
+        Editor.Vbe.ActiveCodePane.GetSelection(startLine, startColumn, endLine, endColumn)
+        Assert.Equal({4, 27}, {startLine, startColumn})
+    End Sub
+
+    <Fact>
+    Public Sub LibraryFragmentWithAnInclude_ImportsTheIncludedModuleOnce_AndWrapsTheProcedure()
+        Dim cm = Editor.Start(Code & String.Join(vbCrLf, "Sub Other()", "    ", "End Sub", ""))
+        Dim components = Editor.Vbe.ActiveVBProject.VBComponents
+        Editor.Caret(2, 5)
+
+        Item("Code", "Library", "Error", "Error handling - Log to File").PerformClick()
+
+        Dim main = Lines(cm).TakeWhile(Function(l) l <> "End Sub").ToList()
+        Assert.Equal("    On Error GoTo HandleError", main(1))
+        Assert.Contains("        LogError ""Module1.Main"", Err.Number, Err.Description", main)
+        Assert.Contains("Public Sub LogError(", Editor.Text(components.Item("ErrorLog").CodeModule))
+
+        Editor.Caret(Array.IndexOf(Lines(cm), "Sub Other()") + 2, 5)
+        Item("Code", "Library", "Error", "Error handling - Log to File").PerformClick()
+
+        Assert.Contains("        LogError ""Module1.Other"", Err.Number, Err.Description", Lines(cm))
+        Assert.Equal({"Module1", "ErrorLog"}, Enumerable.Range(1, components.Count).Select(Function(i) components.Item(i).Name))
+    End Sub
+
+    ' A double-click on a lesson in the pane's tree (the user's mouse raises NodeMouseDoubleClick).
+    <Fact>
+    Public Sub LearnVBA_DoubleClickOnALesson_ImportsItsModuleIntoTheProject_AndActivatesIt()
+        ' The lessons where the installer unpacks vbalearn.zip: Documents\VBA Learn.
+        Dim lessons = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "VBA Learn")
+        Dim shipped = Path.Combine(AppSettings.AppPath, "VBA Learn")
+        For Each file In Directory.GetFiles(shipped, "*", SearchOption.AllDirectories)
+            Dim target = lessons & file.Substring(shipped.Length)
+            Directory.CreateDirectory(Path.GetDirectoryName(target))
+            IO.File.Copy(file, target, True)
+        Next
+        Editor.Start(Code)
+        Dim shown = Preferences.PreferenceIsTrue(Preferences.ShowLearnVBA)
+        Try
+            Preferences.SetPreference(Preferences.ShowLearnVBA, True)
+            Dim tree = Connect.LearnVBA.TreeViewContentsExplorer
+            Dim lesson = tree.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "01 First Macro").
+                Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "First Macro")
+
+            GetType(TreeView).GetMethod("OnNodeMouseDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(
+                tree, {New TreeNodeMouseClickEventArgs(lesson, MouseButtons.Left, 2, 0, 0)})
+
+            Dim active = Editor.Vbe.ActiveCodePane.CodeModule
+            Assert.Equal("FirstMacro", active.Parent.Name)
+            Assert.Contains("Public Sub HelloWorld()", Editor.Text(active))
+            Assert.Equal(2, Editor.Vbe.ActiveVBProject.VBComponents.Count)
+        Finally
+            Preferences.SetPreference(Preferences.ShowLearnVBA, shown)
+            Directory.Delete(lessons, True)
+        End Try
+    End Sub
+
+    ' The library's Create Dictionary assigns its Dictionary itself: the declaration adds no default instance.
+    <Fact>
+    Public Sub FragmentThatCreatesItsObject_DeclaresTheVariable_WithoutASecondNew()
+        Dim cm = Editor.Start(Code)
+        Editor.Caret(2, 5)
+        Dim file = Path.Combine(AppSettings.FragmentsFolder, "Scripting", "Create Dictionary.vba")
+        Dim item As New MenuItem("Create Dictionary") With {.Type = MenuItem.MenuItemType.FragmentCode, .FragmentFile = file}
+
+        Call New ClassFragments().InsertCode(file, item)
+
+        Assert.Equal({"Sub Main()", "    Dim dict As Scripting.Dictionary", "    Set dict = New Scripting.Dictionary"}, Lines(cm).Take(3))
+        Assert.Single(Lines(cm), Function(l) l.Contains("New Scripting.Dictionary"))
+    End Sub
+End Class

@@ -1,0 +1,207 @@
+Imports Microsoft.Vbe.Interop
+
+' The code-window menu buttons, class menus and value menus, clicked in the menus of the started editor, and the
+' code they write into the module.
+Public Class MenuButtonTests
+    Implements IDisposable
+
+    Private Shared ReadOnly Code As String = String.Join(vbCrLf,
+        "Sub Main()",
+        "    Dim total As Long",
+        "    Dim items As Collection",
+        "    Set items = New Collection",
+        "    ",
+        "End Sub",
+        "")
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Editor.Stop()
+    End Sub
+
+    ''' <summary>The editor holding Code, the caret on the empty line of Main.</summary>
+    Private Shared Function StartInMain() As CodeModule
+        Dim cm = Editor.Start(Code)
+        Editor.Caret(5, 5)
+        Return cm
+    End Function
+
+    ''' <summary>Empties the line again and puts the caret back on it.</summary>
+    Private Shared Sub ClearLine(cm As CodeModule, Optional line As Integer = 5)
+        cm.ReplaceLine(line, "    ")
+        Editor.Caret(line, 5)
+    End Sub
+
+    Private Shared Function Lines(cm As CodeModule, first As Integer, count As Integer) As String()
+        Return cm.Lines(first, count).Split({vbCrLf}, StringSplitOptions.None)
+    End Function
+
+    <Fact>
+    Public Sub DeclareVariableArrayConstant_ReplaceTheLineWithTheDeclaration()
+        Dim cm = StartInMain()
+        Dim declared As New List(Of String)
+
+        For Each kind In {"Variable", "Array", "Constant"}
+            Item("Code", "Declare", kind).PerformClick()
+            declared.Add(cm.Lines(5, 1))
+            ClearLine(cm)
+        Next
+
+        Assert.Equal({"    Dim str As String", "    Dim lng() As Long", "    Const cstr As String = """""}, declared)
+    End Sub
+
+    <Fact>
+    Public Sub DeclareProcedure_BelowAProcedure_InsertsASubThere()
+        Dim cm = Editor.Start(Code)
+        Preferences.SetPreference("QuickProcedureSkipNameInputbox", True)
+        Editor.Caret(7, 1)
+
+        Item("Code", "Declare", "Sub").PerformClick()
+        Preferences.SetPreference("QuickProcedureSkipNameInputbox", False)
+
+        Assert.Equal({"End Sub", "Public Sub ()", "    ", "End Sub"}, Lines(cm, 6, 4))
+    End Sub
+
+    ' The property dialog (FormDeclareProperty) always shows, so this calls the code below it with the dialog's answers.
+    <Fact>
+    Public Sub DeclareProperty_GivesTheGetLetPair_AndItsBackingVariable()
+        Editor.Start()
+        Editor.Vbe.ActiveVBProject.VBComponents.Add(vbext_ComponentType.vbext_ct_ClassModule).Activate()
+        Editor.Caret(1, 1)
+        Dim declaration As String = Nothing
+
+        Dim body = PropertyDeclarer.DeclareProperty("String", declaration, "Name", True, True, True, False)
+
+        Assert.Equal("Private mstrName As String", declaration)
+        Assert.Equal({"Public Property Get Name() As String", vbTab & "Name = mstrName", "End Property",
+                      "Public Property Let Name(rData As String)", vbTab & "mstrName = rData", "End Property"},
+                     body.Split({vbCrLf}, StringSplitOptions.None))
+    End Sub
+
+    <Fact>
+    Public Sub InsertWith_OnAnEmptyLine_WrapsTheLastObjectVariable_NotOfferedElsewhere()
+        Dim cm = StartInMain()
+
+        Item("Code", "Insert", "With").PerformClick()
+
+        Assert.Equal({"    With items", "        ", "    End With", "End Sub"}, Lines(cm, 5, 4))
+
+        Editor.Caret(4, 5)
+
+        Assert.DoesNotContain("With", Captions(Item("Code", "Insert").DropDownItems))
+    End Sub
+
+    <Fact>
+    Public Sub InsertName_CurrentProcedureAndModule_GoInQuoted()
+        Dim cm = StartInMain()
+
+        Item("Code", "Insert", "Name", "Current Procedure").PerformClick()
+        Dim procedureName = cm.Lines(5, 1)
+        ClearLine(cm)
+        Item("Code", "Insert", "Name", "Current Module").PerformClick()
+
+        Assert.Equal("    ""Main""", procedureName)
+        Assert.Equal("    ""Module1""", cm.Lines(5, 1))
+    End Sub
+
+    <Fact>
+    Public Sub DynamicList_OfTheVariablesAbove_InsertsThePickedName()
+        Dim cm = StartInMain()
+
+        Item("Code", "Insert", "Variable Name", "total").PerformClick()
+
+        Assert.Equal("    total", cm.Lines(5, 1))
+    End Sub
+
+    <Fact>
+    Public Sub CollectionPattern_ForEach_LoopsOverTheLastCollection()
+        Dim cm = StartInMain()
+
+        Item("Code", "Insert", "Loop over a Collection").PerformClick()
+
+        Assert.Equal({"    Dim var As Variant", "    For Each var In items", "        ", "    Next var", "End Sub"}, Lines(cm, 5, 5))
+    End Sub
+
+    <Fact>
+    Public Sub CallProcedure_MsgBox_InsertsTheCallWithItsReturnVariable()
+        Dim cm = StartInMain()
+
+        Item("Code", "Insert", "MsgBox").PerformClick()
+
+        Assert.Equal({"    Dim answer As VbMsgBoxResult", "    answer = MsgBox()", "End Sub"}, Lines(cm, 5, 3))
+    End Sub
+
+    ' The class name box (InputBox) always shows, so this calls the code below it with the name given.
+    <Fact>
+    Public Sub AddClassModule_AddsAndActivatesIt_RefusingLongOrClashingNames()
+        StartInMain()
+        Dim button = Action(Of CommandBarButtonInsertClassModule)(Item("Code", "Insert", "Class Module..."))
+        Dim components = Editor.Vbe.ActiveVBProject.VBComponents
+
+        button.AddClassModule("Customer")
+
+        Assert.Equal(vbext_ComponentType.vbext_ct_ClassModule, components.Item("Customer").Type)
+        Assert.Equal("Customer", Editor.Vbe.ActiveCodePane.CodeModule.Parent.Name)
+        Assert.Throws(Of Exception)(Sub() button.AddClassModule(New String("a"c, 32)))
+        Assert.Throws(Of Exception)(Sub() button.AddClassModule("module1"))
+        Assert.Equal(2, components.Count)
+    End Sub
+
+    <Fact>
+    Public Sub InsertNewInstance_ReplacesTheLineWithTheDeclaration()
+        Dim cm = StartInMain()
+
+        Item("Code", "Insert", "New Collection").PerformClick()
+
+        Assert.Equal("    Dim col As Collection: Set col = New Collection", cm.Lines(5, 1))
+    End Sub
+
+    ''' <summary>The editor holding a Range variable, the caret on the empty line below it.</summary>
+    Private Shared Function StartWithRange() As CodeModule
+        Dim cm = Editor.Start(String.Join(vbCrLf, "Sub Main()", "    Dim rng As Range", "    Set rng = ActiveCell", "    ", "End Sub", ""))
+        Editor.Caret(4, 5)
+        Return cm
+    End Function
+
+    <Fact>
+    Public Sub ClassMenuMethod_OfAVariable_ItsMember_OrAnActiveObject_InsertsTheCallDirectly()
+        Dim cm = StartWithRange()
+        Dim calls As New List(Of String)
+
+        For Each path In {({"Range", "Methods", "UnMerge"}), ({"Range", "Cells", "Methods", "UnMerge"}), ({"ActiveSheet", "Activate"})}
+            Item({"Code", "Insert", "Variables"}.Concat(path).ToArray()).PerformClick()
+            calls.Add(cm.Lines(4, 1))
+            ClearLine(cm, 4)
+        Next
+
+        Assert.Equal({"    rng.UnMerge", "    rng.Cells.UnMerge", "    ActiveSheet.Activate"}, calls)
+    End Sub
+
+    <Fact>
+    Public Sub ValueMenu_OfAnArgument_InsertsTheCallWithThePickedLiteral()
+        Dim cm = StartWithRange()
+
+        Item("Code", "Insert", "Variables", "Range", "Methods", "Merge", "True").PerformClick()
+
+        Assert.Equal("    rng.Merge Across:=True", cm.Lines(4, 1))
+    End Sub
+
+    <Fact>
+    Public Sub ForEach_OverACollection_LoopsWithAVariableOfItsItemType()
+        Dim cm = StartInMain()
+
+        Item("Code", "Insert", "For Each Worksheet In ActiveWorkbook.Worksheets", "Name").PerformClick()
+
+        Assert.Equal({"    Dim ws As Worksheet", "    For Each ws In ActiveWorkbook.Worksheets", "        Debug.Print ws.Name", "    Next ws", "End Sub"},
+                     Lines(cm, 5, 5))
+    End Sub
+
+    <Fact>
+    Public Sub ProjectMenu_ListsTheProjectsProcedures_AndInsertsTheCall()
+        Dim cm = Editor.Start(Code & String.Join(vbCrLf, "", "Sub Other()", "    ", "End Sub", ""))
+        Editor.Caret(9, 5)
+
+        Item("Code", "Insert", "Project", "Module1", "Main").PerformClick()
+
+        Assert.Equal("    Main", cm.Lines(9, 1))
+    End Sub
+End Class
