@@ -63,8 +63,6 @@ Friend Class KeyboardHook
     Private _hookProc As HookProc = Nothing
     ''' <summary>The character typed by the key that is still down; acted on when the key is let go.</summary>
     Private _typed As Char = Nothing
-    ''' <summary>Set when a key down was taken for a menu: its character must not reach the pane.</summary>
-    Private _swallowChar As Boolean = False
 
     Friend Shared Sub Start()
         If _current IsNot Nothing Then Return
@@ -109,14 +107,10 @@ Friend Class KeyboardHook
             Dim immediate As Boolean = (window.Type = vbext_WindowType.vbext_wt_Immediate)
             Select Case m.Msg
                 Case WM_KEYDOWN
+                    ' A key taken here is not translated, so no character follows it.
                     _typed = Nothing
-                    _swallowChar = KeyDown(CType(m.WParam.ToInt32(), Keys) And Keys.KeyCode, immediate)
-                    Return _swallowChar
+                    Return KeyDown(CType(m.WParam.ToInt32(), Keys) And Keys.KeyCode, immediate)
                 Case WM_CHAR
-                    If _swallowChar Then
-                        _swallowChar = False
-                        Return True
-                    End If
                     _typed = ChrW(m.WParam.ToInt32())
                 Case WM_KEYUP
                     Dim typed As Char = _typed

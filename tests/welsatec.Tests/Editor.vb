@@ -25,11 +25,25 @@ Public Module Editor
         Dim component = project.VBComponents.Add(vbext_ComponentType.vbext_ct_StdModule)
         If code <> "" Then component.CodeModule.AddFromString(code)
         component.Activate()
+        Dim busyBefore = BusyPoolThreads()
         AddIn = DirectCast(CreateObject("welsatec.Connect"), IDTExtensibility2)
         AddIn.OnConnection(Vbe, ext_ConnectMode.ext_cm_Startup, Nothing, {})
         AddIn.OnStartupComplete({})
         StripeBilling.Unpaid.Install()
+        ' The class menus the add-in builds on pool threads at its start are done first: a menu built meanwhile on this
+        ' thread would measure text at the same time, which Mono's text layout (pango) does not survive.
+        Dim until = DateTime.Now.AddSeconds(10)
+        While BusyPoolThreads() > busyBefore AndAlso DateTime.Now < until
+            Threading.Thread.Sleep(20)
+        End While
         Return component.CodeModule
+    End Function
+
+    Private Function BusyPoolThreads() As Integer
+        Dim available, maximum, io As Integer
+        Threading.ThreadPool.GetAvailableThreads(available, io)
+        Threading.ThreadPool.GetMaxThreads(maximum, io)
+        Return maximum - available
     End Function
 
     Friend Sub [Stop]()

@@ -36,28 +36,6 @@ Public Class TypingMenuTests
         Next
     End Sub
 
-    ''' <summary>
-    ''' The editor with the code, once the class menus that the add-in builds on pool threads at its start are done:
-    ''' a menu built meanwhile on this thread would measure text at the same time, which Mono's text layout (pango)
-    ''' does not survive.
-    ''' </summary>
-    Private Shared Function Start(text As String) As CodeModule
-        Dim busyBefore = BusyPoolThreads()
-        Dim cm = Editor.Start(text)
-        Dim until = DateTime.Now.AddSeconds(10)
-        While BusyPoolThreads() > busyBefore AndAlso DateTime.Now < until
-            Threading.Thread.Sleep(20)
-        End While
-        Return cm
-    End Function
-
-    Private Shared Function BusyPoolThreads() As Integer
-        Dim available, maximum, io As Integer
-        Threading.ThreadPool.GetAvailableThreads(available, io)
-        Threading.ThreadPool.GetMaxThreads(maximum, io)
-        Return maximum - available
-    End Function
-
     ''' <summary>The captions of the menu that typing opened.</summary>
     Private Shared Function ShownMenu() As List(Of String)
         Dim menu = Assert.Single(AppToolbar.OpenedContextMenu)
@@ -67,7 +45,7 @@ Public Class TypingMenuTests
 
     <Fact>
     Public Sub TypingDot_AfterAWorksheetVariable_ShowsTheMembersOfWorksheet()
-        Start(Code)
+        Editor.Start(Code)
         Editor.Caret(4, 5)
 
         Type("ws.")
@@ -81,7 +59,7 @@ Public Class TypingMenuTests
 
     <Fact>
     Public Sub TypingEquals_AfterABooleanVariable_OffersTrueAndFalse_APickGoesIn()
-        Dim cm = Start(Code)
+        Dim cm = Editor.Start(Code)
         Editor.Caret(4, 5)
 
         Type("x = ")
@@ -95,7 +73,7 @@ Public Class TypingMenuTests
 
     <Fact>
     Public Sub TypingASignalWordAloneOnALine_OpensItsMenu()
-        Start(Code)
+        Editor.Start(Code)
         Editor.Caret(4, 5)
 
         Type("Dim ")
@@ -107,7 +85,7 @@ Public Class TypingMenuTests
 
     <Fact>
     Public Sub TypingP_OnAnEmptyLineOutsideProcedures_ShowsTheProcedureMenu_ClosingItTypesTheLetterBack()
-        Dim cm = Start(String.Join(vbCrLf, "Option Explicit", "", "Sub Main()", "End Sub"))
+        Dim cm = Editor.Start(String.Join(vbCrLf, "Option Explicit", "", "Sub Main()", "End Sub"))
         Editor.Caret(2, 1)
 
         Type("P")
@@ -122,7 +100,7 @@ Public Class TypingMenuTests
 
     <Fact>
     Public Sub TypingDot_InTheImmediateWindow_ShowsTheMembersOfTheActiveObject()
-        Start(Code)
+        Editor.Start(Code)
         Using form As New Form(), box As New TextBox()
             form.Controls.Add(box)
             form.Show()
@@ -141,10 +119,10 @@ Public Class TypingMenuTests
 
     <Fact>
     Public Sub WithDisableHotkeys_TypingOpensNoMenu()
-        Start(Code)
+        Editor.Start(Code)
         Preferences.SetPreference(Preferences.DisableHotkeys, True, True, True)
         Try
-            Start(Code)
+            Editor.Start(Code)
             Editor.Caret(4, 5)
 
             Type("ws.")
