@@ -361,6 +361,11 @@ Public Class BuilderTests
         End Using
 
         Assert.Equal({"    GoTo Done", "End Sub"}, Lines(cm).Skip(4).Select(Function(l) l.TrimEnd()).Where(Function(l) l <> ""))
+        ' Mono's X clipboard may answer only after a round of the message loop.
+        Dim until = DateTime.Now.AddSeconds(3)
+        While Clipboard.GetText() = "" AndAlso DateTime.Now < until
+            Application.DoEvents()
+        End While
         Assert.Equal("Done:", Clipboard.GetText())
     End Sub
 

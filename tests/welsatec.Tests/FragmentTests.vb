@@ -110,7 +110,12 @@ Public Class FragmentTests
         Dim file = Path.Combine(AppSettings.FragmentsFolder, "Scripting", "Create Dictionary.vba")
         Dim item As New MenuItem("Create Dictionary") With {.Type = MenuItem.MenuItemType.FragmentCode, .FragmentFile = file}
 
-        Call New ClassFragments().InsertCode(file, item)
+        Try
+            Call New ClassFragments().InsertCode(file, item)
+        Finally
+            ' Early binding marked the shared Scripting library referenced, for every project after this one too.
+            CodeContext.Office.GetLibraryExt("Scripting").IsReferenced = False
+        End Try
 
         Assert.Equal({"Sub Main()", "    Dim dict As Scripting.Dictionary", "    Set dict = New Scripting.Dictionary"}, Lines(cm).Take(3))
         Assert.Single(Lines(cm), Function(l) l.Contains("New Scripting.Dictionary"))

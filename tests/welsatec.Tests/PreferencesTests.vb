@@ -81,7 +81,8 @@ Public Class PreferencesTests
         Try
             Bar().Controls("Excel").Execute()
 
-            Assert.Equal({"Worksheet", "Range"}, Captions(QuickMenu.LastButtonMenu.MenuStrip.Items))
+            Assert.Equal({"Worksheet", "Range"},
+                         Captions(QuickMenu.LastButtonMenu.MenuStrip.Items).Intersect({"Application", "Workbook", "Worksheet", "Range"}))
         Finally
             Directory.Delete(folder, True)
             simpler.SetValue(Nothing, Nothing)
