@@ -866,51 +866,6 @@ Friend Module Helper
     End Sub
 
     ''' <summary>
-    ''' Adds error handling to a procedure of the active code pane's module from an error-handling
-    ''' fragment file: the part of the fragment before a line holding only "&lt;body&gt;" (or
-    ''' "'&lt;body&gt;") goes after the procedure's declaration and its Dim/Static/Const lines, the
-    ''' rest before its End line, with the procedure's name for "&lt;procedure&gt;". A procedure
-    ''' that has "On Error" already is left alone.
-    ''' </summary>
-    Friend Sub AddErrorHandling(procedure As Procedure, fragmentFile As String)
-        If procedure Is Nothing OrElse String.IsNullOrEmpty(fragmentFile) OrElse Not File.Exists(fragmentFile) Then Return
-        Dim codeModule As CodeModule = CodeContext.CodeContext.CurrentVBE.ActiveCodePane.CodeModule
-        Dim kind As vbext_ProcKind = If(procedure.ProcKind = CType(-1, vbext_ProcKind), vbext_ProcKind.vbext_pk_Proc, procedure.ProcKind)
-        Dim bodyLine As Integer = codeModule.ProcBodyLine(procedure.Name, kind)
-        Dim lastLine As Integer = codeModule.ProcStartLine(procedure.Name, kind) + codeModule.ProcCountLines(procedure.Name, kind) - 1
-        Dim endLine As Integer = lastLine
-        While endLine > bodyLine AndAlso Not codeModule.Lines(endLine, 1).Trim().StartsWith("End ", StringComparison.OrdinalIgnoreCase)
-            endLine -= 1
-        End While
-        Dim topAt As Integer = bodyLine
-        While topAt < endLine AndAlso codeModule.Lines(topAt, 1).TrimEnd().EndsWith(" _")
-            topAt += 1
-        End While
-        topAt += 1
-        For lineNumber As Integer = topAt To endLine - 1
-            If RemoveComment(codeModule.Lines(lineNumber, 1)).Trim().StartsWith("On Error", StringComparison.OrdinalIgnoreCase) Then Return
-        Next
-        While topAt < endLine AndAlso Regex.IsMatch(codeModule.Lines(topAt, 1), "^\s*(Dim|Static|Const)\s", RegexOptions.IgnoreCase)
-            topAt += 1
-        End While
-        Dim fragment As String = File.ReadAllText(fragmentFile).Replace(vbCrLf, vbLf).Replace("<procedure>", procedure.Name)
-        Dim lines As List(Of String) = fragment.Split(ControlChars.Lf).ToList()
-        Dim bodyIndex As Integer = lines.FindIndex(Function(l) l.Trim().TrimStart("'"c).Trim().Equals("<body>", StringComparison.OrdinalIgnoreCase))
-        Dim topLines As List(Of String) = If(bodyIndex >= 0, lines.Take(bodyIndex).ToList(), lines)
-        Dim bottomLines As List(Of String) = If(bodyIndex >= 0, lines.Skip(bodyIndex + 1).ToList(), New List(Of String))
-        While bottomLines.Count > 0 AndAlso bottomLines.Last().Trim().Length = 0
-            bottomLines.RemoveAt(bottomLines.Count - 1)
-        End While
-        While topLines.Count > 0 AndAlso topLines.Last().Trim().Length = 0
-            topLines.RemoveAt(topLines.Count - 1)
-        End While
-        Dim indent As String = New String(" "c, AppSettings.TabWidth())
-        ' The bottom part goes in first, so the line number of the top part stays valid.
-        If bottomLines.Count > 0 Then codeModule.InsertLines(endLine, String.Join(vbCrLf, bottomLines.Select(Function(l) If(l.Length > 0, indent & l, l))))
-        If topLines.Count > 0 Then codeModule.InsertLines(topAt, String.Join(vbCrLf, topLines.Select(Function(l) If(l.Length > 0, indent & l, l))))
-    End Sub
-
-    ''' <summary>
     ''' Adds to procedures the public procedures of a module file, each with the file as its
     ''' Source ("file:" &amp; path). Private and Friend procedures are left out.
     ''' </summary>

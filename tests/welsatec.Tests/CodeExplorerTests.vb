@@ -1,0 +1,185 @@
+Imports System.Reflection
+
+' The Code Explorer tool window (created at start, preference ShowCodeExplorer) on the stand-in's project: the tree
+' filled by its own timer, a node selected, its context menu opened as Shift+F10 opens it and an item clicked; then
+' the module text and the tree. Where a handler asks first (MessageBox, file dialog), the test takes the path the
+' code offers below the question.
+Public Class CodeExplorerTests
+    Implements IDisposable
+
+    Private Shared ReadOnly Code As String = String.Join(vbCrLf,
+        "Option Explicit",
+        "",
+        "Sub Main()",
+        "    Dim total As Long",
+        "    total = Twice(2)",
+        "End Sub",
+        "",
+        "Function Twice(value As Long) As Long",
+        "    Twice = value * 2",
+        "End Function")
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Editor.Stop()
+    End Sub
+
+    Private Shared ReadOnly Property Explorer As ControlCodeExplorer
+        Get
+            Return Connect.CodeExplorer
+        End Get
+    End Property
+
+    ''' <summary>Module1 holding Code in a saved project (the explorer shows projects by their file), the tree
+    ''' filled.</summary>
+    Private Shared Function StartExplorer() As CodeModule
+        Dim cm = Editor.Start(Code)
+        Editor.Vbe.VBProjects.Item(1).FileName = Path.Combine(Path.GetTempPath(), "Book1.xlsm")
+        Tick(Function() Node("Module1") IsNot Nothing)
+        Return cm
+    End Function
+
+    ''' <summary>Lets the explorer's timer run (every 0.5 s, or 5 s while another window is in front) until done
+    ''' holds, at most 15 s.</summary>
+    Private Shared Sub Tick(done As Func(Of Boolean))
+        Dim until = DateTime.Now.AddSeconds(15)
+        While DateTime.Now < until AndAlso Not done()
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+    End Sub
+
+    Private Shared Function AllNodes(nodes As TreeNodeCollection) As IEnumerable(Of TreeNode)
+        Return nodes.Cast(Of TreeNode).SelectMany(Function(n) {n}.Concat(AllNodes(n.Nodes)))
+    End Function
+
+    Private Shared Function Node(text As String) As TreeNode
+        Return AllNodes(Explorer.tvCodeExplorer.Nodes).FirstOrDefault(Function(n) n.Text.Trim = text)
+    End Function
+
+    ''' <summary>A procedure's node, its module's node expanded first (expanding rebuilds the procedure nodes).</summary>
+    Private Shared Function ProcedureNode(moduleName As String, name As String) As TreeNode
+        Node(moduleName).Expand()
+        Return Node(moduleName).Nodes.Cast(Of TreeNode).First(Function(n) n.Text = name)
+    End Function
+
+    ''' <summary>Protected and private members: the tree's events are raised through its On... methods, as the tree
+    ''' raises them; the explorer's menu and ProcedureDelete are private.</summary>
+    Private Const NonPublic As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+
+    ''' <summary>Selects the node, opens its context menu with Shift+F10 and clicks the item at the path.</summary>
+    Private Shared Function ClickMenu(node As TreeNode, ParamArray path As String()) As ToolStripMenuItem
+        Dim tree = Explorer.tvCodeExplorer
+        tree.SelectedNode = node
+        GetType(TreeView).GetMethod("OnKeyDown", NonPublic).Invoke(tree, {New KeyEventArgs(Keys.F10 Or Keys.Shift)})
+        Dim popup = DirectCast(GetType(ControlCodeExplorer).GetProperty("mnuPopUp", NonPublic).GetValue(Explorer), ContextMenuStrip)
+        Dim items = popup.Items
+        Dim item As ToolStripMenuItem = Nothing
+        For Each caption As String In path
+            item = items.OfType(Of ToolStripMenuItem).First(Function(i) i.Text.Replace("&", "") = caption)
+            items = item.DropDownItems
+        Next
+        item.PerformClick()
+        popup.Close()
+        Return item
+    End Function
+
+    Private Shared Function Lines(cm As CodeModule) As String()
+        Return Editor.Text(cm).Split({vbCrLf}, StringSplitOptions.None)
+    End Function
+
+    <Fact>
+    Public Sub AddModule_OnTheProjectNode_AddsAModuleAndItsNode()
+        StartExplorer()
+
+        ClickMenu(Node("VBAProject (Book1.xlsm)"), "Add", "Module")
+        Tick(Function() Node("Module2") IsNot Nothing)
+
+        Assert.NotNull(Editor.Vbe.VBProjects.Item(1).VBComponents.Item("Module2"))
+        Assert.Equal("Modules", Node("Module2")?.Parent.Text)
+    End Sub
+
+    <Fact>
+    Public Sub Rename_OfAModule_ThroughTheLabelEdit_RenamesTheComponentAndItsNode()
+        Dim cm = StartExplorer()
+
+        ClickMenu(Node("Module1"), "Rename")
+        Assert.True(Explorer.tvCodeExplorer.LabelEdit)
+        ' The user's typing ends the label edit: the tree raises AfterLabelEdit with the new text.
+        GetType(TreeView).GetMethod("OnAfterLabelEdit", NonPublic).Invoke(
+            Explorer.tvCodeExplorer, {New NodeLabelEditEventArgs(Node("Module1"), "Tools")})
+
+        Assert.Equal("Tools", cm.Parent.Name)
+        Assert.NotNull(Node("Tools"))
+        Assert.False(Explorer.tvCodeExplorer.LabelEdit)
+    End Sub
+
+    ''' <summary>Renaming a procedure asks (MessageBox) whether to apply the name to all calls; on Yes the handler
+    ''' runs ReplaceName over every component of the active project, as here.</summary>
+    <Fact>
+    Public Sub Rename_OfAProcedure_OnYes_ReplacesItsNameInTheDeclarationAndTheCalls_NotInStringsOrComments()
+        Dim cm = Editor.Start(Code)
+        cm.InsertLines(6, "    Debug.Print ""Twice"" ' calls Twice")
+
+        For Each component As VBComponent In Editor.Vbe.ActiveVBProject.VBComponents
+            Helper.ReplaceName(component, "Twice", "Double")
+        Next
+
+        Assert.Equal({"    total = Double(2)", "    Debug.Print ""Twice"" ' calls Twice", "End Sub", "",
+                      "Function Double(value As Long) As Long", "    Double = value * 2"}, Lines(cm).Skip(4).Take(6))
+    End Sub
+
+    ''' <summary>Remove asks first (MsgBox); below the question it runs ProcedureDelete, which the drag-and-drop move
+    ''' calls without asking.</summary>
+    <Fact>
+    Public Sub Remove_OfAProcedure_DeletesItFromTheModule()
+        Dim cm = StartExplorer()
+
+        GetType(ControlCodeExplorer).GetMethod("ProcedureDelete", NonPublic).Invoke(Explorer, {ProcedureNode("Module1", "Twice"), True})
+
+        Assert.Equal(Code.Split({vbCrLf}, StringSplitOptions.None).Take(6), Lines(cm))
+    End Sub
+
+    ''' <summary>Export and Import ask for a file (dialogs); a module dragged to another project is exported to a
+    ''' temporary folder and imported there by the program's own code, without a dialog.</summary>
+    <Fact>
+    Public Sub Module_DraggedToAnotherProject_IsExportedAndImportedThere()
+        Dim cm = Editor.Start(Code)
+        Editor.Vbe.VBProjects.Item(1).FileName = Path.Combine(Path.GetTempPath(), "Book1.xlsm")
+        cm.Parent.Name = "Tools"
+        Dim other = Editor.Vbe.VBProjects.Add("Other", Path.Combine(Path.GetTempPath(), "Book2.xlsm"))
+        Tick(Function() Node("Tools") IsNot Nothing AndAlso Node("Other (Book2.xlsm)") IsNot Nothing)
+
+        Explorer.tvCodeExplorer.SelectedNode = Node("Other (Book2.xlsm)")
+        GetType(TreeView).GetMethod("OnDragDrop", NonPublic).Invoke(Explorer.tvCodeExplorer,
+            {New DragEventArgs(New DataObject(Node("Tools")), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
+        Tick(Function() AllNodes(Explorer.tvCodeExplorer.Nodes).Count(Function(n) n.Text = "Tools") = 2)
+
+        Assert.Equal(Code, Editor.Text(other.VBComponents.Item("Tools").CodeModule))
+        Assert.Equal({"VBAProject (Book1.xlsm)", "Other (Book2.xlsm)"}, AllNodes(Explorer.tvCodeExplorer.Nodes).Where(Function(n) n.Text = "Tools").Select(Function(n) n.Parent.Parent.Text.Trim()))
+    End Sub
+
+    <Fact>
+    Public Sub AddLineNumbers_ToAProcedure_NumbersItsStatements()
+        Dim cm = StartExplorer()
+
+        ClickMenu(ProcedureNode("Module1", "Main"), "Add Line Numbers")
+
+        Assert.Equal({"Sub Main()", "1   Dim total As Long", "2   total = Twice(2)", "End Sub", "",
+                      "Function Twice(value As Long) As Long", "    Twice = value * 2"}, Lines(cm).Skip(2).Take(7))
+    End Sub
+
+    <Fact>
+    Public Sub ErrorHandling_FromTheLibrary_WrapsTheProcedureBody_OnTheNextTick()
+        Dim cm = StartExplorer()
+
+        Dim menu = ClickMenu(ProcedureNode("Module1", "Main"), "Error Handling")
+        menu.ShowDropDown()
+        menu.DropDownItems.Cast(Of ToolStripItem).First(Function(i) i.Text = "MsgBox").PerformClick()
+        menu.HideDropDown()
+        Tick(Function() Editor.Text(cm).Contains("On Error"))
+
+        Assert.Equal({"Sub Main()", "    Dim total As Long", "    On Error GoTo HandleError", "    total = Twice(2)",
+                      "HandleExit:", "    Exit Sub", "HandleError:", "    MsgBox Err.Description, vbExclamation, ""Main""",
+                      "    Resume HandleExit", "End Sub"}, Lines(cm).Skip(2).Take(10))
+    End Sub
+End Class
