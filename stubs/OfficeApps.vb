@@ -84,34 +84,16 @@ Namespace OfficeApps
 
     ''' <summary>A collection as Office's: Count, Item by 1-based index or by name (the default member), For Each.</summary>
     Public Class OfficeCollection(Of T As Class)
-        Implements IEnumerable
-
-        Protected ReadOnly Items As New List(Of T)
+        Inherits Stubs.ItemList(Of T)
 
         Public Property Parent As Object
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Items.Count
-            End Get
-        End Property
-
         Default Public ReadOnly Property Item(Index As Object) As T
             Get
-                If TypeOf Index Is String Then
-                    Dim found = Items.FirstOrDefault(Function(x) String.Equals(CStr(CallByName(x, "Name", CallType.Get)), CStr(Index), StringComparison.OrdinalIgnoreCase))
-                    If found Is Nothing Then Throw New ArgumentException("Item not found in this collection: " & CStr(Index))
-                    Return found
-                End If
-                Dim n = CInt(Index)
-                If n < 1 OrElse n > Items.Count Then Throw New IndexOutOfRangeException("Subscript out of range")
-                Return Items(n - 1)
+                If Not TypeOf Index Is String AndAlso (CInt(Index) < 1 OrElse CInt(Index) > Count) Then Throw New IndexOutOfRangeException("Subscript out of range")
+                Return ItemOf(Index, Function(x) CStr(CallByName(x, "Name", CallType.Get)), Function(name) New ArgumentException("Item not found in this collection: " & name))
             End Get
         End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Items.ToList().GetEnumerator()
-        End Function
 
         Public Function Append(value As T) As T
             Items.Add(value)
