@@ -197,4 +197,19 @@ Public Class CommandTests
 
         Assert.Equal(Code, Editor.Text(cm))
     End Sub
+
+    <Fact>
+    Public Sub SharedFolderLocation_WritesThePickedFolder_AsTheSharedFolderFilesLine()
+        Editor.Start(Code)
+        File.Delete(AppSettings.SharedFolderFile)
+        Editor.Answer(Sub(picker)
+                          Dim folders = picker.Controls.OfType(Of TreeView)().Single()
+                          folders.SelectedNode = folders.Nodes(0)
+                          Editor.Click(picker, "OK")
+                      End Sub)
+
+        Menus.Item("Code", "Library Folder", "Shared Folder...").PerformClick()
+
+        Assert.Equal({Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory)}, File.ReadAllLines(AppSettings.SharedFolderFile))
+    End Sub
 End Class

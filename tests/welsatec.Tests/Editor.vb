@@ -59,6 +59,32 @@ Public Module Editor
         welsatec.CodeContext.CodeContext.Refresh(True, True, False, True)
     End Sub
 
+    ''' <summary>
+    ''' What the user does in the next modal box (dialog, message box, input box) that opens on this thread: once the box
+    ''' shows, answer is called with it.
+    ''' </summary>
+    Friend Sub Answer(answer As Action(Of Form))
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   Dim box = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal)
+                                   If box Is Nothing Then Return
+                                   timer.Dispose()
+                                   answer(box)
+                               End Sub
+        timer.Start()
+    End Sub
+
+    ''' <summary>Clicks the button with that text (a message box's "No", a dialog's "OK") in the box.</summary>
+    Friend Sub Click(box As Control, button As String)
+        For Each control As Control In box.Controls
+            If TypeOf control Is Button AndAlso control.Text.Replace("&", "") = button Then
+                DirectCast(control, Button).PerformClick()
+                Return
+            End If
+            Click(control, button)
+        Next
+    End Sub
+
     Friend Function Text(cm As CodeModule) As String
         Return If(cm.CountOfLines = 0, "", cm.Lines(1, cm.CountOfLines))
     End Function

@@ -1,8 +1,7 @@
 Imports welsatec.Licensing2
 
-' The add-in's licence gates: Licensing3's licence as the add-in starts it, and the legacy LicManager. Every refusal
-' that an action meets shows a message box (LicenseManager.IsLicensed, LicManager.Allowed), so these tests stop at the
-' state the gates read.
+' The add-in's licence gates: Licensing3's licence as the add-in starts it, and the legacy LicManager; their refusals
+' show a message box, which the tests answer.
 Public Class LicensingTests
     Implements IDisposable
 
@@ -12,22 +11,38 @@ Public Class LicensingTests
     End Sub
 
     <Fact>
-    Public Sub TrialPastItsEnd_LeavesTheAddInUnlicensed_OnItsNextStart()
+    Public Sub TrialPastItsEnd_RefusesTheMenusActions_WithTheReason_OnItsNextStart()
         Editor.Start()
         Dim trial = Assert.IsType(Of Licensing3.TrialLicense)(Licensing3.LicenseManager.License)
+        Const Code = "Sub Main()" & vbCrLf & "    " & vbCrLf & "End Sub"
 
         Licensing3.LicenseManager.Today = CDate(trial.EndDate).AddDays(1)
-        Editor.Start()
+        Dim cm = Editor.Start(Code)
+        Editor.Caret(2, 5)
+        Dim question = ""
+        Editor.Answer(Sub(box)
+                          question = box.Text
+                          Editor.Click(box, "No")
+                      End Sub)
+        Menus.Item("Code", "Insert", "Name", "Current Procedure").PerformClick()
 
-        Assert.IsType(Of Licensing3.TrialLicense)(Licensing3.LicenseManager.License)
+        Assert.Equal(Code, Editor.Text(cm))
         Assert.False(Licensing3.LicenseManager.License.IsActive)
+        Assert.Equal(Licensing3.LicenseManager.ProductName, question) ' the "not licensed ... buy?" box
         Assert.Equal("Trial expired", Licensing3.LicenseManager.ReasonLicenseNotUsable)
     End Sub
 
     <Fact>
-    Public Sub LearnVbaOnlyHolder_IsAllowedItemsBelowTheAdvancedLevel()
+    Public Sub Allowed_RefusesAnUnlicensedAddOn_AndLearnVbaHoldersTheAdvancedLevel()
         Editor.Start()
         Assert.Empty(Directory.GetFiles(AppSettings.SharedHiddenFolder(), "*.date")) ' outside the legacy trial period
+        Dim message = ""
+        Editor.Answer(Sub(box)
+                          message = String.Join(" ", box.Controls.OfType(Of System.Windows.Forms.Label)().Select(Function(l) l.Text))
+                          Editor.Click(box, "Continue")
+                      End Sub)
+        Assert.False(LicManager.Allowed(LicManager.pProduct.excel, 2))
+        Assert.Contains("This feature requires a license for the ", message)
         Dim learnVba = LicManager.LicenseItems(LicManager.pProduct.learnvba)
         Try
             Dim licensed = learnVba
@@ -36,9 +51,35 @@ Public Class LicensingTests
 
             Assert.True(LicManager.IsOnlyLearnVBA())
             Assert.True(LicManager.Allowed(LicManager.pProduct.excel, 2))
+            Editor.Answer(Sub(box) Editor.Click(box, "OK"))
+            Assert.False(LicManager.Allowed(LicManager.pProduct.excel, 3))
         Finally
             LicManager.LicenseItems(LicManager.pProduct.learnvba) = learnVba
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub ExtendTrial_SwapsInTheDateFileOfTheCode_AndRefusesACodeThatIsNoNumber()
+        Editor.Start()
+        Dim hidden = AppSettings.SharedHiddenFolder()
+        Directory.CreateDirectory(hidden)
+        File.WriteAllText(Path.Combine(hidden, "45000.date"), "12")
+        Dim message = ""
+        For Each code In {"abc", "46000"}
+            Editor.Answer(Sub(box)
+                              If code = "abc" Then Editor.Answer(Sub(failed)
+                                                                     message = failed.Text
+                                                                     Editor.Click(failed, "OK")
+                                                                 End Sub)
+                              box.Controls.OfType(Of TextBox)().Single().Text = code
+                              Editor.Click(box, "OK")
+                          End Sub)
+            Menus.Item("Code", "Help", "Extend Trial...").PerformClick()
+            If code = "abc" Then Assert.Equal({"45000.date"}, Directory.GetFiles(hidden, "*.date").Select(AddressOf Path.GetFileName))
+        Next
+
+        Assert.Equal(AppSettings.AppTitle, message)
+        Assert.Equal({"46000.date"}, Directory.GetFiles(hidden, "*.date").Select(AddressOf Path.GetFileName))
     End Sub
 
     <Fact>
