@@ -2,7 +2,8 @@
 ' had here: workbooks with their worksheets (cells, list objects) and names from the data file's <Excel> element, e.g.
 '   <Excel><Workbook Name="Book1.xlsm"><Worksheet Name="Data" CodeName="Sheet1"><Cell Address="A1" Value="Id"/>
 '     <ListObject Name="tblData" Range="A1:B3"/></Worksheet><Name Name="Total" RefersTo="=Data!$B$3"/></Workbook></Excel>
-' and Application.InputBox (Type 8 asks for a range address and gives the Range).
+' Application.InputBox (Type 8 asks for a range address and gives the Range), Application.MacroOptions (a macro's
+' shortcut key and description kept) and Workbooks.Add (the editor opens the new workbook's project).
 Imports System.Text.RegularExpressions
 Imports System.Xml.Linq
 
@@ -13,14 +14,25 @@ Namespace OfficeApps.Excel
 
         Public Sub New(contents As XElement)
             MyBase.New("Microsoft Excel", "Worksheet Menu Bar")
-            Workbooks = New OfficeCollection(Of Workbook) With {.Parent = Me}
+            Workbooks = New Workbooks(Me)
             For Each element In contents.Elements("Workbook")
                 Workbooks.Append(New Workbook(Me, element))
             Next
             If Workbooks.Count = 0 Then Workbooks.Append(New Workbook(Me, New XElement("Workbook")))
         End Sub
 
-        Public ReadOnly Property Workbooks As OfficeCollection(Of Workbook)
+        Public ReadOnly Property Workbooks As Workbooks
+
+        ''' <summary>The macro ("'Book1.xlsm'!Totals") each shortcut key runs (Ctrl+key; an upper-case key is Ctrl+Shift+key).</summary>
+        Public ReadOnly Property ShortcutKeys As New Dictionary(Of String, String)(StringComparer.Ordinal)
+        ''' <summary>Each macro's description.</summary>
+        Public ReadOnly Property MacroDescriptions As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+
+        ''' <summary>Sets a macro's description and shortcut key.</summary>
+        Public Sub MacroOptions(Optional Macro As Object = Nothing, Optional Description As Object = Nothing, Optional ShortcutKey As Object = Nothing)
+            If IsText(Description) Then MacroDescriptions(CStr(Macro)) = CStr(Description)
+            If IsText(ShortcutKey) AndAlso CStr(ShortcutKey) <> "" Then ShortcutKeys(CStr(ShortcutKey)) = CStr(Macro)
+        End Sub
 
         Public ReadOnly Property ActiveWorkbook As Workbook
             Get
@@ -100,6 +112,19 @@ Namespace OfficeApps.Excel
 
         Private Shared Function IsText(value As Object) As Boolean
             Return value IsNot Nothing AndAlso Not TypeOf value Is Reflection.Missing
+        End Function
+    End Class
+
+    Public Class Workbooks
+        Inherits OpenDocuments(Of Workbook)
+
+        Public Sub New(application As Application)
+            MyBase.New(application)
+        End Sub
+
+        ''' <summary>A new workbook, Book2, Book3 ... (the editor opens its project).</summary>
+        Public Function Add(Optional Template As Object = Nothing) As Workbook
+            Return Open("Book", Function(name) New Workbook(DirectCast(Parent, Application), New XElement("Workbook", New XAttribute("Name", name))))
         End Function
     End Class
 

@@ -67,31 +67,19 @@ Namespace OfficeApps.Word
             Return list
         End Function
 
-        Friend Sub Opened(document As Document)
-            OnDocumentOpened(document)
-        End Sub
     End Class
 
     Public Class Documents
-        Inherits OfficeCollection(Of Document)
-
-        Private ReadOnly _application As Application
+        Inherits OpenDocuments(Of Document)
 
         Public Sub New(application As Application)
-            _application = application
-            Parent = application
+            MyBase.New(application)
         End Sub
 
         ''' <summary>A new document, Document2, Document3 ... (the editor opens its project).</summary>
         Public Function Add(Optional Template As Object = Nothing, Optional NewTemplate As Object = Nothing,
                             Optional DocumentType As Object = Nothing, Optional Visible As Object = Nothing) As Document
-            Dim n = Count + 1
-            While Items.Exists(Function(d) d.Name = "Document" & n)
-                n += 1
-            End While
-            Dim document = Append(New Document(_application, "Document" & n, ""))
-            _application.Opened(document)
-            Return document
+            Return Open("Document", Function(name) New Document(DirectCast(Parent, Application), name, ""))
         End Function
     End Class
 

@@ -105,6 +105,26 @@ Namespace OfficeApps
         End Sub
     End Class
 
+    ''' <summary>An application's documents (Workbooks, Documents), to which Add opens a new one.</summary>
+    Public MustInherit Class OpenDocuments(Of T As OfficeDocument)
+        Inherits OfficeCollection(Of T)
+
+        Protected Sub New(application As OfficeApplication)
+            Parent = application
+        End Sub
+
+        ''' <summary>A new document named the prefix and the first free number from Count + 1 on (Book2, Document3 ...): the editor opens its project.</summary>
+        Protected Function Open(prefix As String, create As Func(Of String, T)) As T
+            Dim n = Count + 1
+            While Items.Exists(Function(x) x.Name = prefix & n)
+                n += 1
+            End While
+            Dim document = Append(create(prefix & n))
+            DirectCast(Parent, OfficeApplication).OnDocumentOpened(document)
+            Return document
+        End Function
+    End Class
+
     ''' <summary>Application.LanguageSettings: the language of each part of Office (msoLanguageIDUI = 2 ...).</summary>
     Public Class LanguageSettings
         Public ReadOnly Property LanguageID(Id As Integer) As Integer
@@ -190,7 +210,7 @@ Namespace OfficeApps
             Unregister(Me)
         End Sub
 
-        Protected Sub OnDocumentOpened(document As OfficeDocument)
+        Friend Sub OnDocumentOpened(document As OfficeDocument)
             RaiseEvent DocumentOpened(document)
         End Sub
 

@@ -60,6 +60,7 @@ Public Class Connect
             Licensing3.LicenseManager.ProductVersion = AppSettings.AppVersion
             Licensing3.LicenseManager.ProductCopyright = FileVersionInfo.GetVersionInfo(GetType(Connect).Assembly.Location).LegalCopyright
             Licensing3.LicenseManager.Initialize()
+            Licensing2.LicManager.ReadUsageCounter()
 
             _appToolbar = New AppToolbar()
             If Not AppToolbar.Failed Then
@@ -130,6 +131,7 @@ Public Class Connect
             For Each ctl As Control In New Control() {CodeExplorer, CodeBuilder, LearnVBA}
                 If ctl IsNot Nothing Then ctl.Dispose()
             Next
+            Licensing2.LicManager.WriteUsageCounter()
         Catch ex As Exception
             Helper.ReportError(ex, "There was an error in WelsaTec. This may be due to a programming bug.", "", "The action you requested was not performed.", "")
         End Try

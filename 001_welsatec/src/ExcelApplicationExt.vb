@@ -119,4 +119,70 @@ Friend Class ExcelApplicationExt
         End Try
     End Function
 
+    ''' <summary>
+    ''' [Personal Macro Workbook, This Workbook (the active pane's workbook), the other open workbooks by file name,
+    ''' New Workbook]; index points at This Workbook when the active pane is in a workbook.
+    ''' </summary>
+    Friend Overrides Function GetStoreList(ByRef macroCreator As MacroCreator, ByRef index As Integer) As List(Of String)
+        Dim storeList As New List(Of String) From {StoreName(MacroCreator.MacroSaveLocation.PersonalMacroWorkbook)}
+        For Each fn As String In macroCreator.ListVBProject.Keys
+            If fn = MacroCreator.PersonalMacroWorkbookFileName Then Continue For
+            If macroCreator.ListVBProject(fn) Is macroCreator.ActivePaneProject Then
+                macroCreator.ThisDocumentName = fn
+                storeList.Insert(1, StoreName(MacroCreator.MacroSaveLocation.ThisWorkbook))
+                index = 1
+            Else
+                storeList.Add(fn)
+            End If
+        Next
+        storeList.Add(StoreName(MacroCreator.MacroSaveLocation.NewWorkbook))
+        Return storeList
+    End Function
+
+    Friend Overrides Function NameInUse(macroCreator As MacroCreator, macroName As String, macroStore As String) As Boolean
+        Dim project As VBProject = Nothing
+        Return macroCreator.ListVBProject.TryGetValue(WorkbookName(macroCreator, macroStore), project) AndAlso ProcedureExistInProject(macroName, project)
+    End Function
+
+    ''' <summary>
+    ''' The macro goes into the store's module (a new workbook is added first); its shortcut and description are
+    ''' Excel's macro options.
+    ''' </summary>
+    Friend Overrides Sub CreateMacro(macroCreator As MacroCreator, macroName As String, macroStore As String, macroHotKey As String, macroDescription As String, macroModifierKeys As List(Of System.Windows.Forms.Keys), Optional buttonName As String = Nothing)
+        Dim vbProject As VBProject = Nothing
+        Try
+            If macroStore = StoreName(MacroCreator.MacroSaveLocation.NewWorkbook) Then
+                macroStore = CStr(DocumentCollection.Add().Name)
+                macroCreator.GetVBProjects()
+            End If
+            Dim workbook As String = WorkbookName(macroCreator, macroStore)
+            Dim vbComponent As VBComponent = macroCreator.GetModule(workbook, vbProject)
+            If vbComponent Is Nothing Then
+                MessageBox.Show("Can't get VBProject of " & workbook & "!", AppSettings.AppTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Return
+            End If
+            Dim codeModule As CodeModule = vbComponent.CodeModule
+            Dim startLine As Integer = codeModule.CountOfLines + 1
+            codeModule.InsertLines(startLine, New MacroCreator(macroName, macroHotKey, macroDescription, macroModifierKeys).CreateCode())
+            codeModule.CodePane.SetSelection(startLine + 1, 1, startLine + 1, 1)
+            macroCreator.SetTimer()
+            If Not String.IsNullOrEmpty(macroHotKey) OrElse Not String.IsNullOrEmpty(macroDescription) Then
+                Application.MacroOptions(Macro:="'" & workbook & "'!" & macroName, Description:=macroDescription, ShortcutKey:=macroHotKey)
+            End If
+        Catch ex As Exception
+            Helper.ReportError(ex, "There was an error in WelsaTec. This may be due to a programming bug.", "", "The action you requested was not performed.", "")
+        End Try
+    End Sub
+
+    ''' <summary>The file name (the ListVBProject key) of the workbook a store names.</summary>
+    Private Shared Function WorkbookName(macroCreator As MacroCreator, macroStore As String) As String
+        If macroStore = StoreName(MacroCreator.MacroSaveLocation.PersonalMacroWorkbook) Then Return MacroCreator.PersonalMacroWorkbookFileName
+        If macroStore = StoreName(MacroCreator.MacroSaveLocation.ThisWorkbook) Then Return macroCreator.ThisDocumentName
+        Return macroStore
+    End Function
+
+    Private Shared Function StoreName(location As MacroCreator.MacroSaveLocation) As String
+        Return String.Join(" ", MacroCreator.CamelCaseRegex.Split([Enum].GetName(GetType(MacroCreator.MacroSaveLocation), location)))
+    End Function
+
 End Class

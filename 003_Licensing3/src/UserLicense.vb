@@ -102,7 +102,7 @@ Public Class UserLicense
 
     Private ReadOnly Property StatusText As String Implements ILicense.StatusText
         Get
-            Return "License is " & If(IsActive, "", "not") & " active"
+            Return "License is " & If(IsActive, "", "not ") & "active"
         End Get
     End Property
 

@@ -57,7 +57,7 @@ Friend Class UserLicenseStripePerpetual
     End Get
   End Property
 
-  Friend ReadOnly Property Status As String
+  Public ReadOnly Property Status As String
     Get
       Return _Status
     End Get

@@ -48,4 +48,26 @@ Public Class UserLicenseTests
         LicenseManager.Initialize()
         Assert.IsType(Of TrialLicense)(LicenseManager.License)
     End Sub
+
+    <Fact>
+    Public Sub WeeklyRecheck_ConfirmsThisMachine_AndAWeekOnRefusesItOnceItsSlotIsFreed()
+        LicenseManager.Initialize()
+        StripeBilling.Unpaid.Install()
+        Dim item = "ii_Paid0000000000"
+        StripeBilling.Unpaid.PaidInvoiceItem(item, "Licensing3Test", New Dictionary(Of String, String) From {{"#1", "empty"}})
+        LicenseManager.SetUserLicense(item & "#1").Activate()
+        LicenseManager.Initialize()
+
+        Assert.True(LicenseManager.License.IsActive)
+        Assert.StartsWith(item & "#1|", File.ReadAllText(UserLicenseFile()))
+        Assert.NotEqual(item & "#1|", File.ReadAllText(UserLicenseFile())) ' the next check's date
+
+        StripeBilling.Unpaid.PaidInvoiceItem(item, "Licensing3Test", New Dictionary(Of String, String) From {{"#1", "empty"}})
+        LicenseManager.Initialize()
+        Assert.True(LicenseManager.License.IsActive)
+        LicenseManager.Today = Date.Today.AddDays(30)
+        LicenseManager.Initialize()
+        Assert.False(LicenseManager.License.IsActive)
+        Assert.Equal("Not activated for user/machine", LicenseManager.ReasonLicenseNotUsable)
+    End Sub
 End Class

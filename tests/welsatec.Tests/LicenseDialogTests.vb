@@ -1,6 +1,6 @@
 ' The About box and the licence dialog, opened as the add-in opens them but modeless (Show), so that their Load runs and
 ' no test waits on a modal box. Every refusal of a key in the licence dialog shows a message box, so those paths are not
-' reached here.
+' reached here. A paid key is one the test itself makes the billing stand-in hold.
 Public Class LicenseDialogTests
     Implements IDisposable
 
@@ -41,6 +41,54 @@ Public Class LicenseDialogTests
             key.Text = "   "
             Assert.False(activate.Enabled)
             dialog.Close()
+        End Using
+    End Sub
+
+    Private Const PaidItem = "ii_Paid0000000000"
+
+    Private Shared Function ThisUserAndMachine() As String
+        Return Licensing3.LicenseManager.GetUserName() & "|" & Licensing3.LicenseManager.GetMachineHardwareID()
+    End Function
+
+    Private Shared Function UserLicenseFile() As String
+        Return File.ReadAllText(Path.Combine(AppSettings.AppDataFolder, "license.txt"))
+    End Function
+
+    <Fact>
+    Public Sub PaidLifetimeKey_ActivatedInTheDialog_IsRecordedForThisUserAndMachine_AndBecomesTheLicence()
+        Editor.Start()
+        StripeBilling.Unpaid.PaidInvoiceItem(PaidItem, Licensing3.LicenseManager.ProductName, New Dictionary(Of String, String) From {{"#1", "empty"}})
+        Using dialog As New Licensing3.DialogLicense()
+            dialog.Show()
+            Find(Of TextBox)(dialog, "txtLicense").Text = PaidItem & "#1"
+            Find(Of Button)(dialog, "btnActivate").PerformClick()
+
+            Assert.Equal(ThisUserAndMachine(), StripeBilling.Unpaid.Metadata(PaidItem)("#1"))
+            Assert.Equal(PaidItem & "#1|", UserLicenseFile())
+            Assert.IsType(Of Licensing3.UserLicense)(Licensing3.LicenseManager.License)
+            Assert.Equal("License is active", Find(Of System.Windows.Forms.Label)(dialog, "lblLicenseStatus").Text)
+            dialog.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Deactivate_InTheAboutBox_FreesTheKeysSlot_AndTheTrialIsBack()
+        Editor.Start()
+        StripeBilling.Unpaid.PaidInvoiceItem(PaidItem, Licensing3.LicenseManager.ProductName, New Dictionary(Of String, String) From {{"#1", "empty"}})
+        Licensing3.LicenseManager.SetUserLicense(PaidItem & "#1").Activate()
+        Licensing3.LicenseManager.Initialize()
+        Using about As New Licensing3.FormAbout()
+            about.Show()
+            Dim info = Find(Of System.Windows.Forms.Label)(about, "LabelLicenseInfo")
+            Assert.StartsWith("License " & PaidItem & "#1 used by ", info.Text)
+
+            Find(Of Button)(about, "btnDeactivate").PerformClick()
+
+            Assert.Equal("empty", StripeBilling.Unpaid.Metadata(PaidItem)("#1"))
+            Assert.Equal("", UserLicenseFile())
+            Assert.IsType(Of Licensing3.TrialLicense)(Licensing3.LicenseManager.License)
+            Assert.StartsWith("Your trial license is valid until ", info.Text)
+            about.Close()
         End Using
     End Sub
 End Class

@@ -8,6 +8,7 @@ Public Class LicensingTests
     Public Sub Dispose() Implements IDisposable.Dispose
         Licensing3.LicenseManager.Today = Nothing
         Editor.Stop()
+        If Directory.Exists(AppSettings.SharedHiddenFolder()) Then Array.ForEach(Directory.GetFiles(AppSettings.SharedHiddenFolder(), "*.date"), AddressOf File.Delete)
     End Sub
 
     <Fact>
@@ -56,6 +57,20 @@ Public Class LicensingTests
         Finally
             LicManager.LicenseItems(LicManager.pProduct.learnvba) = learnVba
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub LegacyTrial_AllowsEveryAddOn_CountingEachUse_IntoItsDateFile()
+        Dim day = Convert.ToInt32(Now.ToOADate()).ToString() ' its digits stand at 3, 7, 9, 5, 1 of the name
+        Dim dateFile = Path.Combine(AppSettings.SharedHiddenFolder(), $"x{day(4)}x{day(0)}x{day(3)}x{day(1)}x{day(2)}.date")
+        Directory.CreateDirectory(Path.GetDirectoryName(dateFile))
+        File.WriteAllText(dateFile, "1300")
+        Editor.Start()
+
+        Assert.True(LicManager.Allowed(LicManager.pProduct.excel, 3))
+        Editor.Stop()
+
+        Assert.Equal("1301", File.ReadAllText(dateFile))
     End Sub
 
     <Fact>

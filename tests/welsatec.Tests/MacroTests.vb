@@ -2,7 +2,8 @@ Imports System.Reflection
 Imports System.Xml.Linq
 
 ' The macro commands of the menu XML (Code > Tools > Macros), run on the host application's own controls
-' (RibbonHelper.ExecuteOfficeButton): the Excel stand-in is the running application, as in OfficeApplicationTests.
+' (RibbonHelper.ExecuteOfficeButton), and the Macro Creator (Code > Builders): the Excel or Word stand-in is the running
+' application, as in OfficeApplicationTests.
 Public Class MacroTests
     Implements IDisposable
 
@@ -15,19 +16,23 @@ Public Class MacroTests
     Private _application As OfficeApps.OfficeApplication
 
     ''' <summary>
-    ''' Excel with a workbook (registered as running), the editor and the add-in; then the add-in's ApplicationExt made
-    ''' as outside a test runner, where ExcelApplicationExt attaches the running Excel and its command bars.
+    ''' The application with its documents (registered as running), the editor with their projects and the add-in; then
+    ''' the add-in's ApplicationExt made as outside a test runner, where it attaches the running application.
     ''' </summary>
-    Private Sub Start()
+    Private Function Start(appName As String, contents As XElement, Optional code As String = "") As CodeModule
         If CodeContext.Office.ThisApplication Is Nothing Then Editor.Start()
         _previousInstance = Instance.GetValue(Nothing)
         _previousApplication = CodeContext.Office.ThisApplication
-        Call New XDocument(New XElement("Office", <Excel><Workbook Name="Book1.xlsm"/></Excel>)).Save(_dataFile)
-        _application = OfficeApps.OfficeApplication.Start("Excel", _dataFile)
+        Call New XDocument(New XElement("Office", contents)).Save(_dataFile)
+        _application = OfficeApps.OfficeApplication.Start(appName, _dataFile)
         Instance.SetValue(Nothing, Nothing)
         CodeContext.Office.ThisApplication = Nothing
-        Editor.Start("", "Excel")
-        _application.ActiveCodeDocument.VBProject = Editor.Vbe.ActiveVBProject ' the workbook's project, as the host opens it
+        Dim cm = Editor.Start(code, appName)
+        ' The documents' projects as the host opens them; the editor's project is the active document's.
+        For Each document In _application.CodeDocuments()
+            document.VBProject = If(document Is _application.ActiveCodeDocument, Editor.Vbe.ActiveVBProject, Editor.Vbe.VBProjects.Add(document.ProjectName))
+            document.VBProject.FileName = document.FullName
+        Next
         Instance.SetValue(Nothing, Nothing)
         Dim underTest = UnderTestFlag.GetValue(Nothing)
         UnderTestFlag.SetValue(Nothing, False)
@@ -36,7 +41,8 @@ Public Class MacroTests
         Finally
             UnderTestFlag.SetValue(Nothing, underTest)
         End Try
-    End Sub
+        Return cm
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Editor.Stop()
@@ -52,7 +58,7 @@ Public Class MacroTests
 
     <Fact>
     Public Sub RecordMacro_StartsTheHostsRecorder_AndStopRecording_EndsIt()
-        Start()
+        Start("Excel", <Excel><Workbook Name="Book1.xlsm"/></Excel>)
 
         Item("Code", "Tools", "Macros", "Record Macro").PerformClick()
 
@@ -64,5 +70,79 @@ Public Class MacroTests
 
         Assert.False(_application.Recording)
         Assert.True(RibbonHelper.StartRecordingAllowed())
+    End Sub
+
+    <Fact>
+    Public Sub MacroCreator_Word_RefusesAnIllegalName_ThenWritesTheMacroIntoTheDocument_AndBindsItsKeyThere()
+        Start("Word", <Word><Document Name="Report.docm"/></Word>)
+        AnswerMacroCreator("Grand Total", Sub(d)
+                                              d.TextBoxName.Text = "Totals"
+                                              d.TextBoxDescription.Text = "Sums the columns"
+                                              KeyDown(d.TextBoxKey, Keys.Control Or Keys.Shift Or Keys.K)
+                                          End Sub)
+
+        Item("Code", "Builders", "Macro Creator...").PerformClick()
+
+        Assert.Equal(("Normal Template|This Document|New Document", "This Document", "Macro Creator: Name is not valid!", True, ""), Offered())
+        Assert.Equal(String.Join(vbCrLf, "Sub Totals()", "'", "' Totals Macro", "' Sums the columns", "'", "' Keyboard Shortcut: Ctrl+Shift+K", "'", vbTab, "End Sub"),
+                     Editor.Text(Editor.Vbe.ActiveVBProject.VBComponents.Item("Module1").CodeModule))
+        Dim binding = Assert.Single(DirectCast(_application, OfficeApps.Word.Application).Documents("Report.docm").KeyBindings.Cast(Of OfficeApps.Word.KeyBinding)())
+        Assert.Equal(("Totals", 512 + 256 + AscW("K"c)), (binding.Command, binding.KeyCode))
+    End Sub
+
+    <Fact>
+    Public Sub MacroCreator_Excel_RefusesANameInUse_ThenWritesTheMacroIntoThisWorkbook_AndExcelKeepsItsShortcut()
+        Const Code = "Sub Totals()" & vbCrLf & "End Sub"
+        Dim cm = Start("Excel", <Excel><Workbook Name="Book1.xlsm"/></Excel>, Code)
+        AnswerMacroCreator("Totals", Sub(d)
+                                         d.TextBoxName.Text = "GrandTotals"
+                                         d.TextBoxKey.Text = "k"
+                                     End Sub)
+
+        Item("Code", "Builders", "Macro Creator...").PerformClick()
+
+        Assert.Equal(("Personal Macro Workbook|This Workbook|New Workbook", "This Workbook", "Macro Creator: Name already in use!", True, Code), Offered())
+        Assert.Equal(Code & vbCrLf & String.Join(vbCrLf, "Sub GrandTotals()", "'", "' GrandTotals Macro", "'", "' Keyboard Shortcut: Ctrl+k", "'", vbTab, "End Sub"),
+                     Editor.Text(cm))
+        Assert.Equal("'Book1.xlsm'!GrandTotals", DirectCast(_application, OfficeApps.Excel.Application).ShortcutKeys("k"))
+    End Sub
+
+    Private _stores As String(), _store, _refused, _textAfterRefusal As String, _stillOpen As Boolean
+
+    ''' <summary>The stores offered, the one chosen, the refusal shown, the dialog still open then, the code then.</summary>
+    Private Function Offered() As (String, String, String, Boolean, String)
+        Return (String.Join("|", _stores), _store, _refused, _stillOpen, _textAfterRefusal)
+    End Function
+
+    ''' <summary>
+    ''' What the user does in the Macro Creator: a name that is refused first (its message box answered), then the
+    ''' macro's entries, and OK. What the dialog offered and showed is kept in the fields above.
+    ''' </summary>
+    Private Sub AnswerMacroCreator(refusedName As String, fill As Action(Of DialogMacroCreator))
+        Editor.Answer(Sub(box)
+                          Dim d = DirectCast(box, DialogMacroCreator)
+                          _stores = d.ComboBoxStore.Items.Cast(Of String)().ToArray()
+                          _store = d.MacroStore
+                          d.TextBoxName.Text = refusedName
+                          Editor.Answer(Sub(message)
+                                            _refused = Shown(message)
+                                            Editor.Click(message, "OK")
+                                        End Sub)
+                          Editor.Click(d, "OK")
+                          _stillOpen = d.Visible AndAlso d.DialogResult = DialogResult.None
+                          _textAfterRefusal = String.Join("", Modules())
+                          fill(d)
+                          Editor.Click(d, "OK")
+                      End Sub)
+    End Sub
+
+    ''' <summary>A message box's caption and text (Mono's box draws its text, held in msgbox_text).</summary>
+    Private Shared Function Shown(box As Form) As String
+        Return box.Text & ": " & CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(box))
+    End Function
+
+    ''' <summary>A key pressed in the control, as the user presses it.</summary>
+    Private Shared Sub KeyDown(control As Control, keyData As Keys)
+        GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(control, {New KeyEventArgs(keyData)})
     End Sub
 End Class
