@@ -69,7 +69,12 @@ Public Module Editor
                                    Dim box = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal)
                                    If box Is Nothing Then Return
                                    timer.Dispose()
-                                   answer(box)
+                                   Try
+                                       answer(box)
+                                   Catch ex As Exception
+                                       Console.WriteLine(ex) ' the box is closed, so that the test goes on to fail
+                                       box.Close()
+                                   End Try
                                End Sub
         timer.Start()
     End Sub

@@ -117,4 +117,23 @@ Public Class PreferencesTests
 
         Assert.Equal(0, Editor.Vbe.VBProjects.Add().VBComponents.Count)
     End Sub
+
+    <Fact>
+    Public Sub ToolbarConfiguration_HidesOrRenamesTheButtons_FromTheNextStart()
+        Editor.Answer(Sub(box)
+                          Dim rows = DirectCast(box, DialogToolbarConfiguration).grdToolbar.Rows.Cast(Of DataGridViewRow)()
+                          rows.Single(Function(r) CStr(r.Cells(0).Value) = "Comment").Cells(1).Value = "Hide"
+                          rows.Single(Function(r) CStr(r.Cells(0).Value) = "Uncomment").Cells(2).Value = "Uncomment Lines"
+                          Editor.Answer(Sub(restart) Editor.Click(restart, "OK"))
+                          Editor.Click(box, "OK")
+                      End Sub)
+
+        Menus.Item("Code", "Settings", "Toolbar...").PerformClick()
+        Dim captions = Function() Menus.Bar().Controls.Cast(Of Microsoft.Office.Core.CommandBarControl)().Select(Function(c) c.Caption).ToList()
+        Assert.Contains("C&omment", captions())
+        Editor.Start()
+
+        Assert.DoesNotContain("C&omment", captions())
+        Assert.Contains("Uncomment Lines", captions())
+    End Sub
 End Class
