@@ -448,4 +448,21 @@ Public Class AccessBuilderTests
                       "If Not .EOF Then", "Debug.Print ![ID], ![Name]", "End If", "End With", "rs.Close", "Set rs = Nothing", "End Sub"},
                      Editor.Text(_module).Split({vbCrLf}, StringSplitOptions.None).Skip(2).Select(Function(l) l.Trim()).Where(Function(l) l <> ""))
     End Sub
+
+    <Fact>
+    Public Sub RecordsetBuilder_ForAdo_InsertsCodeThatEditsTheCheckedFieldsThroughTheProjectsConnection()
+        Using dialog As New DialogRecordsetBuilder("ADO")
+            dialog.Show()
+            dialog.rbtnEdit.Checked = True
+            dialog.cbxTables.SelectedItem = "Customers"
+            dialog.lstFields.SetItemChecked(1, False) ' Name, Active: Edit leaves the counter field out
+            dialog.OK_Button.PerformClick()
+            dialog.Close()
+        End Using
+
+        Assert.Equal({"Sub Main()", "Dim rs As ADODB.Recordset", "Set rs = New ADODB.Recordset",
+                      "rs.Open ""Customers"", CurrentProject.Connection, adOpenKeyset, adLockOptimistic, adCmdTable", "With rs",
+                      "If Not .EOF Then", "![Name] = """"", ".Update", "End If", "End With", "rs.Close", "Set rs = Nothing", "End Sub"},
+                     Editor.Text(_module).Split({vbCrLf}, StringSplitOptions.None).Skip(2).Select(Function(l) l.Trim()).Where(Function(l) l <> ""))
+    End Sub
 End Class
