@@ -90,6 +90,11 @@ Public Module Editor
         Next
     End Sub
 
+    ''' <summary>A message box's caption and text (Mono's box draws its text, held in msgbox_text).</summary>
+    Friend Function Shown(box As Form) As String
+        Return box.Text & ": " & CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(box))
+    End Function
+
     Friend Function Text(cm As CodeModule) As String
         Return If(cm.CountOfLines = 0, "", cm.Lines(1, cm.CountOfLines))
     End Function

@@ -22,15 +22,14 @@ Public Class LicensingTests
         Editor.Caret(2, 5)
         Dim question = ""
         Editor.Answer(Sub(box)
-                          question = box.Text
+                          question = Editor.Shown(box)
                           Editor.Click(box, "No")
                       End Sub)
         Menus.Item("Code", "Insert", "Name", "Current Procedure").PerformClick()
 
         Assert.Equal(Code, Editor.Text(cm))
         Assert.False(Licensing3.LicenseManager.License.IsActive)
-        Assert.Equal(Licensing3.LicenseManager.ProductName, question) ' the "not licensed ... buy?" box
-        Assert.Equal("Trial expired", Licensing3.LicenseManager.ReasonLicenseNotUsable)
+        Assert.Equal(Licensing3.LicenseManager.ProductName & ": You are currently not licensed: Trial expired" & vbCrLf & " Do you want to buy a license?", question)
     End Sub
 
     <Fact>
@@ -83,7 +82,7 @@ Public Class LicensingTests
         For Each code In {"abc", "46000"}
             Editor.Answer(Sub(box)
                               If code = "abc" Then Editor.Answer(Sub(failed)
-                                                                     message = failed.Text
+                                                                     message = Editor.Shown(failed)
                                                                      Editor.Click(failed, "OK")
                                                                  End Sub)
                               box.Controls.OfType(Of TextBox)().Single().Text = code
@@ -93,7 +92,7 @@ Public Class LicensingTests
             If code = "abc" Then Assert.Equal({"45000.date"}, Directory.GetFiles(hidden, "*.date").Select(AddressOf Path.GetFileName))
         Next
 
-        Assert.Equal(AppSettings.AppTitle, message)
+        Assert.Equal(AppSettings.AppTitle & ": The operation failed!" & vbCrLf & "Probably extension code is incorrct!", message)
         Assert.Equal({"46000.date"}, Directory.GetFiles(hidden, "*.date").Select(AddressOf Path.GetFileName))
     End Sub
 
@@ -120,6 +119,25 @@ Public Class LicensingTests
             File.Delete(Path.Combine(AppSettings.LocalAppDataFolder(), "excellic.xml"))
         End Try
     End Sub
+    <Fact>
+    Public Sub LegacyActivation_OfKeysTheLicensingClientRefuses_SavesNoKey_AndSaysSo()
+        Editor.Start()
+        Dim message = ""
+        Editor.Answer(Sub(keys)
+                          Editor.Answer(Sub(refused)
+                                            message = Editor.Shown(refused)
+                                            Editor.Click(refused, "OK")
+                                        End Sub)
+                          keys.Controls.OfType(Of TextBox)().Single().Text = "AAAA-BBBB" & vbCrLf & "CCCC-DDDD"
+                          Editor.Click(keys, "OK")
+                      End Sub)
+
+        LicManager.ActivateLicense(LicManager.LicenseItems(LicManager.pProduct.excel))
+
+        Assert.EndsWith(": One or more licenses does not have productid, please contact product.example support", message)
+        Assert.Empty(Directory.GetFiles(AppSettings.LocalAppDataFolder(), "*lic.xml"))
+    End Sub
+
     <Fact>
     Public Sub KeyActivation_RefusedByTheBilling_RecordsNoUserLicence()
         Editor.Start()

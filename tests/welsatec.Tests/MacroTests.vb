@@ -125,7 +125,7 @@ Public Class MacroTests
                           _store = d.MacroStore
                           d.TextBoxName.Text = refusedName
                           Editor.Answer(Sub(message)
-                                            _refused = Shown(message)
+                                            _refused = Editor.Shown(message)
                                             Editor.Click(message, "OK")
                                         End Sub)
                           Editor.Click(d, "OK")
@@ -135,11 +135,6 @@ Public Class MacroTests
                           Editor.Click(d, "OK")
                       End Sub)
     End Sub
-
-    ''' <summary>A message box's caption and text (Mono's box draws its text, held in msgbox_text).</summary>
-    Private Shared Function Shown(box As Form) As String
-        Return box.Text & ": " & CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(box))
-    End Function
 
     ''' <summary>A key pressed in the control, as the user presses it.</summary>
     Private Shared Sub KeyDown(control As Control, keyData As Keys)
