@@ -2,8 +2,8 @@ Imports System.Reflection
 
 ' The Code Explorer tool window (created at start, preference ShowCodeExplorer) on the stand-in's project: the tree
 ' filled by its own timer, a node selected, its context menu opened as Shift+F10 opens it and an item clicked; then
-' the module text and the tree. Where a handler asks first (MessageBox, file dialog), the test takes the path the
-' code offers below the question.
+' the module text and the tree. Where a handler asks first (message box, file dialog), the test answers the box as
+' the user does.
 Public Class CodeExplorerTests
     Implements IDisposable
 
@@ -113,34 +113,59 @@ Public Class CodeExplorerTests
         Assert.False(Explorer.tvCodeExplorer.LabelEdit)
     End Sub
 
-    ''' <summary>Renaming a procedure asks (MessageBox) whether to apply the name to all calls; on Yes the handler
-    ''' runs ReplaceName over every component of the active project, as here.</summary>
+    ''' <summary>Renaming a procedure asks whether to apply the name to all calls; on Yes every component of the
+    ''' active project has it replaced.</summary>
     <Fact>
     Public Sub Rename_OfAProcedure_OnYes_ReplacesItsNameInTheDeclarationAndTheCalls_NotInStringsOrComments()
-        Dim cm = Editor.Start(Code)
+        Dim cm = StartExplorer()
         cm.InsertLines(6, "    Debug.Print ""Twice"" ' calls Twice")
 
-        For Each component As VBComponent In Editor.Vbe.ActiveVBProject.VBComponents
-            Helper.ReplaceName(component, "Twice", "Double")
-        Next
+        Dim twice = ProcedureNode("Module1", "Twice")
+        ClickMenu(twice, "Rename")
+        Editor.Answer(Sub(box) Editor.Click(box, "Yes"))
+        GetType(TreeView).GetMethod("OnAfterLabelEdit", NonPublic).Invoke(
+            Explorer.tvCodeExplorer, {New NodeLabelEditEventArgs(twice, "Double")})
 
         Assert.Equal({"    total = Double(2)", "    Debug.Print ""Twice"" ' calls Twice", "End Sub", "",
                       "Function Double(value As Long) As Long", "    Double = value * 2"}, Lines(cm).Skip(4).Take(6))
     End Sub
 
-    ''' <summary>Remove asks first (MsgBox); below the question it runs ProcedureDelete, which the drag-and-drop move
-    ''' calls without asking.</summary>
     <Fact>
     Public Sub Remove_OfAProcedure_DeletesItFromTheModule()
         Dim cm = StartExplorer()
 
-        GetType(ControlCodeExplorer).GetMethod("ProcedureDelete", NonPublic).Invoke(Explorer, {ProcedureNode("Module1", "Twice"), True})
+        Editor.Answer(Sub(box) Editor.Click(box, "OK"))
+        ClickMenu(ProcedureNode("Module1", "Twice"), "Remove")
 
         Assert.Equal(Code.Split({vbCrLf}, StringSplitOptions.None).Take(6), Lines(cm))
+        Assert.Null(Node("Twice"))
     End Sub
 
-    ''' <summary>Export and Import ask for a file (dialogs); a module dragged to another project is exported to a
-    ''' temporary folder and imported there by the program's own code, without a dialog.</summary>
+    ''' <summary>Types the path into a file dialog's file name box and clicks its Save or Open button.</summary>
+    Private Shared Sub ChooseFile(box As Form, file As String, button As String)
+        box.Controls.OfType(Of ComboBox).Single(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
+        Editor.Click(box, button)
+    End Sub
+
+    <Fact>
+    Public Sub Module_ExportedAndImportedIntoAnotherProject_ThroughTheFileDialogs()
+        StartExplorer().Parent.Name = "Tools"
+        Dim other = Editor.Vbe.VBProjects.Add("Other", Path.Combine(Path.GetTempPath(), "Book2.xlsm"))
+        Tick(Function() Node("Tools") IsNot Nothing AndAlso Node("Other (Book2.xlsm)") IsNot Nothing)
+        Dim file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".bas")
+
+        Editor.Answer(Sub(box) ChooseFile(box, file, "Save"))
+        ClickMenu(Node("Tools"), "Export File...")
+        Editor.Answer(Sub(box) ChooseFile(box, file, "Open"))
+        ClickMenu(Node("Other (Book2.xlsm)"), "Import File...")
+        IO.File.Delete(file)
+
+        Assert.Equal(Code, Editor.Text(other.VBComponents.Item("Tools").CodeModule))
+        Assert.Equal({"VBAProject (Book1.xlsm)", "Other (Book2.xlsm)"}, AllNodes(Explorer.tvCodeExplorer.Nodes).Where(Function(n) n.Text = "Tools").Select(Function(n) n.Parent.Parent.Text.Trim()))
+    End Sub
+
+    ''' <summary>A module dragged to another project is exported to a temporary folder and imported there by the
+    ''' program's own code, without a dialog.</summary>
     <Fact>
     Public Sub Module_DraggedToAnotherProject_IsExportedAndImportedThere()
         Dim cm = Editor.Start(Code)

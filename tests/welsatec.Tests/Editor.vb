@@ -48,6 +48,9 @@ Public Module Editor
 
     Friend Sub [Stop]()
         If AddIn Is Nothing Then Return
+        ' A menu left open is closed first, as a click elsewhere closes it: its class menus left open after the stop
+        ' would fail to paint (Mono) under a later modal box.
+        QuickMenu.LastButtonMenu?.MenuStrip?.Close()
         AddIn.OnBeginShutdown({})
         AddIn.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, {})
         AddIn = Nothing
@@ -88,6 +91,22 @@ Public Module Editor
             End If
             Click(control, button)
         Next
+    End Sub
+
+    ''' <summary>
+    ''' Runs the action as outside a test runner (where, e.g., CodeInserter leaves the caret where it was and the menu
+    ''' leaves Declare Property disabled): the flag that CodeContext.ExecutedFromTest keeps is cleared for the action.
+    ''' </summary>
+    Friend Sub AsInTheEditor(action As Action)
+        Dim flag = GetType(AppSettings).Assembly.GetType("welsatec.CodeContext.CodeContext").
+            GetField("_executedFromTest", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
+        Dim underTest = flag.GetValue(Nothing)
+        flag.SetValue(Nothing, False)
+        Try
+            action()
+        Finally
+            flag.SetValue(Nothing, underTest)
+        End Try
     End Sub
 
     ''' <summary>A message box's caption and text (Mono's box draws its text, held in msgbox_text).</summary>

@@ -19,22 +19,6 @@ Public Class FragmentTests
         Return Editor.Text(cm).Split({vbCrLf}, StringSplitOptions.None)
     End Function
 
-    ''' <summary>
-    ''' Runs the action as outside a test runner: under a runner CodeInserter leaves the caret where it was, so the flag
-    ''' that CodeContext.ExecutedFromTest keeps is cleared for the action, then given back.
-    ''' </summary>
-    Private Shared Sub AsInTheEditor(action As Action)
-        Dim flag = GetType(AppSettings).Assembly.GetType("welsatec.CodeContext.CodeContext").
-            GetField("_executedFromTest", BindingFlags.Static Or BindingFlags.NonPublic)
-        Dim underTest = flag.GetValue(Nothing)
-        flag.SetValue(Nothing, False)
-        Try
-            action()
-        Finally
-            flag.SetValue(Nothing, underTest)
-        End Try
-    End Sub
-
     <Fact>
     Public Sub FragmentWithATypedMarker_DeclaresItsVariable_AndPutsTheCaretAtTheCursorMarker()
         Dim cm = Editor.Start(Code)
@@ -42,7 +26,7 @@ Public Class FragmentTests
         Dim item As New MenuItem("Greeting") With {.Type = MenuItem.MenuItemType.FragmentCode,
             .Fragment = "<String:Message> = ""Hello""" & vbCrLf & "Debug.Print <String:Message><cursor>"}
 
-        AsInTheEditor(Sub() ClassFragments.InsertFragmentCode(item.Fragment, item, Nothing, False))
+        Editor.AsInTheEditor(Sub() ClassFragments.InsertFragmentCode(item.Fragment, item, Nothing, False))
 
         Assert.Equal({"Sub Main()", "    Dim strMessage As String", "    strMessage = ""Hello""", "    Debug.Print strMessage", "    ", "End Sub", ""}, Lines(cm))
         Dim startLine, startColumn, endLine, endColumn As Integer

@@ -8,8 +8,6 @@ Public Class MacroTests
     Implements IDisposable
 
     Private Shared ReadOnly Instance As FieldInfo = GetType(ApplicationExt).GetField("_instance", BindingFlags.NonPublic Or BindingFlags.Static)
-    Private Shared ReadOnly UnderTestFlag As FieldInfo = GetType(AppSettings).Assembly.GetType("welsatec.CodeContext.CodeContext").
-        GetField("_executedFromTest", BindingFlags.Static Or BindingFlags.NonPublic)
     Private _previousInstance As Object
     Private _previousApplication As ApplicationExt
     Private ReadOnly _dataFile As String = Path.GetTempFileName()
@@ -34,13 +32,7 @@ Public Class MacroTests
             document.VBProject.FileName = document.FullName
         Next
         Instance.SetValue(Nothing, Nothing)
-        Dim underTest = UnderTestFlag.GetValue(Nothing)
-        UnderTestFlag.SetValue(Nothing, False)
-        Try
-            CodeContext.Office.ThisApplication = ApplicationExt.GetInstance()
-        Finally
-            UnderTestFlag.SetValue(Nothing, underTest)
-        End Try
+        Editor.AsInTheEditor(Sub() CodeContext.Office.ThisApplication = ApplicationExt.GetInstance())
         Return cm
     End Function
 

@@ -61,20 +61,26 @@ Public Class MenuButtonTests
         Assert.Equal({"End Sub", "Public Sub ()", "    ", "End Sub"}, Lines(cm, 6, 4))
     End Sub
 
-    ' The property dialog (FormDeclareProperty) always shows, so this calls the code below it with the dialog's answers.
     <Fact>
     Public Sub DeclareProperty_GivesTheGetLetPair_AndItsBackingVariable()
         Editor.Start()
-        Editor.Vbe.ActiveVBProject.VBComponents.Add(vbext_ComponentType.vbext_ct_ClassModule).Activate()
-        Editor.Caret(1, 1)
-        Dim declaration As String = Nothing
+        Dim cm = Editor.Vbe.ActiveVBProject.VBComponents.Add(vbext_ComponentType.vbext_ct_ClassModule).CodeModule
+        cm.Parent.Activate()
+        Editor.Answer(Sub(box)
+                          Dim dialog = DirectCast(box, FormDeclareProperty)
+                          dialog.TextBoxName.Text = "Name"
+                          dialog.rbtnPublic.Checked = True
+                          Editor.Click(dialog, "OK")
+                      End Sub)
 
-        Dim body = PropertyDeclarer.DeclareProperty("String", declaration, "Name", True, True, True, False)
+        Editor.AsInTheEditor(Sub()
+                          Editor.Caret(1, 1)
+                          Item("Code", "Declare", "Property...").PerformClick()
+                      End Sub)
 
-        Assert.Equal("Private mstrName As String", declaration)
-        Assert.Equal({"Public Property Get Name() As String", vbTab & "Name = mstrName", "End Property",
+        Assert.Equal({"Private mstrName As String", "Public Property Get Name() As String", vbTab & "Name = mstrName", "End Property",
                       "Public Property Let Name(rData As String)", vbTab & "mstrName = rData", "End Property"},
-                     body.Split({vbCrLf}, StringSplitOptions.None))
+                     Editor.Text(cm).Split({vbCrLf}, StringSplitOptions.None))
     End Sub
 
     <Fact>
@@ -130,19 +136,33 @@ Public Class MenuButtonTests
         Assert.Equal({"    Dim answer As VbMsgBoxResult", "    answer = MsgBox()", "End Sub"}, Lines(cm, 5, 3))
     End Sub
 
-    ' The class name box (InputBox) always shows, so this calls the code below it with the name given.
+    ''' <summary>Clicks Class Module..., types the name into the name box and clicks OK; a name to be refused shows a
+    ''' message, whose title is added to refusals and which is closed with OK.</summary>
+    Private Shared Sub InsertClassModule(name As String, Optional refusals As List(Of String) = Nothing)
+        Editor.Answer(Sub(box)
+                          box.Controls.OfType(Of TextBox).Single().Text = name
+                          If refusals IsNot Nothing Then Editor.Answer(Sub(message)
+                                                                           refusals.Add(message.Text)
+                                                                           Editor.Click(message, "OK")
+                                                                       End Sub)
+                          Editor.Click(box, "OK")
+                      End Sub)
+        Item("Code", "Insert", "Class Module...").PerformClick()
+    End Sub
+
     <Fact>
     Public Sub AddClassModule_AddsAndActivatesIt_RefusingLongOrClashingNames()
         StartInMain()
-        Dim button = Action(Of CommandBarButtonInsertClassModule)(Item("Code", "Insert", "Class Module..."))
         Dim components = Editor.Vbe.ActiveVBProject.VBComponents
+        Dim refusals As New List(Of String)
 
-        button.AddClassModule("Customer")
+        InsertClassModule("Customer")
+        InsertClassModule(New String("a"c, 32), refusals)
+        InsertClassModule("module1", refusals)
 
         Assert.Equal(vbext_ComponentType.vbext_ct_ClassModule, components.Item("Customer").Type)
         Assert.Equal("Customer", Editor.Vbe.ActiveCodePane.CodeModule.Parent.Name)
-        Assert.Throws(Of Exception)(Sub() button.AddClassModule(New String("a"c, 32)))
-        Assert.Throws(Of Exception)(Sub() button.AddClassModule("module1"))
+        Assert.Equal({"Incorrect class name", "Incorrect class name"}, refusals)
         Assert.Equal(2, components.Count)
     End Sub
 
