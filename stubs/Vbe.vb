@@ -76,10 +76,11 @@ Namespace Microsoft.Vbe.Interop
             Windows.Add(New Window(Me, "Properties", vbext_WindowType.vbext_wt_PropertyWindow) With {.Visible = True})
             Windows.Add(New Window(Me, "Immediate", vbext_WindowType.vbext_wt_Immediate) With {.Visible = True})
             CommandBars = Microsoft.Office.Core.CommandBars.ForEditor(hostApplicationName)
-            ' Built-in commands that do the editor's work: Paste into the code pane, Reset leaves break mode.
-            ' (The copies on the other bars run these originals.)
+            ' Built-in commands that do the editor's work: Paste into the code pane, Reset leaves break mode, Options opens
+            ' the Options dialog. (The copies on the other bars run these originals.)
             AddHandler DirectCast(CommandBars("Menu Bar").FindControl(, 22,,, True), Microsoft.Office.Core.CommandBarButton).Click, AddressOf PasteClick
             AddHandler DirectCast(CommandBars("Menu Bar").FindControl(, 228,,, True), Microsoft.Office.Core.CommandBarButton).Click, AddressOf ResetClick
+            AddHandler DirectCast(CommandBars("Menu Bar").FindControl(, 522,,, True), Microsoft.Office.Core.CommandBarButton).Click, Sub() Stubs.VbeOptionsDialog.Open(Version)
         End Sub
 
         Public ReadOnly Property VBProjects As VBProjects

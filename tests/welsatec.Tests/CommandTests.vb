@@ -212,4 +212,18 @@ Public Class CommandTests
 
         Assert.Equal({Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory)}, File.ReadAllLines(AppSettings.SharedFolderFile))
     End Sub
+
+    <Fact>
+    Public Sub ErrorTrapping_EachChoice_IsSetInTheEditorsOptionsDialog_AndCheckedInTheMenu()
+        Editor.Start(Code)
+        Dim key = "HKEY_CURRENT_USER\Software\Microsoft\VBA\7.1\Common"
+        For Each choice In {"Break in Class Module", "Break on All Errors", "Break on Unhandled Errors"}
+            Menus.Item("Code", "Tools", "Error Trapping", choice).PerformClick()
+
+            Assert.Equal({If(choice = "Break on All Errors", 1, 0), If(choice = "Break in Class Module", 1, 0)},
+                         {CInt(Microsoft.Win32.Registry.GetValue(key, "BreakOnAllErrors", -1)), CInt(Microsoft.Win32.Registry.GetValue(key, "BreakOnServerErrors", -1))})
+            Dim items = Menus.Item("Code", "Tools", "Error Trapping").DropDownItems.OfType(Of ToolStripMenuItem)()
+            Assert.Equal({choice}, items.Where(Function(i) i.Checked).Select(Function(i) i.Text.Replace("&", "")))
+        Next
+    End Sub
 End Class
