@@ -64,23 +64,24 @@ Public Module Editor
 
     ''' <summary>
     ''' What the user does in the next modal box (dialog, message box, input box) that opens on this thread: once the box
-    ''' shows, answer is called with it.
+    ''' shows, reply is called with it. Disposing what it gives back takes the answer back.
     ''' </summary>
-    Friend Sub Answer(answer As Action(Of Form))
+    Friend Function Answer(reply As Action(Of Form)) As IDisposable
         Dim timer As New Timer With {.Interval = 100}
         AddHandler timer.Tick, Sub()
                                    Dim box = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal)
                                    If box Is Nothing Then Return
                                    timer.Dispose()
                                    Try
-                                       answer(box)
+                                       reply(box)
                                    Catch ex As Exception
                                        Console.WriteLine(ex) ' the box is closed, so that the test goes on to fail
                                        box.Close()
                                    End Try
                                End Sub
         timer.Start()
-    End Sub
+        Return timer
+    End Function
 
     ''' <summary>Clicks the button with that text (a message box's "No", a dialog's "OK") in the box.</summary>
     Friend Sub Click(box As Control, button As String)

@@ -138,6 +138,30 @@ Public Class LicensingTests
         Assert.Empty(Directory.GetFiles(AppSettings.LocalAppDataFolder(), "*lic.xml"))
     End Sub
 
+    ''' <summary>The validation of the welsatec licence, without its lic.xml, asks to register a trial; run here on the
+    ''' test's thread (the program runs it on a thread of its own), so that the question can be answered.</summary>
+    <Fact>
+    Public Sub TrialRegistration_IsAskedOnce_AndDeclined_LeavesNoLicence()
+        Editor.Start()
+        Dim validate = GetType(LicManager).GetMethod("LicenseValidationThread", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim welsatec = LicManager.LicenseItems(LicManager.pProduct.welsatec)
+        Dim questions As New List(Of String)
+        Editor.Answer(Sub(box)
+                          questions.Add(Editor.Shown(box))
+                          Editor.Click(box, "No")
+                      End Sub)
+        validate.Invoke(Nothing, {welsatec, False})
+        Using Editor.Answer(Sub(box)
+                                questions.Add(Editor.Shown(box))
+                                Editor.Click(box, "No")
+                            End Sub)
+            validate.Invoke(Nothing, {welsatec, False})
+        End Using
+
+        Assert.Equal({"Register the trial: Code VBA would like to register the trial on the activation server." & vbNewLine & "Do you want to allow that?"}, questions)
+        Assert.Equal(LicManager.LicenseState.lsNoLicense, LicManager.LicenseItems(LicManager.pProduct.welsatec).LicenseState)
+    End Sub
+
     <Fact>
     Public Sub KeyActivation_RefusedByTheBilling_RecordsNoUserLicence()
         Editor.Start()
