@@ -1,6 +1,5 @@
-' The About box and the licence dialog, opened as the add-in opens them but modeless (Show), so that their Load runs and
-' no test waits on a modal box. Every refusal of a key in the licence dialog shows a message box, so those paths are not
-' reached here. A paid key is one the test itself makes the billing stand-in hold.
+' The About box and the licence dialog, opened as the add-in opens them (modeless, or from the menu with their boxes
+' answered). A paid key is one the test itself makes the billing stand-in hold.
 Public Class LicenseDialogTests
     Implements IDisposable
 
@@ -90,5 +89,29 @@ Public Class LicenseDialogTests
             Assert.StartsWith("Your trial license is valid until ", info.Text)
             about.Close()
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub LicenseDialog_FromTheMenu_RefusesAKeyOfNoKnownKind_AndReportsTheBillingsRefusal()
+        Editor.Start()
+        Dim messages As New List(Of String)
+        Editor.Answer(Sub(dialog)
+                          For Each key In {"xyz_123", "sub_1NoSuchSubscription#1"}
+                              Editor.Answer(Sub(refusal)
+                                                messages.Add(Editor.Shown(refusal))
+                                                Editor.Click(refusal, "OK")
+                                            End Sub)
+                              Find(Of TextBox)(dialog, "txtLicense").Text = key
+                              Editor.Click(dialog, "Activate")
+                          Next
+                          dialog.Close()
+                      End Sub)
+
+        Menus.Item("Code", "Help", "License...").PerformClick()
+
+        Dim product = Licensing3.LicenseManager.ProductName & ": "
+        Assert.Equal(product & "Unknown key, please contact support.", messages(0))
+        Assert.StartsWith(product & "No such object", messages(1))
+        Assert.IsType(Of Licensing3.TrialLicense)(Licensing3.LicenseManager.License)
     End Sub
 End Class
