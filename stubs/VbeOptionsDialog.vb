@@ -90,7 +90,15 @@ Namespace Stubs
             If Environment.OSVersion.Platform <> PlatformID.Unix Then Return
             Dim display = XOpenDisplay(IntPtr.Zero)
             If display = IntPtr.Zero Then Return
-            XSetInputFocus(display, Handle, RevertToPointerRoot, IntPtr.Zero)
+            Dim focus As IntPtr, revertTo As Integer
+            For attempt = 1 To 100 ' a window takes the focus only once the X server shows it (Show maps it later)
+                Application.DoEvents()
+                XSetInputFocus(display, Handle, RevertToPointerRoot, IntPtr.Zero)
+                XSync(display, False)
+                XGetInputFocus(display, focus, revertTo)
+                If focus = Handle Then Exit For
+                Threading.Thread.Sleep(10)
+            Next
             XCloseDisplay(display)
         End Sub
 
@@ -100,6 +108,10 @@ Namespace Stubs
         <DllImport("libX11")> Private Shared Function XSetInputFocus(display As IntPtr, window As IntPtr, revertTo As Integer, time As IntPtr) As Integer
         End Function
         <DllImport("libX11")> Private Shared Function XCloseDisplay(display As IntPtr) As Integer
+        End Function
+        <DllImport("libX11")> Private Shared Function XSync(display As IntPtr, discard As Boolean) As Integer
+        End Function
+        <DllImport("libX11")> Private Shared Function XGetInputFocus(display As IntPtr, ByRef focus As IntPtr, ByRef revertTo As Integer) As Integer
         End Function
 
         ''' <summary>A group of options: Up and Down choose the option above or below, stopping at the first and the last.</summary>
