@@ -66,7 +66,6 @@ Namespace OfficeApps.Word
             list.Add(NormalTemplate)
             Return list
         End Function
-
     End Class
 
     Public Class Documents

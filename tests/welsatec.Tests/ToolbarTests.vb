@@ -36,25 +36,6 @@ Friend Module Menus
     Friend Function Captions(items As ToolStripItemCollection) As List(Of String)
         Return items.OfType(Of ToolStripMenuItem).Where(Function(m) m.Available).Select(Function(m) m.Text.Replace("&", "")).ToList()
     End Function
-
-    ''' <summary>The control of the last opened toolbar menu that made the item, as its specialised type T.</summary>
-    Friend Function Action(Of T As CommandBarControl)(menuItem As ToolStripItem) As T
-        Dim control = Search(QuickMenu.LastButtonMenu.Controls, menuItem)
-        While control IsNot Nothing AndAlso Not TypeOf control Is T
-            control = control.Inherited
-        End While
-        Return DirectCast(control, T)
-    End Function
-
-    Private Function Search(controls As List(Of CommandBarControl), menuItem As ToolStripItem) As CommandBarControl
-        If controls Is Nothing Then Return Nothing
-        For Each control In controls
-            If control.MenuItem Is menuItem Then Return control
-            Dim inner = Search(If(control.Inherited IsNot Nothing, control.Inherited.Controls, control.Controls), menuItem)
-            If inner IsNot Nothing Then Return inner
-        Next
-        Return Nothing
-    End Function
 End Module
 
 ' The add-in's toolbar built from welsatec.xml on the stand-in editor, its menus and the recently used items.
