@@ -47,6 +47,8 @@ Friend Class CommandBarButtonMenu
 
     Friend Sub ShowContextMenuStrip()
         Try
+            ' The caret may have moved by mouse since the context was last read.
+            CodeContext.CodeContext.Refresh(True, True, False)
             RuleAllow.Initialize()
         Catch
             ' Without an open code pane the rules keep their reset values.

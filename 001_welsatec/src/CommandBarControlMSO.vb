@@ -153,6 +153,7 @@ Friend Class CommandBarButtonMSO
     Protected Overrides Sub OnClick()
         Dim button As CommandBarControl = If(_control Is Nothing, Nothing, _control.Inherited)
         If button Is Nothing OrElse button.Inherited Is Nothing Then Exit Sub
+        CodeContext.CodeContext.Refresh(True, True, False)
         button.Inherited.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance,
                                               Nothing, button.Inherited, Nothing)
     End Sub

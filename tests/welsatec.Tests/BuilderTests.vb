@@ -1,6 +1,6 @@
 ' The builder dialogs the menu's commands open (OpenBuilder, OpenEnumBuilder, TypeBuilder, ClassBuilder, UserFormBuilder,
-' GoToBuilder, GoSubBuilder): each created as its command creates it, filled in code, then its own insert - the
-' dialog's InsertCode, or its OK button on the form shown modeless (never ShowDialog, which would wait for a user) -
+' GoToBuilder, GoSubBuilder): opened from their item of the toolbar's menu and answered as the user answers them, or
+' created as their command creates them and filled in code, then their own insert (OK on the form shown modeless) -
 ' and the module text the stand-in editor holds afterwards.
 Public Class BuilderTests
     Implements IDisposable
@@ -41,12 +41,13 @@ Public Class BuilderTests
         Dim cm = Editor.Start(Code)
         Editor.Caret(2, 1)
 
-        Using dialog As New DialogProcedureCreator("Function")
-            dialog.TextBoxName.Text = "Twice"
-            dialog.ComboBoxType.Text = "Long"
-            dialog.ComboBoxScope.Text = "Private"
-            dialog.InsertCode()
-        End Using
+        Build(Of DialogProcedureCreator)({"Code", "Builders", "Procedure..."},
+                                         Sub(dialog)
+                                             dialog.TextBoxName.Text = "Twice"
+                                             dialog.RadioButtonFunction.Checked = True
+                                             dialog.ComboBoxType.Text = "Long"
+                                             dialog.ComboBoxScope.Text = "Private"
+                                         End Sub)
 
         Assert.Equal({"Option Explicit", "Private Function Twice() As Long", "    ", "End Function", "", "Sub Main()"}, Lines(cm).Take(6))
     End Sub
@@ -92,11 +93,11 @@ Public Class BuilderTests
     Public Sub VariableBuilder_DeclaresTheVariableOnTheCurrentLine()
         Dim cm = StartInMain()
 
-        Using dialog As New DialogVariableCreator()
-            dialog.TextBoxName.Text = "count"
-            dialog.ComboBoxType.Text = "Long"
-            dialog.InsertCode()
-        End Using
+        Build(Of DialogVariableCreator)({"Code", "Builders", "Variable..."},
+                                        Sub(dialog)
+                                            dialog.TextBoxName.Text = "count"
+                                            dialog.ComboBoxType.Text = "Long"
+                                        End Sub)
 
         Assert.Equal("    Dim count As Long", cm.Lines(5, 1))
     End Sub
@@ -105,12 +106,12 @@ Public Class BuilderTests
     Public Sub ConstantBuilder_DeclaresTheConstantOnTheCurrentLine_OrForAValueSlotInTheDeclarations()
         Dim cm = StartInMain()
 
-        Using dialog As New DialogConstantCreator()
-            dialog.TextBoxName.Text = "Limit"
-            dialog.ComboBoxType.Text = "Long"
-            dialog.TextBoxValue.Text = "10"
-            dialog.InsertCode()
-        End Using
+        Build(Of DialogConstantCreator)({"Code", "Builders", "Constant..."},
+                                        Sub(dialog)
+                                            dialog.TextBoxName.Text = "Limit"
+                                            dialog.ComboBoxType.Text = "Long"
+                                            dialog.TextBoxValue.Text = "10"
+                                        End Sub)
 
         Assert.Equal("    Const clngLimit As Long = 10", cm.Lines(5, 1))
 
@@ -131,22 +132,21 @@ Public Class BuilderTests
     Public Sub IfThenElseBuilder_InsertsTheBlock_AndAsSelectCaseBuilder_ACaseForEachLine()
         Dim cm = StartInMain()
 
-        Using dialog As New IfThenElseBuilder()
-            dialog.ComboBoxCondition.Text = "strName = """""
-            dialog.CheckBoxElse.Checked = True
-            dialog.InsertCode()
-        End Using
+        Build(Of IfThenElseBuilder)({"Code", "Builders", "If Then Else..."},
+                                    Sub(dialog)
+                                        dialog.ComboBoxCondition.Text = "strName = """""
+                                        dialog.CheckBoxElse.Checked = True
+                                    End Sub)
 
         Assert.Equal({"    If strName = """" Then", "", "    Else", "", "    End If", "End Sub"}, Lines(cm).Skip(4).Select(Function(l) l.TrimEnd()))
 
         cm = StartInMain()
-        Using dialog As New IfThenElseBuilder()
-            dialog.SelectCaseBuilder = True
-            dialog.ComboBoxCondition.Text = "strName"
-            dialog.TextBoxCases.Text = """a""" & vbCrLf & """b"""
-            dialog.CheckBoxElse.Checked = True
-            dialog.InsertCode()
-        End Using
+        Build(Of IfThenElseBuilder)({"Code", "Builders", "Select Case..."},
+                                    Sub(dialog)
+                                        dialog.ComboBoxCondition.Text = "strName"
+                                        dialog.TextBoxCases.Text = """a""" & vbCrLf & """b"""
+                                        dialog.CheckBoxElse.Checked = True
+                                    End Sub)
 
         Assert.Equal({"    Select Case strName", "        Case ""a""", "", "        Case ""b""", "", "        Case Else", "", "    End Select", "End Sub"},
                      Lines(cm).Skip(4).Select(Function(l) l.TrimEnd()))
@@ -156,12 +156,12 @@ Public Class BuilderTests
     Public Sub InputBoxBuilder_AssignsTheAnswer_AndDeclaresItsVariable()
         Dim cm = StartInMain()
 
-        Using dialog As New InputBoxBuilder()
-            dialog.TextBoxPrompt.Text = "Your ""name""?"
-            dialog.TextBoxTitle.Text = "Welcome"
-            dialog.TextBoxVariable.Text = "strAnswer"
-            dialog.InsertCode()
-        End Using
+        Build(Of InputBoxBuilder)({"Code", "Builders", "InputBox..."},
+                                  Sub(dialog)
+                                      dialog.TextBoxPrompt.Text = "Your ""name""?"
+                                      dialog.TextBoxTitle.Text = "Welcome"
+                                      dialog.TextBoxVariable.Text = "strAnswer"
+                                  End Sub)
 
         Assert.Equal({"    Dim strAnswer As String", "    strAnswer = InputBox(""Your """"name""""?"", ""Welcome"")", "End Sub"}, Lines(cm).Skip(4))
     End Sub
@@ -170,21 +170,18 @@ Public Class BuilderTests
     Public Sub MessageBoxBuilder_WritesAMsgBox_OrASelectCaseOverTheAnswers()
         Dim cm = StartInMain()
 
-        Using dialog As New MessageBoxBuilder()
-            dialog.TextBoxPrompt.Text = "Done" & vbCrLf & "Bye"
-            dialog.InsertCode()
-        End Using
+        Build(Of MessageBoxBuilder)({"Code", "Builders", "MsgBox..."}, Sub(dialog) dialog.TextBoxPrompt.Text = "Done" & vbCrLf & "Bye")
 
         Assert.Equal("    MsgBox ""Done"" & vbNewLine & ""Bye""", cm.Lines(5, 1))
 
         cm = StartInMain()
-        Using dialog As New MessageBoxBuilder()
-            dialog.TextBoxPrompt.Text = "Save?"
-            dialog.TextBoxTitle.Text = "Shop"
-            dialog.ComboBoxButtons.Text = "vbYesNo"
-            dialog.SelectedIcon = MessageBoxBuilder.MessageBox.vbIcon.vbQuestion
-            dialog.InsertCode()
-        End Using
+        Build(Of MessageBoxBuilder)({"Code", "Builders", "MsgBox..."},
+                                    Sub(dialog)
+                                        dialog.TextBoxPrompt.Text = "Save?"
+                                        dialog.TextBoxTitle.Text = "Shop"
+                                        dialog.ComboBoxButtons.Text = "vbYesNo"
+                                        dialog.SelectedIcon = MessageBoxBuilder.MessageBox.vbIcon.vbQuestion
+                                    End Sub)
 
         Assert.Equal({"    Select Case MsgBox(""Save?"", vbYesNo + vbQuestion, ""Shop"")", "        Case vbYes", "", "        Case vbNo", "", "    End Select", "End Sub"},
                      Lines(cm).Skip(4).Select(Function(l) l.TrimEnd()))
@@ -195,13 +192,13 @@ Public Class BuilderTests
         Dim cm = Editor.Start(Code.Replace("    " & vbCrLf & "End Sub", "    If  Then" & vbCrLf & "End Sub"))
         Editor.Caret(5, 8)
 
-        Using dialog As New ConditionBuilder()
-            dialog.ComboBoxLeft.Text = "strName"
-            dialog.ComboBoxOperator.Text = "<>"
-            dialog.ComboBoxRight.Text = """"""
-            dialog.CheckBoxNot.Checked = True
-            dialog.InsertCode()
-        End Using
+        Build(Of ConditionBuilder)({"Code", "Builders", "Condition..."},
+                                   Sub(dialog)
+                                       dialog.ComboBoxLeft.Text = "strName"
+                                       dialog.ComboBoxOperator.Text = "<>"
+                                       dialog.ComboBoxRight.Text = """"""
+                                       dialog.CheckBoxNot.Checked = True
+                                   End Sub)
 
         Assert.Equal("    If Not (strName <> """") Then", cm.Lines(5, 1))
     End Sub
@@ -211,12 +208,12 @@ Public Class BuilderTests
         Dim cm = Editor.Start(Code.Replace("    " & vbCrLf & "End Sub", "    strName = " & vbCrLf & "End Sub"))
         Editor.Caret(5, 15)
 
-        Using dialog As New FolderBuilder()
-            dialog.ComboBoxBase.Text = "Environ(""TEMP"")"
-            dialog.TextBoxSubfolder.Text = "\Reports\"
-            dialog.TextBoxFile.Text = "Sales.xlsx"
-            dialog.InsertCode()
-        End Using
+        Build(Of FolderBuilder)({"Code", "Builders", "Folder..."},
+                                Sub(dialog)
+                                    dialog.ComboBoxBase.Text = "Environ(""TEMP"")"
+                                    dialog.TextBoxSubfolder.Text = "\Reports\"
+                                    dialog.TextBoxFile.Text = "Sales.xlsx"
+                                End Sub)
 
         Assert.Equal("    strName = Environ(""TEMP"") & ""\Reports\Sales.xlsx""", cm.Lines(5, 1))
     End Sub
@@ -226,10 +223,7 @@ Public Class BuilderTests
         Dim cm = Editor.Start(Code.Replace("    " & vbCrLf & "End Sub", "    strName = " & vbCrLf & "End Sub"))
         Editor.Caret(5, 15)
 
-        Using dialog As New MultilineStringbuilder()
-            dialog.txtString.Text = "Dear ""Sir""," & vbCrLf & "thanks."
-            dialog.InsertCode()
-        End Using
+        Build(Of MultilineStringbuilder)({"Code", "Builders", "String..."}, Sub(dialog) dialog.txtString.Text = "Dear ""Sir""," & vbCrLf & "thanks.")
 
         Assert.Equal({"    strName = ""Dear """"Sir"""","" & vbNewLine & _", "              ""thanks.""", "End Sub"}, Lines(cm).Skip(4))
     End Sub
@@ -354,11 +348,7 @@ Public Class BuilderTests
     Public Sub GoToBuilder_InsertsTheJump_AndPutsTheLabelOnTheClipboard()
         Dim cm = StartInMain()
 
-        Using dialog As New DialogGoToBuilder(DialogGoToBuilder.BuilderType.GoToBuilder)
-            dialog.TextBoxLabel.Text = "Done"
-            ClickOk(dialog, dialog.ButtonOK)
-            Call New Commands().InsertGoTo(dialog.NewLabel)
-        End Using
+        Build(Of DialogGoToBuilder)({"Code", "Builders", "GoTo..."}, Sub(dialog) dialog.TextBoxLabel.Text = "Done")
 
         Assert.Equal({"    GoTo Done", "End Sub"}, Lines(cm).Skip(4).Select(Function(l) l.TrimEnd()).Where(Function(l) l <> ""))
         ' Mono's X clipboard may answer only after a round of the message loop.
@@ -373,11 +363,7 @@ Public Class BuilderTests
     Public Sub GoSubBuilder_InsertsTheCall_AndTheLabelWithReturnAtTheEndOfTheProcedure()
         Dim cm = StartInMain()
 
-        Using dialog As New DialogGoToBuilder(DialogGoToBuilder.BuilderType.GoSubBuilder)
-            dialog.TextBoxLabel.Text = "Report"
-            ClickOk(dialog, dialog.ButtonOK)
-            Call New Commands().InsertGoSub(dialog.NewLabel)
-        End Using
+        Build(Of DialogGoToBuilder)({"Code", "Builders", "GoSub..."}, Sub(dialog) dialog.TextBoxLabel.Text = "Report")
 
         Assert.Equal({"GoSub Report", "Exit Sub", "Report:", "Return", "End Sub"}, Lines(cm).Skip(4).Select(Function(l) l.Trim()).Where(Function(l) l <> ""))
     End Sub
@@ -421,12 +407,7 @@ Public Class AccessBuilderTests
 
     <Fact>
     Public Sub SqlBuilder_InsertsTheSqlOfThePickedQuery_AsStringConcatenation()
-        Using dialog As New SQLBuilder()
-            dialog.cboQueries.SelectedItem = "qryNames"
-            dialog.Show()
-            dialog.OK_Button.PerformClick()
-            Call New Commands().InsertSql(dialog.Result)
-        End Using
+        Build(Of SQLBuilder)({"Code", "Builders", "SQL..."}, Sub(dialog) dialog.cboQueries.SelectedItem = "qryNames")
 
         Assert.Equal({"Sub Main()", "Dim strSQL As String", "strSQL = ""SELECT Name""", "strSQL = strSQL & "" FROM Customers""",
                       "strSQL = strSQL & "" WHERE Active = True""", "strSQL = strSQL & "" ORDER BY Name;""", "End Sub"},
@@ -435,14 +416,12 @@ Public Class AccessBuilderTests
 
     <Fact>
     Public Sub RecordsetBuilder_InsertsDaoCodeThatReadsTheCheckedFieldsOfTheTable()
-        Using dialog As New DialogRecordsetBuilder("DAO")
-            dialog.Show()
-            dialog.rbtnRead.Checked = True
-            dialog.cbxTables.SelectedItem = "Customers"
-            dialog.lstFields.SetItemChecked(2, False)
-            dialog.OK_Button.PerformClick()
-            dialog.Close()
-        End Using
+        Build(Of DialogRecordsetBuilder)({"Code", "Builders", "Recordset..."},
+                                         Sub(dialog)
+                                             dialog.rbtnRead.Checked = True
+                                             dialog.cbxTables.SelectedItem = "Customers"
+                                             dialog.lstFields.SetItemChecked(2, False)
+                                         End Sub)
 
         Assert.Equal({"Sub Main()", "Dim rs As DAO.Recordset", "Set rs = CurrentDb.OpenRecordset(""Customers"", dbOpenSnapshot)", "With rs",
                       "If Not .EOF Then", "Debug.Print ![ID], ![Name]", "End If", "End With", "rs.Close", "Set rs = Nothing", "End Sub"},
@@ -451,14 +430,12 @@ Public Class AccessBuilderTests
 
     <Fact>
     Public Sub RecordsetBuilder_ForAdo_InsertsCodeThatEditsTheCheckedFieldsThroughTheProjectsConnection()
-        Using dialog As New DialogRecordsetBuilder("ADO")
-            dialog.Show()
-            dialog.rbtnEdit.Checked = True
-            dialog.cbxTables.SelectedItem = "Customers"
-            dialog.lstFields.SetItemChecked(1, False) ' Name, Active: Edit leaves the counter field out
-            dialog.OK_Button.PerformClick()
-            dialog.Close()
-        End Using
+        Build(Of DialogRecordsetBuilder)({"Code", "Builders", "Recordset (ADO)..."},
+                                         Sub(dialog)
+                                             dialog.rbtnEdit.Checked = True
+                                             dialog.cbxTables.SelectedItem = "Customers"
+                                             dialog.lstFields.SetItemChecked(1, False) ' Name, Active: Edit leaves the counter field out
+                                         End Sub)
 
         Assert.Equal({"Sub Main()", "Dim rs As ADODB.Recordset", "Set rs = New ADODB.Recordset",
                       "rs.Open ""Customers"", CurrentProject.Connection, adOpenKeyset, adLockOptimistic, adCmdTable", "With rs",

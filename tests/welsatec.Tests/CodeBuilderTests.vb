@@ -1,5 +1,5 @@
 ' The Code Builder tool window (Connect.CodeBuilderToolWindowCreate, as the ShowCodeBuilder preference creates it),
-' shown in a form as the host shows it: a tab's fields filled in code, the button the tab's insert hangs on clicked,
+' shown in the editor's window as the host shows it: a tab's fields filled in code, the button the tab's insert hangs on clicked,
 ' and the module text the stand-in editor holds afterwards.
 Public Class CodeBuilderTests
     Implements IDisposable
@@ -24,18 +24,29 @@ Public Class CodeBuilderTests
     End Function
 
     ''' <summary>Module1 holding Code; the Code Builder window created and shown on the given tab; the caret at
-    ''' line/column and the context read as the window's 400 ms timer reads it.</summary>
+    ''' line/column, read by the window's 400 ms timer.</summary>
     Private Function StartBuilder(tab As ControlCodeBuilder.TabPageIndex, line As Integer, column As Integer) As ControlCodeBuilder
         Editor.Start(Code)
         Connect.CodeBuilderToolWindowCreate()
         _form = New Form()
         _form.Controls.Add(Connect.CodeBuilderToolWindow.Control)
+        Editor.Vbe.MainWindow.Control = _form ' the editor's window, as the host makes it
         _form.Show()
+        _form.Activate()
         Connect.CodeBuilder.SelectTab(tab)
-        Editor.Caret(line, column)
-        RuleAllow.Initialize()
+        CaretRead(line, column)
         Return Connect.CodeBuilder
     End Function
+
+    ''' <summary>The caret put as a click puts it; the window's timer ticks meanwhile.</summary>
+    Private Shared Sub CaretRead(line As Integer, column As Integer)
+        Editor.Caret(line, column)
+        Dim until = DateTime.Now.AddMilliseconds(900)
+        While DateTime.Now < until
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+    End Sub
 
     Private Shared Function Caret() As Integer()
         Dim sl, sc, el, ec As Integer
@@ -103,8 +114,7 @@ Public Class CodeBuilderTests
         Dim cm = Editor.Vbe.ActiveCodePane.CodeModule
         cm.ReplaceLine(5, "    strName = ""x""")
         cm.InsertLines(6, "    ")
-        Editor.Caret(6, 5)
-        RuleAllow.Initialize()
+        CaretRead(6, 5)
 
         pane.txtName.Text = "count"
         pane.lbxTypes.Text = "Long"

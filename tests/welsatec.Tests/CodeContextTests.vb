@@ -25,15 +25,15 @@ Public Class CodeContextTests
     Public Sub Caret_InBody_InDeclarations_BetweenProcedures_GivesItsPlaceInTheModule()
         Editor.Start(Code)
 
-        Editor.Caret(5, 5)
+        Menus.CaretAndCodeMenu(5, 5)
         Assert.Equal(cpimCursorPositionInModule.cpimInsideProcedure, CursorPosition.CursorPositionInModule)
         Assert.Equal(cpipCursorPositionInProcedure.cpipInsideBody, CursorPosition.CursorPositionInProcedure)
 
-        Editor.Caret(2, 1)
+        Menus.CaretAndCodeMenu(2, 1)
         Assert.Equal(cpimCursorPositionInModule.cpimModuleDeclarationSection, CursorPosition.CursorPositionInModule)
         Assert.Equal(cpimdsCursorPositionInModuleDeclarationSection.cpimdsModuleBetweenDeclarations, CursorPosition.CursorPositionInModuleDeclarationSection)
 
-        Editor.Caret(8, 1)
+        Menus.CaretAndCodeMenu(8, 1)
         Assert.Equal(cpimCursorPositionInModule.cpimBetweenProcedures, CursorPosition.CursorPositionInModule)
         Assert.Equal(cpipCursorPositionInProcedure.cpipNA, CursorPosition.CursorPositionInProcedure)
     End Sub
@@ -42,7 +42,7 @@ Public Class CodeContextTests
     Public Sub Caret_OnEmptyModule_StandsWhereTheFirstProcedureWouldBegin()
         Editor.Start()
 
-        Editor.Caret(1, 1)
+        Menus.CaretAndCodeMenu(1, 1)
 
         Assert.Equal(cpimCursorPositionInModule.cpimBetweenModuleDeclarationAndFirstProcedure, CursorPosition.CursorPositionInModule)
         Assert.Equal(cpipCursorPositionInProcedure.cpipNA, CursorPosition.CursorPositionInProcedure)
@@ -52,7 +52,7 @@ Public Class CodeContextTests
     Public Sub Caret_AfterAssignment_SplitsTheLineAtTheEqualsSign()
         Editor.Start(Code)
 
-        Editor.Caret(5, 13) ' "    total = |1"
+        Menus.CaretAndCodeMenu(5, 13) ' "    total = |1"
 
         Assert.Equal("    total = ", Ctx.LeftPart)
         Assert.Equal("1", Ctx.RightPart)
@@ -64,7 +64,7 @@ Public Class CodeContextTests
     Public Sub Caret_AfterDot_SplitsTheLineAtTheDot()
         Editor.Start(Code)
 
-        Editor.Caret(6, 11) ' "    Debug.|Print total"
+        Menus.CaretAndCodeMenu(6, 11) ' "    Debug.|Print total"
 
         Assert.Equal("    Debug.", Ctx.LeftPart)
         Assert.Equal("Print total", Ctx.RightPart)

@@ -207,4 +207,26 @@ Public Class CodeExplorerTests
                       "HandleExit:", "    Exit Sub", "HandleError:", "    MsgBox Err.Description, vbExclamation, ""Main""",
                       "    Resume HandleExit", "End Sub"}, Lines(cm).Skip(2).Take(10))
     End Sub
+
+    ''' <summary>Add > Property... on a class module's node, the caret in Module1: the builder writes into the class.</summary>
+    <Fact>
+    Public Sub AddProperty_OnAClassModuleNode_WritesTheProperty_IntoThatClass()
+        Dim cm = StartExplorer()
+        Dim customer = Editor.Vbe.ActiveVBProject.VBComponents.Add(vbext_ComponentType.vbext_ct_ClassModule)
+        customer.Name = "Customer"
+        cm.CodePane.Show()
+        Editor.Caret(5, 5)
+        Tick(Function() Node("Customer") IsNot Nothing)
+        Editor.Answer(Sub(box)
+                          Dim dialog = DirectCast(box, DialogPropertyCreator)
+                          dialog.TextBoxName.Text = "Age"
+                          dialog.ComboBoxType.Text = "Long"
+                          Editor.Click(dialog, "OK")
+                      End Sub)
+
+        ClickMenu(Node("Customer"), "Add", "Property...")
+
+        Assert.Contains("Public Property Get Age() As Long", Editor.Text(customer.CodeModule))
+        Assert.Equal(Code, Editor.Text(cm))
+    End Sub
 End Class

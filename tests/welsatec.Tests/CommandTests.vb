@@ -30,7 +30,6 @@ Public Class CommandTests
 
     Private Shared Sub SelectLines(firstLine As Integer, lineAfterLast As Integer)
         Editor.Vbe.ActiveCodePane.SetSelection(firstLine, 1, lineAfterLast, 1)
-        CodeContext.CodeContext.Refresh(True, True, False, True)
     End Sub
 
     <Fact>
@@ -38,7 +37,7 @@ Public Class CommandTests
         Dim cm = Editor.Start(Code)
         SelectLines(4, 6)
 
-        Call New Commands().CommentLinesAdd()
+        Menus.Bar().Controls("Comment").Execute()
 
         Assert.Equal({"'    Dim i As Long", "'    i = 1", "    Debug.Print i ' total"}, Lines(cm).Skip(3).Take(3))
         Dim startLine, startColumn, endLine, endColumn As Integer
@@ -46,7 +45,7 @@ Public Class CommandTests
         Assert.Equal({4, 6}, {startLine, endLine})
 
         SelectLines(4, 7)
-        Call New Commands().CommentLinesRemove()
+        Menus.Bar().Controls("Uncomment").Execute()
 
         ' The comment after the code on line 6 stays: only a leading quote is taken off.
         Assert.Equal(Code, Editor.Text(cm))
@@ -98,11 +97,8 @@ Public Class CommandTests
         Editor.Start(Code)
         Editor.Caret(5, 5)
 
-        Try
-            Call New Commands().PrintAsHTML(False)
-        Catch ex As ComponentModel.Win32Exception
-            ' Opening the page: here no program is registered for .html (no xdg-open), so Mono tries to run the file.
-        End Try
+        ' Opening the page fails here (no program is registered for .html, so Mono tries to run the file): reported.
+        Menus.Item("Code", "Tools", "Print as HTML").PerformClick()
 
         Dim html = IO.File.ReadAllText(file)
         Assert.StartsWith("<html><head><title>Module1</title></head><body>", html)
@@ -178,7 +174,7 @@ Public Class CommandTests
         Dim cm = Editor.Start(EnumCode)
         Editor.Caret(8, 5)
 
-        Call New Commands().IterateOverEnum("Colour")
+        Menus.Item("Code", "Enum Helpers", "Loop over Enum", "Colour").PerformClick()
 
         Assert.Equal({"Sub Paint()", "    Dim value As Variant", "    For Each value In Array(Red, Green)", "", "    Next value"},
                      Lines(cm).Skip(6).Take(5).Select(Function(l) l.TrimEnd()))
@@ -191,9 +187,8 @@ Public Class CommandTests
         Editor.Caret(2, 1)
 
         ' The check the command makes first; when it refuses, no dialog opens.
-        Assert.False(CodeContext.CodeContext.TestInsideProcedure())
-        Call New Commands().GoToBuilder()
-        Call New Commands().GoSubBuilder()
+        Menus.Item("Code", "Builders", "GoTo...").PerformClick()
+        Menus.Item("Code", "Builders", "GoSub...").PerformClick()
 
         Assert.Equal(Code, Editor.Text(cm))
     End Sub

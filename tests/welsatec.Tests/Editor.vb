@@ -56,10 +56,9 @@ Public Module Editor
         AddIn = Nothing
     End Sub
 
-    ''' <summary>Puts the caret at line/column (1-based) and refreshes the add-in's view of it.</summary>
+    ''' <summary>Puts the caret at line/column (1-based), as a click in the code pane does.</summary>
     Friend Sub Caret(line As Integer, column As Integer)
         Vbe.ActiveCodePane.SetSelection(line, column, line, column)
-        welsatec.CodeContext.CodeContext.Refresh(True, True, False, True)
     End Sub
 
     ''' <summary>

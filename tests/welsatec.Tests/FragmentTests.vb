@@ -22,7 +22,7 @@ Public Class FragmentTests
     <Fact>
     Public Sub FragmentWithATypedMarker_DeclaresItsVariable_AndPutsTheCaretAtTheCursorMarker()
         Dim cm = Editor.Start(Code)
-        Editor.Caret(2, 5)
+        Menus.CaretAndCodeMenu(2, 5)
         Dim item As New MenuItem("Greeting") With {.Type = MenuItem.MenuItemType.FragmentCode,
             .Fragment = "<String:Message> = ""Hello""" & vbCrLf & "Debug.Print <String:Message><cursor>"}
 
@@ -90,7 +90,7 @@ Public Class FragmentTests
     <Fact>
     Public Sub FragmentThatCreatesItsObject_DeclaresTheVariable_WithoutASecondNew()
         Dim cm = Editor.Start(Code)
-        Editor.Caret(2, 5)
+        Menus.CaretAndCodeMenu(2, 5)
         Dim file = Path.Combine(AppSettings.FragmentsFolder, "Scripting", "Create Dictionary.vba")
         Dim item As New MenuItem("Create Dictionary") With {.Type = MenuItem.MenuItemType.FragmentCode, .FragmentFile = file}
 

@@ -16,7 +16,7 @@ Public Class HelperTests
             "    Dim ws As Worksheet",
             "    ",
             "End Sub"))
-        Editor.Caret(6, 5)
+        Menus.CaretAndCodeMenu(6, 5)
 
         Dim variables = CodeBuilderHelper.GetExistingVariables()
 

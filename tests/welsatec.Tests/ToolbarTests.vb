@@ -27,6 +27,21 @@ Friend Module Menus
         Return found
     End Function
 
+    ''' <summary>Clicks the menu item along path; in the box it opens, fill does what the user does, then OK is clicked.</summary>
+    Friend Sub Build(Of T As Form)(path As String(), fill As Action(Of T))
+        Editor.Answer(Sub(box)
+                          fill(DirectCast(box, T))
+                          Editor.Click(box, "OK")
+                      End Sub)
+        Item(path).PerformClick()
+    End Sub
+
+    ''' <summary>Puts the caret as a click in the code pane does, then opens the toolbar's Code menu, which reads it.</summary>
+    Friend Sub CaretAndCodeMenu(line As Integer, column As Integer)
+        Editor.Caret(line, column)
+        Item("Code")
+    End Sub
+
     Friend Function Find(items As ToolStripItemCollection, caption As String) As ToolStripMenuItem
         Dim found = items.OfType(Of ToolStripMenuItem).FirstOrDefault(Function(m) m.Text.Replace("&", "") = caption)
         Assert.True(found IsNot Nothing, "no menu item " & caption & " among: " & String.Join(", ", items.OfType(Of ToolStripItem).Select(Function(m) m.Text)))
