@@ -280,6 +280,8 @@ Class EditorForm
         panel.Controls.Add(window.Control)
         panel.Controls.Add(title)
         _toolPanels(window) = panel
+        ' A click into the tool window makes it the editor's active window, as in the editor.
+        AddHandler window.Control.Enter, Sub() window.SetFocus()
         _body.Controls.Add(panel)
         _body.Controls.SetChildIndex(panel, _body.Controls.IndexOf(_modules))
         AddHandler window.Changed, Sub()

@@ -66,12 +66,22 @@ Public Class CodeExplorerTests
     ''' raises them; the explorer's menu and ProcedureDelete are private.</summary>
     Private Const NonPublic As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
 
+    ''' <summary>Raises the tree's event as the tree does, through its On... method.</summary>
+    Private Shared Sub Raise(method As String, e As EventArgs)
+        GetType(TreeView).GetMethod(method, NonPublic).Invoke(Explorer.tvCodeExplorer, {e})
+    End Sub
+
+    Private Shared ReadOnly Property Popup As ContextMenuStrip
+        Get
+            Return DirectCast(GetType(ControlCodeExplorer).GetProperty("mnuPopUp", NonPublic).GetValue(Explorer), ContextMenuStrip)
+        End Get
+    End Property
+
     ''' <summary>Selects the node, opens its context menu with Shift+F10 and clicks the item at the path.</summary>
     Private Shared Function ClickMenu(node As TreeNode, ParamArray path As String()) As ToolStripMenuItem
-        Dim tree = Explorer.tvCodeExplorer
-        tree.SelectedNode = node
-        GetType(TreeView).GetMethod("OnKeyDown", NonPublic).Invoke(tree, {New KeyEventArgs(Keys.F10 Or Keys.Shift)})
-        Dim popup = DirectCast(GetType(ControlCodeExplorer).GetProperty("mnuPopUp", NonPublic).GetValue(Explorer), ContextMenuStrip)
+        Explorer.tvCodeExplorer.SelectedNode = node
+        Raise("OnKeyDown", New KeyEventArgs(Keys.F10 Or Keys.Shift))
+        Dim popup = CodeExplorerTests.Popup
         Dim items = popup.Items
         Dim item As ToolStripMenuItem = Nothing
         For Each caption As String In path
@@ -105,8 +115,7 @@ Public Class CodeExplorerTests
         ClickMenu(Node("Module1"), "Rename")
         Assert.True(Explorer.tvCodeExplorer.LabelEdit)
         ' The user's typing ends the label edit: the tree raises AfterLabelEdit with the new text.
-        GetType(TreeView).GetMethod("OnAfterLabelEdit", NonPublic).Invoke(
-            Explorer.tvCodeExplorer, {New NodeLabelEditEventArgs(Node("Module1"), "Tools")})
+        Raise("OnAfterLabelEdit", New NodeLabelEditEventArgs(Node("Module1"), "Tools"))
 
         Assert.Equal("Tools", cm.Parent.Name)
         Assert.NotNull(Node("Tools"))
@@ -123,11 +132,66 @@ Public Class CodeExplorerTests
         Dim twice = ProcedureNode("Module1", "Twice")
         ClickMenu(twice, "Rename")
         Editor.Answer(Sub(box) Editor.Click(box, "Yes"))
-        GetType(TreeView).GetMethod("OnAfterLabelEdit", NonPublic).Invoke(
-            Explorer.tvCodeExplorer, {New NodeLabelEditEventArgs(twice, "Double")})
+        Raise("OnAfterLabelEdit", New NodeLabelEditEventArgs(twice, "Double"))
 
         Assert.Equal({"    total = Double(2)", "    Debug.Print ""Twice"" ' calls Twice", "End Sub", "",
                       "Function Double(value As Long) As Long", "    Double = value * 2"}, Lines(cm).Skip(4).Take(6))
+    End Sub
+
+    ''' <summary>A name must start with a letter: "1x" is refused before anything is asked or renamed.</summary>
+    <Fact>
+    Public Sub Rename_ToANameStartingWithADigit_IsRefused()
+        Dim cm = StartExplorer()
+        Dim twice = ProcedureNode("Module1", "Twice")
+        ClickMenu(twice, "Rename")
+        Dim shown As String = Nothing
+        Editor.Answer(Sub(box)
+                          shown = Editor.Shown(box)
+                          box.Close()
+                      End Sub)
+
+        Raise("OnAfterLabelEdit", New NodeLabelEditEventArgs(twice, "1x"))
+
+        Assert.Equal(AppSettings.AppTitle & ": Not a legal name", shown)
+        Assert.Equal(Code, Editor.Text(cm))
+    End Sub
+
+    ''' <summary>A right click as Mono's tree raises it: MouseDown, MouseClick, then NodeMouseClick.</summary>
+    <Fact>
+    Public Sub RightClick_OnAProcedureNode_OpensItsContextMenu()
+        StartExplorer()
+        Dim twice = ProcedureNode("Module1", "Twice")
+        Dim at = twice.Bounds.Location + New Drawing.Size(5, 5)
+
+        Raise("OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, at.X, at.Y, 0))
+        Raise("OnMouseClick", New MouseEventArgs(MouseButtons.Right, 1, at.X, at.Y, 0))
+        Raise("OnNodeMouseClick", New TreeNodeMouseClickEventArgs(twice, MouseButtons.Right, 1, at.X, at.Y))
+        Dim menu = Popup
+        Dim shown = menu IsNot Nothing AndAlso menu.Visible
+        menu?.Close()
+
+        Assert.True(shown)
+        Assert.Same(twice, Explorer.tvCodeExplorer.SelectedNode)
+    End Sub
+
+    ''' <summary>With the caret in Module1's declarations (no node to follow), a click on a node of a class module: the
+    ''' tree's next refreshes keep that module's nodes.</summary>
+    <Fact>
+    Public Sub Click_OnANodeOfAnotherModule_KeepsThatModulesNodes()
+        StartExplorer()
+        Dim customer = Editor.Vbe.VBProjects.Item(1).VBComponents.Add(vbext_ComponentType.vbext_ct_ClassModule)
+        customer.Name = "Customer"
+        customer.CodeModule.AddFromString(String.Join(vbCrLf, "Private mName As String", "",
+            "Public Property Get Name() As String", "    Name = mName", "End Property", "",
+            "Public Property Let Name(ByVal value As String)", "    mName = value", "End Property"))
+        Tick(Function() Node("Customer") IsNot Nothing)
+
+        Raise("OnNodeMouseClick", New TreeNodeMouseClickEventArgs(ProcedureNode("Customer", "Name (Property Get)"), MouseButtons.Left, 1, 0, 0))
+        Dim until = DateTime.Now.AddSeconds(2)
+        Tick(Function() DateTime.Now > until)
+
+        Assert.Equal({"New Variable...", "(Declarations)", "Name (Property Get)", "Name (Property Let)"},
+                     Node("Customer").Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
     End Sub
 
     <Fact>
@@ -175,8 +239,7 @@ Public Class CodeExplorerTests
         Tick(Function() Node("Tools") IsNot Nothing AndAlso Node("Other (Book2.xlsm)") IsNot Nothing)
 
         Explorer.tvCodeExplorer.SelectedNode = Node("Other (Book2.xlsm)")
-        GetType(TreeView).GetMethod("OnDragDrop", NonPublic).Invoke(Explorer.tvCodeExplorer,
-            {New DragEventArgs(New DataObject(Node("Tools")), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
+        Raise("OnDragDrop", New DragEventArgs(New DataObject(Node("Tools")), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
         Tick(Function() AllNodes(Explorer.tvCodeExplorer.Nodes).Count(Function(n) n.Text = "Tools") = 2)
 
         Assert.Equal(Code, Editor.Text(other.VBComponents.Item("Tools").CodeModule))
