@@ -3,6 +3,8 @@
 ' this machine ("Cannot create ActiveX component"). The editor stand-in (stubs/Host) starts one application with the
 ' contents of a small XML file (--data; its <Excel>, <Word>, <Access> or <PowerPoint> element), opens the VBA project
 ' of each of its documents, and registers it as running, so that GetObject(, "Excel.Application") answers it.
+' Its Macros dialog (Tools > Macro > Macros..., control 186) lists the macros of the documents' projects, and running
+' one (there, or by the editor's Run Sub/UserForm) only announces its name: no VBA is interpreted here.
 ' The welsatec project reaches this GetObject unchanged through the project-level import of the type
 ' OfficeApps.RunningApplications (a type import wins over the Microsoft.VisualBasic namespace import).
 Imports System.Reflection
@@ -17,6 +19,13 @@ Namespace OfficeApps
         Friend Sub Register(progId As String, application As OfficeApplication)
             _running(progId) = application
         End Sub
+
+        ''' <summary>The running application of that name (Excel, Word ...), Nothing when none runs.</summary>
+        Friend Function Running(appName As String) As OfficeApplication
+            Dim application As OfficeApplication = Nothing
+            _running.TryGetValue(appName & ".Application", application)
+            Return application
+        End Function
 
         Friend Sub Unregister(application As OfficeApplication)
             For Each key In _running.Where(Function(p) p.Value Is application).Select(Function(p) p.Key).ToList()
@@ -159,9 +168,14 @@ Namespace OfficeApps
     ''' </summary>
     Public MustInherit Class OfficeApplication
         Private _recording As Boolean
+        Private Shared ReadOnly MacroPattern As New Text.RegularExpressions.Regex("^[ \t]*(?:Public[ \t]+)?Sub[ \t]+(\w+)[ \t]*\([ \t]*\)",
+            Text.RegularExpressions.RegexOptions.IgnoreCase Or Text.RegularExpressions.RegexOptions.Multiline)
 
         ''' <summary>Raised when a document opens (Documents.Add ...), so the editor opens its VBA project.</summary>
         Public Event DocumentOpened(document As OfficeDocument)
+
+        ''' <summary>Raised when a macro is run, with its name as Run takes it, so the editor can show it.</summary>
+        Public Event MacroRun(macro As String)
 
         Protected Sub New(name As String, menuBarName As String)
             Me.Name = name
@@ -169,6 +183,7 @@ Namespace OfficeApps
             For Each id In {184, 2186}
                 AddHandler DirectCast(CommandBars.FindControl(, id), Microsoft.Office.Core.CommandBarButton).Click, AddressOf RecorderClick
             Next
+            AddHandler DirectCast(CommandBars.FindControl(, 186), Microsoft.Office.Core.CommandBarButton).Click, AddressOf MacrosClick
             ActiveWindow = New OfficeWindow(Me)
         End Sub
 
@@ -229,6 +244,49 @@ Namespace OfficeApps
             End While
             project.VBComponents.Add(Microsoft.Vbe.Interop.vbext_ComponentType.vbext_ct_StdModule).CodeModule.AddFromString(
                 "Sub Macro" & n & "()" & vbCrLf & "'" & vbCrLf & "' Macro" & n & " Macro" & vbCrLf & "'" & vbCrLf & vbCrLf & "End Sub")
+        End Sub
+
+        ''' <summary>
+        ''' The macros of the documents' projects (of that project only, when given): each Sub without arguments that is
+        ''' not Private, in a standard module, as 'Document'!Module.Macro.
+        ''' </summary>
+        Public Function Macros(Optional project As Microsoft.Vbe.Interop.VBProject = Nothing) As List(Of String)
+            Dim names As New List(Of String)
+            For Each document In CodeDocuments()
+                Dim documentProject = TryCast(document.VBProject, Microsoft.Vbe.Interop.VBProject)
+                If documentProject Is Nothing OrElse (project IsNot Nothing AndAlso project IsNot documentProject) Then Continue For
+                For Each component In documentProject.VBComponents.Cast(Of Microsoft.Vbe.Interop.VBComponent)()
+                    If component.Type <> Microsoft.Vbe.Interop.vbext_ComponentType.vbext_ct_StdModule Then Continue For
+                    For Each m As Text.RegularExpressions.Match In MacroPattern.Matches(component.CodeModule.Lines(1, component.CodeModule.CountOfLines))
+                        names.Add("'" & document.Name & "'!" & component.Name & "." & m.Groups(1).Value)
+                    Next
+                Next
+            Next
+            Return names
+        End Function
+
+        ''' <summary>Application.Run: the macro is announced (MacroRun), not interpreted.</summary>
+        Public Function Run(Macro As String) As Object
+            RaiseEvent MacroRun(Macro)
+            Return Nothing
+        End Function
+
+        ''' <summary>Macros... (186): the Macros dialog lists the macros; Run runs the one chosen.</summary>
+        Private Sub MacrosClick(ctrl As Microsoft.Office.Core.CommandBarButton, ByRef cancelDefault As Boolean)
+            Using dialog As New Form With {.Text = "Macro", .FormBorderStyle = FormBorderStyle.FixedDialog, .ClientSize = New Size(330, 220),
+                                           .StartPosition = FormStartPosition.CenterScreen, .MinimizeBox = False, .MaximizeBox = False, .ShowInTaskbar = False}
+                Dim list As New ListBox With {.Name = "ListMacros", .Bounds = New Rectangle(10, 10, 220, 200)}
+                list.Items.AddRange(Macros().ToArray())
+                If list.Items.Count > 0 Then list.SelectedIndex = 0
+                Dim runButton As New Button With {.Name = "ButtonRun", .Text = "Run", .Bounds = New Rectangle(240, 10, 80, 26),
+                                                  .DialogResult = DialogResult.OK, .Enabled = list.Items.Count > 0}
+                Dim cancelButton As New Button With {.Name = "ButtonCancel", .Text = "Cancel", .Bounds = New Rectangle(240, 44, 80, 26),
+                                                     .DialogResult = DialogResult.Cancel}
+                dialog.Controls.AddRange({list, runButton, cancelButton})
+                dialog.AcceptButton = runButton
+                dialog.CancelButton = cancelButton
+                If dialog.ShowDialog() = DialogResult.OK AndAlso list.SelectedItem IsNot Nothing Then Run(CStr(list.SelectedItem))
+            End Using
         End Sub
 
         ''' <summary>

@@ -66,8 +66,10 @@ Namespace Microsoft.Vbe.Interop
     Public Class VBE
         Private _activeVBProject As VBProject
         Private _activeCodePane As CodePane
+        Private ReadOnly _hostApplicationName As String
 
         Public Sub New(Optional hostApplicationName As String = "Excel")
+            _hostApplicationName = hostApplicationName
             VBProjects = New VBProjects(Me)
             CodePanes = New CodePanes(Me)
             Windows = New Windows(Me)
@@ -76,9 +78,10 @@ Namespace Microsoft.Vbe.Interop
             Windows.Add(New Window(Me, "Properties", vbext_WindowType.vbext_wt_PropertyWindow) With {.Visible = True})
             Windows.Add(New Window(Me, "Immediate", vbext_WindowType.vbext_wt_Immediate) With {.Visible = True})
             CommandBars = Microsoft.Office.Core.CommandBars.ForEditor(hostApplicationName)
-            ' Built-in commands that do the editor's work: Paste into the code pane, Reset leaves break mode, Options opens
-            ' the Options dialog. (The copies on the other bars run these originals.)
+            ' Built-in commands that do the editor's work: Paste into the code pane, Run Sub/UserForm runs a macro, Reset
+            ' leaves break mode, Options opens the Options dialog. (The copies on the other bars run these originals.)
             AddHandler DirectCast(CommandBars("Menu Bar").FindControl(, 22,,, True), Microsoft.Office.Core.CommandBarButton).Click, AddressOf PasteClick
+            AddHandler DirectCast(CommandBars("Menu Bar").FindControl(, 186,,, True), Microsoft.Office.Core.CommandBarButton).Click, AddressOf RunClick
             AddHandler DirectCast(CommandBars("Menu Bar").FindControl(, 228,,, True), Microsoft.Office.Core.CommandBarButton).Click, AddressOf ResetClick
             AddHandler DirectCast(CommandBars("Menu Bar").FindControl(, 522,,, True), Microsoft.Office.Core.CommandBarButton).Click, Sub() Stubs.VbeOptionsDialog.Open(Version)
         End Sub
@@ -130,6 +133,28 @@ Namespace Microsoft.Vbe.Interop
             End If
             If _activeCodePane Is Nothing OrElse Not Clipboard.ContainsText() Then Return
             _activeCodePane.ReplaceSelection(Clipboard.GetText())
+        End Sub
+
+        ''' <summary>
+        ''' The host application runs the macro that holds the caret; elsewhere it shows its Macros dialog, as the editor
+        ''' does.
+        ''' </summary>
+        Private Sub RunClick(ctrl As Microsoft.Office.Core.CommandBarButton, ByRef cancelDefault As Boolean)
+            Dim application = OfficeApps.RunningApplications.Running(_hostApplicationName)
+            If application Is Nothing Then Return
+            Dim macro As String = Nothing
+            If _activeCodePane IsNot Nothing Then
+                Dim line, column, endLine, endColumn As Integer
+                _activeCodePane.GetSelection(line, column, endLine, endColumn)
+                Dim codeModule = _activeCodePane.CodeModule
+                Dim name = "!" & codeModule.Name & "." & codeModule.ProcOfLine(line, vbext_ProcKind.vbext_pk_Proc)
+                macro = application.Macros(codeModule.Parent.Collection.Parent).FirstOrDefault(Function(m) m.EndsWith(name, StringComparison.OrdinalIgnoreCase))
+            End If
+            If macro Is Nothing Then
+                application.CommandBars.FindControl(, 186).Execute()
+            Else
+                application.Run(macro)
+            End If
         End Sub
 
         Private Sub ResetClick(ctrl As Microsoft.Office.Core.CommandBarButton, ByRef cancelDefault As Boolean)

@@ -80,6 +80,7 @@ Class EditorForm
             OpenProject(appName, doc)
         Next
         AddHandler _officeApp.DocumentOpened, Sub(doc) OpenProject(appName, doc)
+        AddHandler _officeApp.MacroRun, Sub(macro) ShowStatus("Macro run: " & macro)
         Dim components = _vbe.ActiveVBProject.VBComponents
         For Each file In files
             components.Import(file)

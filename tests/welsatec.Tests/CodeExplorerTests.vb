@@ -194,6 +194,26 @@ Public Class CodeExplorerTests
                      Node("Customer").Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
     End Sub
 
+    ''' <summary>Run puts the caret into the procedure and executes the editor's Run Sub/UserForm: the host application
+    ''' (the Excel stand-in, its workbook holding the project) runs the macro.</summary>
+    <Fact>
+    Public Sub Run_OfAMacro_IsRunByTheHostApplication()
+        StartExplorer()
+        Dim excel = OfficeApps.OfficeApplication.Start("Excel", Nothing)
+        excel.CodeDocuments()(0).VBProject = Editor.Vbe.VBProjects.Item(1)
+        Dim ran As New List(Of String)
+        AddHandler excel.MacroRun, Sub(macro) ran.Add(macro)
+        Try
+            Using Editor.Answer(Sub(box) box.Close()) ' the Macros dialog, shown when the caret is in no macro
+                ClickMenu(ProcedureNode("Module1", "Main"), "Run")
+            End Using
+        Finally
+            excel.Quit()
+        End Try
+
+        Assert.Equal({"'Book1.xlsm'!Module1.Main"}, ran)
+    End Sub
+
     <Fact>
     Public Sub Remove_OfAProcedure_DeletesItFromTheModule()
         Dim cm = StartExplorer()

@@ -64,6 +64,19 @@ Public Class MacroTests
         Assert.True(RibbonHelper.StartRecordingAllowed())
     End Sub
 
+    ''' <summary>View Macros opens the host's Macros dialog; its Run runs the macro chosen there.</summary>
+    <Fact>
+    Public Sub ViewMacros_OpensTheHostsMacrosDialog_WhoseRunRunsTheChosenMacro()
+        Start("Excel", <Excel><Workbook Name="Book1.xlsm"/></Excel>, "Sub Totals()" & vbCrLf & "End Sub")
+        Dim ran As String = Nothing
+        AddHandler _application.MacroRun, Sub(macro) ran = macro
+        Editor.Answer(Sub(box) Editor.Click(box, "Run"))
+
+        Item("Code", "Tools", "Macros", "View Macros").PerformClick()
+
+        Assert.Equal("'Book1.xlsm'!Module1.Totals", ran)
+    End Sub
+
     <Fact>
     Public Sub MacroCreator_Word_RefusesAnIllegalName_ThenWritesTheMacroIntoTheDocument_AndBindsItsKeyThere()
         Start("Word", <Word><Document Name="Report.docm"/></Word>)
