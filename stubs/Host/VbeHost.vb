@@ -80,6 +80,7 @@ Class EditorForm
             OpenProject(appName, doc)
         Next
         AddHandler _officeApp.DocumentOpened, Sub(doc) OpenProject(appName, doc)
+        AddHandler _officeApp.MacroRun, Sub(macro) ShowStatus("Macro run: " & macro)
         Dim components = _vbe.ActiveVBProject.VBComponents
         For Each file In files
             components.Import(file)
@@ -280,6 +281,8 @@ Class EditorForm
         panel.Controls.Add(window.Control)
         panel.Controls.Add(title)
         _toolPanels(window) = panel
+        ' A click into the tool window makes it the editor's active window, as in the editor.
+        AddHandler window.Control.Enter, Sub() window.SetFocus()
         _body.Controls.Add(panel)
         _body.Controls.SetChildIndex(panel, _body.Controls.IndexOf(_modules))
         AddHandler window.Changed, Sub()
