@@ -1,6 +1,9 @@
 ' Stand-in for Digitalis.GUI.Controls.InteractiveToolTip (a balloon tooltip that hosts a control), which can't be
 ' had here: the content control is shown in a WinForms drop-down below (or beside) a point of a parent control, and
 ' hidden after Duration milliseconds unless the mouse is over it. Only the members the add-in calls.
+' The content stays the caller's: shown in a balloon panel of the drop-down, it leaves it when hidden, as the caller
+' sizes it by its children's Visible; the drop-down lives as long as the tooltip (Mono's ToolStripControlHost disposes
+' its control with itself and keeps moving it afterwards).
 Imports System.ComponentModel
 
 Namespace Digitalis.GUI.Controls
@@ -17,7 +20,8 @@ Namespace Digitalis.GUI.Controls
             Right = 3
         End Enum
 
-        Private _dropDown As ToolStripDropDown
+        Private ReadOnly _balloon As New Panel()
+        Private ReadOnly _dropDown As ToolStripDropDown
         Private ReadOnly _timer As New Timer()
         Private _duration As Integer = 5000
 
@@ -26,6 +30,9 @@ Namespace Digitalis.GUI.Controls
 
         Public Sub New()
             AddHandler _timer.Tick, AddressOf TimerTick
+            ' A window's default font: the content, scaled by its font, keeps the size the caller gave it.
+            _dropDown = New ToolStripDropDown() With {.AutoClose = False, .Padding = Padding.Empty, .Font = Control.DefaultFont}
+            _dropDown.Items.Add(New ToolStripControlHost(_balloon) With {.AutoSize = False, .Margin = Padding.Empty, .Padding = Padding.Empty})
         End Sub
 
         Public Property UseAnimation As Boolean
@@ -49,9 +56,9 @@ Namespace Digitalis.GUI.Controls
         Public Sub Show(content As Control, parent As Control, location As Point, stemPosition As StemPosition, duration As Integer)
             Hide()
             _duration = duration
-            Dim host As New ToolStripControlHost(content) With {.AutoSize = False, .Size = content.Size, .Margin = Padding.Empty, .Padding = Padding.Empty}
-            _dropDown = New ToolStripDropDown() With {.AutoClose = False, .Padding = Padding.Empty}
-            _dropDown.Items.Add(host)
+            _balloon.Controls.Add(content)
+            _dropDown.Items(0).Size = content.Size
+            _balloon.Location = Point.Empty ' the host centres it in its bounds before they take the new size
             Dim screenPoint = If(parent IsNot Nothing, parent.PointToScreen(location), location)
             Dim size = content.Size
             Select Case stemPosition
@@ -67,15 +74,9 @@ Namespace Digitalis.GUI.Controls
 
         Public Sub Hide()
             _timer.Stop()
-            If _dropDown Is Nothing Then Return
-            Dim dropDown = _dropDown
-            _dropDown = Nothing
-            ' The content belongs to the caller: take it out before the drop-down goes.
-            For Each host In dropDown.Items.OfType(Of ToolStripControlHost)().ToList()
-                host.Control.Parent = Nothing
-            Next
-            dropDown.Close()
-            dropDown.Dispose()
+            If _balloon.Controls.Count = 0 Then Return
+            _dropDown.Close()
+            _balloon.Controls.Clear()
             RaiseEvent ToolTipHidden(Me, EventArgs.Empty)
         End Sub
 
@@ -86,13 +87,14 @@ Namespace Digitalis.GUI.Controls
         End Sub
 
         Private Sub TimerTick(sender As Object, e As EventArgs)
-            If _dropDown IsNot Nothing AndAlso _dropDown.Bounds.Contains(Cursor.Position) Then Return
+            If _dropDown.Visible AndAlso _dropDown.Bounds.Contains(Cursor.Position) Then Return
             Hide()
         End Sub
 
         Protected Overrides Sub Dispose(disposing As Boolean)
             If disposing Then
                 Hide()
+                _dropDown.Dispose()
                 _timer.Dispose()
             End If
             MyBase.Dispose(disposing)

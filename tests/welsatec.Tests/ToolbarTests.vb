@@ -123,4 +123,23 @@ Public Class ToolbarTests
         Assert.Equal(afterClick, Editor.Text(cm))
         Assert.True(Find(QuickMenu.LastButtonMenu.MenuStrip.Items, "Last Position").Available)
     End Sub
+
+    <Fact>
+    Public Sub HoveringItems_ShowsTheCodeOfEachInTheTooltip_TimeAfterTime()
+        Editor.Start(Code)
+        Editor.Caret(3, 5)
+        Dim insertMenu = Item("Code", "Insert")
+        Dim tip = AppToolbar.MenuToolTip
+
+        For Each caption In {"Error Handler", "MsgBox", "Error Handler"}
+            Dim menuItem = Find(insertMenu.DropDownItems, caption)
+            GetType(ToolStripItem).GetMethod("OnMouseHover", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+                Invoke(menuItem, {EventArgs.Empty}) ' the mouse rests on the item
+            Application.DoEvents()
+
+            Assert.True(tip.Visible AndAlso tip.Content.Visible, caption)
+            Assert.Contains(If(caption = "MsgBox", "MsgBox(", "On Error GoTo"), tip.Content.rtb.Text)
+            Assert.True(tip.Content.rtb.Visible AndAlso tip.Content.Height > tip.Content.rtb.Top, caption) ' the code is in what shows
+        Next
+    End Sub
 End Class
