@@ -21,7 +21,9 @@ Namespace ExceptionManager
                 Catch
                 End Try
             End If
-            If DisplayDialog AndAlso Environment.UserInteractive AndAlso Environment.GetEnvironmentVariable("CI") Is Nothing Then
+            ' Wherever a display is (Mono's UserInteractive is always False; X11 names its display in DISPLAY), not in CI.
+            Dim display = Environment.UserInteractive OrElse Not String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY"))
+            If DisplayDialog AndAlso display AndAlso Environment.GetEnvironmentVariable("CI") Is Nothing Then
                 MessageBox.Show(whatHappened & vbCrLf & vbCrLf & ex.Message & vbCrLf & vbCrLf & howUserAffected & " " & whatUserCanDo,
                                 ParentProduct, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
