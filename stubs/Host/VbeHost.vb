@@ -276,6 +276,16 @@ Class EditorForm
         Dim title As New Label With {.Dock = DockStyle.Top, .Height = 20, .Text = window.Caption, .BackColor = SystemColors.ActiveCaption,
             .ForeColor = SystemColors.ActiveCaptionText, .TextAlign = ContentAlignment.MiddleLeft}
         Dim panel As New Panel With {.Dock = DockStyle.Right, .Width = 320, .Visible = window.Visible}
+        ' The panel takes the width the pane was designed with (in the font in force), read as the add-in puts the pane in
+        ' the window's host; the host's layout waits till then, so as not to size the pane to the panel first.
+        Dim hosted As ControlEventHandler = Nothing
+        hosted = Sub(sender, e)
+                     RemoveHandler window.Control.ControlAdded, hosted
+                     panel.Width = e.Control.Width
+                     window.Control.ResumeLayout()
+                 End Sub
+        AddHandler window.Control.ControlAdded, hosted
+        window.Control.SuspendLayout()
         window.Control.Dock = DockStyle.Fill
         panel.Controls.Add(window.Control)
         panel.Controls.Add(title)
