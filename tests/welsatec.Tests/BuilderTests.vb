@@ -412,11 +412,7 @@ Public Class AccessBuilderTests
     Public Sub Dispose() Implements IDisposable.Dispose
         CodeContext.Office.ThisApplication = _previousApplication
         Editor.Stop()
-        Try
-            _accessAddIn.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, {})
-        Catch ex As NotImplementedException
-            ' GC.WaitForFullGCComplete, after the application is let go.
-        End Try
+        _accessAddIn.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, {})
     End Sub
 
     <Fact>

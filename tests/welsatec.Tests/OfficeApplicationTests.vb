@@ -34,13 +34,7 @@ Public Class OfficeApplicationTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Editor.Stop()
-        If _accessAddIn IsNot Nothing Then
-            Try
-                _accessAddIn.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, {})
-            Catch ex As NotImplementedException
-                ' GC.WaitForFullGCComplete, after the application is let go.
-            End Try
-        End If
+        _accessAddIn?.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, {})
         _application?.Quit()
         Instance.SetValue(Nothing, _previousInstance)
         CodeContext.Office.ThisApplication = _previousApplication
@@ -72,5 +66,21 @@ Public Class OfficeApplicationTests
                       "Public Property Get Since() As Date", "Public Property Let Since(rData As Date)"},
                      lines.Where(Function(l) l.StartsWith("Public Property")))
         Assert.Contains("    Set Recordset = CurrentDb.OpenRecordset(""Customers"", dbOpenDynaset)", lines)
+    End Sub
+
+    <Fact>
+    Public Sub Access_ClosingTheEditor_DisconnectsTheAccessAddInToItsEnd()
+        Start("Access", <Access Name="Shop.accdb"/>)
+        File.WriteAllText(AppSettings.TraceClosingFileFlag(), "")
+        Try
+            Editor.Stop() ' as the host closes: the add-in, then the Access add-in
+            _accessAddIn.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, {})
+            _accessAddIn = Nothing
+        Finally
+            File.Delete(AppSettings.TraceClosingFileFlag())
+        End Try
+
+        Assert.Null(AccessConnect.AccessApplication)
+        Assert.EndsWith("AccessConnect.OnDisconnection ended", File.ReadLines(AppSettings.TraceClosingFile()).Last())
     End Sub
 End Class
