@@ -5,6 +5,7 @@
 set -eo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
+export CI=${CI:-true} # as in CI: the error report (stubs/ExceptionManager.vb) shows no dialog that waits for a user
 for p in stubs/Host/VbeHost.vbproj stubs/InstallHost/InstallHost.csproj tests/*/*.vbproj tests/*/*.csproj; do
     dotnet build "$p" -nologo -v q -clp:ErrorsOnly
 done

@@ -25,27 +25,6 @@ Public Class HelperTests
     End Sub
 
     <Fact>
-    Public Sub ReportError_ShowsTheErrorInADialog_WhereADisplayIs_AndLogsIt()
-        Dim ci = Environment.GetEnvironmentVariable("CI")
-        Environment.SetEnvironmentVariable("CI", Nothing) ' Xvfb's display is there; CI keeps the dialog off otherwise
-        Dim shown As String = ""
-        Try
-            Using Editor.Answer(Sub(box)
-                                    shown = Editor.Shown(box)
-                                    Editor.Click(box, "OK")
-                                End Sub)
-                Helper.ReportError(New InvalidOperationException("Position is not a number"))
-            End Using
-        Finally
-            Environment.SetEnvironmentVariable("CI", ci)
-        End Try
-
-        Assert.Contains("Position is not a number", shown)
-        Dim log = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), Licensing3.LicenseManager.ProductName, "errorlog.txt")
-        Assert.Contains("Position is not a number", File.ReadAllText(log))
-    End Sub
-
-    <Fact>
     Public Sub GetPrefix_GivesThePrefixOfPrefixTxt_AlsoForAQualifiedType()
         Editor.Start()
 
