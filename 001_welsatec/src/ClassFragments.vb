@@ -148,8 +148,9 @@ Friend Class ClassFragments
     ''' <summary>
     ''' The snippet items of a folder: a FragmentCode item for each *.vba file, by name, and unless
     ''' onlyFiles is set a FragmentFolder item for each subfolder (filled when it opens).
-    ''' SharedHidden and Subsystems are left out. An item whose fragment needs several markers
-    ''' bound gets "...", one that binds one marker to an existing variable gets a submenu.
+    ''' SharedHidden and Subsystems are left out. A click inserts the snippet, its markers bound as
+    ''' the insertion binds them; one whose fragment needs several markers bound gets "..." (they
+    ''' are bound in the Insert Snippet dialog).
     ''' </summary>
     Friend Shared Function ReflectFragments(folder As DirectoryInfo, className As String, classVariable As Variable,
                                             library As String, onlyFiles As Boolean) As List(Of ToolStripItem)
@@ -180,16 +181,7 @@ Friend Class ClassFragments
         Dim button As New CommandBarButtonInsertFragment With {.FileFragment = fragmentFile, .MenuItem = item}
         If Not String.IsNullOrEmpty(library) Then button.Library = library
         button.CodeFragment = button.LoadFragmentFromFile
-        Dim needsSubmenu As Boolean
-        If button.MenuItemNeedEllipsis(needsSubmenu) Then
-            If Not item.Text.EndsWith("...") Then item.Text &= "..."
-        ElseIf needsSubmenu Then
-            item.FragmentNeedsSubmenu = True
-            item.DropDownItems.Add(New ToolStripSeparator)
-            item.FragmentCodeBuilder = button.FragmentCodeBuilder
-            item.Fragment = button.CodeFragment
-            item.Type = MenuItem.MenuItemType.FragmentsGroup
-        End If
+        If button.MenuItemNeedEllipsis() AndAlso Not item.Text.EndsWith("...") Then item.Text &= "..."
         Return item
     End Function
 

@@ -1,5 +1,5 @@
 <ToolTipText:Loops over the characters of a string>
-Dim i As Long
-For i = 1 To Len(<String>)
-    Debug.Print Mid$(<String>, i, 1)<cursor>
-Next i
+Dim @GetPrefix(Long)Position As Long
+For @GetPrefix(Long)Position = 1 To Len(<String:Text>)
+    Debug.Print Mid$(<String:Text>, @GetPrefix(Long)Position, 1)<cursor>
+Next @GetPrefix(Long)Position
