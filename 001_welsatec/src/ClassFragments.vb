@@ -276,7 +276,8 @@ Friend Class ClassFragments
 
     ''' <summary>
     ''' Starts the snippet editor (vbafragmenteditor.exe beside the add-in) on a folder of the
-    ''' library, created when missing, with the selected code as the new snippet's text.
+    ''' library, created when missing, with the selected code as the new snippet's text (its quotes
+    ''' and line breaks written as CommandBarButtonAddFragment writes them).
     ''' </summary>
     Friend Shared Sub AddFragment(folderOrClassName As String, isClassName As Boolean)
         Dim folder As String = TargetFolder(folderOrClassName, isClassName)
@@ -288,7 +289,7 @@ Friend Class ClassFragments
             If CodeContext.CodeContext.HasCurrentModule AndAlso CurrentModule.HasSelectedLines Then
                 text = CodeContext.SelectedLines.SelectedText
             End If
-            If text.Length > 0 Then arguments &= " /text """ & text.Replace("""", """""").Replace(vbCrLf, "[vbCrLf]") & """"
+            If text.Length > 0 Then arguments &= " /text """ & Regex.Replace(text, "(\\*)""", "$1$1\""").Replace(vbCrLf, "[vbCrLf]") & """"
             Process.Start(New ProcessStartInfo(editor, arguments) With {.UseShellExecute = False})
         Catch ex As Exception
             MessageBox.Show("The snippet editor '" & editor & "' could not be started: " & ex.Message, AppSettings.AppTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)

@@ -578,9 +578,15 @@ Friend Module Helper
     ''' <summary>
     ''' The fragments folder of a menu control: FragmentsFolder, then the captions from the root
     ''' menu down to the control ("VBA Code\VBA\Strings"). A popup with a FragmentFolder stands
-    ''' for that folder under FragmentsFolder.
+    ''' for that folder under FragmentsFolder. A button (Add Snippet, Open Library) stands for the
+    ''' folder of its menu when the library has that folder, else for the library's root.
     ''' </summary>
     Friend Function CommandBarControlPath(control As CommandBarControl) As String
+        If TypeOf control Is CommandBarButton OrElse TypeOf control.Inherited Is CommandBarButton Then
+            Dim menu As CommandBarControl = TryCast(control.Parent, CommandBarControl)
+            Dim menuFolder As String = If(menu Is Nothing, Nothing, CommandBarControlPath(menu))
+            Return If(menuFolder IsNot Nothing AndAlso Directory.Exists(menuFolder), menuFolder, AppSettings.FragmentsFolder)
+        End If
         Dim parts As New List(Of String)
         Dim current As Object = control
         While TypeOf current Is CommandBarControl
