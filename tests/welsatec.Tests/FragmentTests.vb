@@ -1,7 +1,7 @@
 Imports System.Reflection
 
 ' The code library (fragments) and the Learn VBA pane: fragments inserted as their menu items insert them
-' (ClassFragments.InsertFragmentCode), and a lesson module imported from the pane.
+' (ClassFragments.InsertFragmentCode) or from the Library menu, a snippet added, and a lesson module imported from the pane.
 Public Class FragmentTests
     Implements IDisposable
 
@@ -86,22 +86,70 @@ Public Class FragmentTests
         End Try
     End Sub
 
-    ' The library's Create Dictionary assigns its Dictionary itself: the declaration adds no default instance.
+    ' Library > VBA > String > Loop Characters on an empty line: its string marker is bound (a new String, declared), and
+    ' its counter is named by the command the fragment calls (@GetPrefix(Long)).
     <Fact>
-    Public Sub FragmentThatCreatesItsObject_DeclaresTheVariable_WithoutASecondNew()
+    Public Sub LibraryFragment_GoesInAtTheCaret_ItsMarkerBound_AndItsCounterNamedByGetPrefix()
         Dim cm = Editor.Start(Code)
-        Menus.CaretAndCodeMenu(2, 5)
-        Dim file = Path.Combine(AppSettings.FragmentsFolder, "Scripting", "Create Dictionary.vba")
-        Dim item As New MenuItem("Create Dictionary") With {.Type = MenuItem.MenuItemType.FragmentCode, .FragmentFile = file}
+        Editor.Caret(2, 5)
 
+        Item("Code", "Library", "VBA", "String", "Loop Characters").PerformClick()
+
+        Assert.Equal({"Sub Main()", "    Dim strText As String: strText = ", "    Dim lngPosition As Long", "    For lngPosition = 1 To Len(strText)",
+                      "        Debug.Print Mid$(strText, lngPosition, 1)", "    Next lngPosition", "    ", "End Sub", ""}, Lines(cm))
+    End Sub
+
+    ' Create Dictionary adds the reference it needs (<reference Scripting>) as it goes in, so no binding is asked (were it
+    ' asked, late binding is answered); it assigns its Dictionary itself: the declaration adds no default instance.
+    <Fact>
+    Public Sub CreateDictionary_FromTheLibraryMenu_AddsTheScriptingReference_AndCreatesTheDictionaryOnce()
+        Dim cm = Editor.Start(Code)
+        Editor.Caret(2, 5)
+        Dim ask = Preferences.PreferenceIsTrue(Preferences.ChoseEarlyLateBinding)
+        Preferences.SetPreference(Preferences.ChoseEarlyLateBinding, True)
         Try
-            Call New ClassFragments().InsertCode(file, item)
+            Using Editor.Answer(Sub(box) Editor.Click(box, "Late Binding"))
+                Editor.AsInTheEditor(Sub() Item("Code", "Library", "Scripting", "Create Dictionary").PerformClick())
+            End Using
         Finally
-            ' Early binding marked the shared Scripting library referenced, for every project after this one too.
-            CodeContext.Office.GetLibraryExt("Scripting").IsReferenced = False
+            Preferences.SetPreference(Preferences.ChoseEarlyLateBinding, ask)
+            Automation.LateBindings.Clear()
         End Try
 
+        Assert.Equal("Scripting", Editor.Vbe.ActiveVBProject.References.Item("Scripting").Name)
         Assert.Equal({"Sub Main()", "    Dim dict As Scripting.Dictionary", "    Set dict = New Scripting.Dictionary"}, Lines(cm).Take(3))
         Assert.Single(Lines(cm), Function(l) l.Contains("New Scripting.Dictionary"))
     End Sub
+
+    ' Library Folder > Add Snippet... starts the snippet editor on the library's own folder with the selected lines, as the
+    ' editor receives them (its name is asked there).
+    <Fact>
+    Public Sub AddSnippet_StartsTheSnippetEditor_OnTheLibraryFolder_WithTheSelectedLines()
+        Editor.Start(String.Join(vbCrLf, "Sub Main()", "    MsgBox ""Hi""", "    Beep", "End Sub", ""))
+        Editor.Vbe.ActiveCodePane.SetSelection(2, 1, 3, 9)
+
+        Item("Code", "Library Folder", "Add Snippet...").PerformClick()
+
+        Assert.Equal({"/folder", AppSettings.FragmentsFolder, "/text", "    MsgBox ""Hi""[vbCrLf]    Beep"}, SnippetEditorArguments())
+    End Sub
+
+    ' The arguments of the snippet editor this process started, as the system hands them to it; the editor is then closed.
+    Private Shared Function SnippetEditorArguments() As String()
+        Dim parent = "PPid:" & vbTab & Diagnostics.Process.GetCurrentProcess().Id
+        Dim until = DateTime.Now.AddSeconds(10)
+        Do
+            For Each folder In Directory.GetDirectories("/proc")
+                Try
+                    Dim argv = File.ReadAllText(Path.Combine(folder, "cmdline")).Split(ChrW(0))
+                    Dim program = Array.FindIndex(argv, Function(a) a.EndsWith("vbafragmenteditor.exe"))
+                    If program < 0 OrElse Not File.ReadAllLines(Path.Combine(folder, "status")).Contains(parent) Then Continue For
+                    Diagnostics.Process.GetProcessById(CInt(Path.GetFileName(folder))).Kill()
+                    Return argv.Skip(program + 1).Where(Function(a) a <> "").ToArray()
+                Catch ex As IOException ' a process that ended meanwhile
+                End Try
+            Next
+            Threading.Thread.Sleep(100)
+        Loop While DateTime.Now < until
+        Return Nothing
+    End Function
 End Class
