@@ -148,8 +148,9 @@ Friend Class ClassFragments
     ''' <summary>
     ''' The snippet items of a folder: a FragmentCode item for each *.vba file, by name, and unless
     ''' onlyFiles is set a FragmentFolder item for each subfolder (filled when it opens).
-    ''' SharedHidden and Subsystems are left out. An item whose fragment needs several markers
-    ''' bound gets "...", one that binds one marker to an existing variable gets a submenu.
+    ''' SharedHidden and Subsystems are left out. A click inserts the snippet, its markers bound as
+    ''' the insertion binds them; one whose fragment needs several markers bound gets "..." (they
+    ''' are bound in the Insert Snippet dialog).
     ''' </summary>
     Friend Shared Function ReflectFragments(folder As DirectoryInfo, className As String, classVariable As Variable,
                                             library As String, onlyFiles As Boolean) As List(Of ToolStripItem)
@@ -180,16 +181,7 @@ Friend Class ClassFragments
         Dim button As New CommandBarButtonInsertFragment With {.FileFragment = fragmentFile, .MenuItem = item}
         If Not String.IsNullOrEmpty(library) Then button.Library = library
         button.CodeFragment = button.LoadFragmentFromFile
-        Dim needsSubmenu As Boolean
-        If button.MenuItemNeedEllipsis(needsSubmenu) Then
-            If Not item.Text.EndsWith("...") Then item.Text &= "..."
-        ElseIf needsSubmenu Then
-            item.FragmentNeedsSubmenu = True
-            item.DropDownItems.Add(New ToolStripSeparator)
-            item.FragmentCodeBuilder = button.FragmentCodeBuilder
-            item.Fragment = button.CodeFragment
-            item.Type = MenuItem.MenuItemType.FragmentsGroup
-        End If
+        If button.MenuItemNeedEllipsis() AndAlso Not item.Text.EndsWith("...") Then item.Text &= "..."
         Return item
     End Function
 
@@ -284,7 +276,8 @@ Friend Class ClassFragments
 
     ''' <summary>
     ''' Starts the snippet editor (vbafragmenteditor.exe beside the add-in) on a folder of the
-    ''' library, created when missing, with the selected code as the new snippet's text.
+    ''' library, created when missing, with the selected code as the new snippet's text (its quotes
+    ''' and line breaks written as CommandBarButtonAddFragment writes them).
     ''' </summary>
     Friend Shared Sub AddFragment(folderOrClassName As String, isClassName As Boolean)
         Dim folder As String = TargetFolder(folderOrClassName, isClassName)
@@ -296,7 +289,7 @@ Friend Class ClassFragments
             If CodeContext.CodeContext.HasCurrentModule AndAlso CurrentModule.HasSelectedLines Then
                 text = CodeContext.SelectedLines.SelectedText
             End If
-            If text.Length > 0 Then arguments &= " /text """ & text.Replace("""", """""").Replace(vbCrLf, "[vbCrLf]") & """"
+            If text.Length > 0 Then arguments &= " /text """ & Regex.Replace(text, "(\\*)""", "$1$1\""").Replace(vbCrLf, "[vbCrLf]") & """"
             Process.Start(New ProcessStartInfo(editor, arguments) With {.UseShellExecute = False})
         Catch ex As Exception
             MessageBox.Show("The snippet editor '" & editor & "' could not be started: " & ex.Message, AppSettings.AppTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
