@@ -160,10 +160,12 @@ Namespace Microsoft.Vbe.Interop
             Return ItemOf(index, Function(p) p.Name)
         End Function
 
-        ''' <summary>Opens a new project (the host's part: a document or add-in being loaded). The first becomes active.</summary>
-        Public Function Add(Optional Name As String = "VBAProject", Optional FileName As String = "") As VBProject
+        ''' <summary>Opens a new project (the host's part: a document or add-in being loaded). The first becomes active.
+        ''' load puts in what the project holds as it opens (a document's modules), before the sinks hear of it.</summary>
+        Public Function Add(Optional Name As String = "VBAProject", Optional FileName As String = "", Optional load As Action(Of VBProject) = Nothing) As VBProject
             Dim project As New VBProject(Me, Name, FileName)
             Items.Add(project)
+            load?.Invoke(project)
             For Each sink In _sinks.ToList()
                 sink.ItemAdded(project)
             Next

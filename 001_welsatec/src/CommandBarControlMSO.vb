@@ -54,14 +54,16 @@ Friend Class CommandBarControlMSO
             Case "cbb"
                 Inherited = Helper.Construct(Of CommandBarControlMSO, CommandBarButtonMSO)(Me)
             Case "QuickMenu"
-                AppToolbar.QuickMenu?.CreateButton(parent.OfficeCommandBar, Caption, ToolTipText)
+                CreateOfficeButton()
+                If OfficeButton IsNot Nothing Then AppToolbar.QuickMenu?.SetButton(OfficeButton)
+                AppToolbar.ToolbarButtons.Add(Me)
         End Select
         If Inherited IsNot Nothing Then
             Inherited.GetType.InvokeMember("Parse", BindingFlags.InvokeMethod Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance,
                                            Nothing, Inherited, New Object() {element})
             Caption = Inherited.Caption
             Style = Inherited.Style
-            If TypeOf Inherited Is CommandBarButtonMSO OrElse TypeOf Inherited Is CommandBarButtonMenuExternal Then AppToolbar.ToolbarButtons.Add(Inherited)
+            AppToolbar.ToolbarButtons.Add(Inherited)
         End If
     End Sub
 
@@ -87,7 +89,7 @@ Friend Class CommandBarControlMSO
         End If
         Dim bar As Microsoft.Office.Core.CommandBar = DirectCast(Parent, CommandBar).OfficeCommandBar
         _officeButton = DirectCast(bar.Controls.Add(Microsoft.Office.Core.MsoControlType.msoControlButton, , , , True), Microsoft.Office.Core.CommandBarButton)
-        _officeButton.Caption = Caption
+        _officeButton.Caption = Localizer.Instance.LocalizeToolbarCaption(Caption)
         _officeButton.Style = CType(CInt(Style), Microsoft.Office.Core.MsoButtonStyle)
         If Not String.IsNullOrEmpty(ToolTipText) Then _officeButton.TooltipText = ToolTipText
         If Image IsNot Nothing Then

@@ -83,9 +83,11 @@ Public Class Connect
         End Try
     End Sub
 
-    ''' <summary>A project opened without modules gets one, when the preference says so.</summary>
+    ''' <summary>A project opened without a standard or class module (a document's project still holds its
+    ''' document modules) gets one, when the preference says so.</summary>
     Private Shared Sub ProjectAdded(sender As Object, e As DispatcherEventArgs(Of VBProject))
-        If Preferences.PreferenceIsTrue(Preferences.AddModuleOnOpenIfNonePresent) AndAlso e.Item.VBComponents.Count = 0 Then
+        If Preferences.PreferenceIsTrue(Preferences.AddModuleOnOpenIfNonePresent) AndAlso Not e.Item.VBComponents.Cast(Of VBComponent).Any(
+            Function(c) c.Type = vbext_ComponentType.vbext_ct_StdModule OrElse c.Type = vbext_ComponentType.vbext_ct_ClassModule) Then
             e.Item.VBComponents.Add(vbext_ComponentType.vbext_ct_StdModule)
         End If
     End Sub

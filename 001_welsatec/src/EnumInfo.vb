@@ -122,6 +122,35 @@ Public Class EnumInfo
     End Function
 
     ''' <summary>
+    ''' Select Case expression with a Case for each member, the caret in the first: one Case listing
+    ''' them all with singleCase; each assigning returnTo (the function's name) unless it is
+    ''' Nothing; each on one line with compact; and a Case Else holding caseElseCode unless Nothing.
+    ''' </summary>
+    Public Function CreateSelectCase(expression As String, singleCase As Boolean, returnTo As String, compact As Boolean, caseElseCode As String) As List(Of String)
+        Dim lines As New List(Of String) From {"Select Case " & expression}
+        Dim cases = If(singleCase, New List(Of String) From {String.Join(", ", MemberNames())}, MemberNames())
+        For Each caseList In cases
+            Dim body = If(returnTo Is Nothing, "", returnTo & " = ") & If(lines.Count = 1, "<cursor>", "")
+            If compact Then
+                lines.Add(vbTab & "Case " & caseList & ": " & body)
+            Else
+                lines.Add(vbTab & "Case " & caseList)
+                lines.Add(vbTab & vbTab & body)
+            End If
+        Next
+        If caseElseCode IsNot Nothing Then
+            If compact Then
+                lines.Add(vbTab & "Case Else: " & caseElseCode)
+            Else
+                lines.Add(vbTab & "Case Else")
+                lines.Add(vbTab & vbTab & caseElseCode)
+            End If
+        End If
+        lines.Add("End Select")
+        Return lines
+    End Function
+
+    ''' <summary>
     ''' A loop over the values of the enum: from [_First] to [_Last] when the enum has them, else
     ''' over an array of its members. The cursor is placed in the loop body.
     ''' </summary>

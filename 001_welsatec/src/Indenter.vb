@@ -75,7 +75,10 @@ Friend Class Indenter
 
     Private Shared Sub IndentLines(cm As CodeModule, firstLine As Integer, lastLine As Integer, useSpaces As Boolean)
         If lastLine < firstLine Then Exit Sub
-        Dim indented = IndentCode(cm.Lines(firstLine, lastLine - firstLine + 1), useSpaces)
+        Dim source As String = cm.Lines(firstLine, lastLine - firstLine + 1)
+        Dim indented = IndentCode(source, useSpaces)
+        ' With the indenttest.txt flag each indenting becomes a unit test of IndentCode.
+        If AppSettings.GenerateIndentTests Then Call New IndenterTestGenerator With {.SourceCode = source, .ExpectedCodeLines = IndentCode(source, False)}.CreateUnitTest()
         For i As Integer = 0 To indented.Length - 1
             If firstLine + i > lastLine Then Exit For
             If cm.Lines(firstLine + i, 1) <> indented(i) Then cm.ReplaceLine(firstLine + i, indented(i))

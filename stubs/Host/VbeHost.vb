@@ -105,8 +105,10 @@ Class EditorForm
 
     ''' <summary>Opens the VBA project of a document: its document modules (ThisWorkbook, Sheet1 ...), the host's library.</summary>
     Private Sub OpenProject(appName As String, document As OfficeApps.OfficeDocument)
-        Dim project = _vbe.VBProjects.Add(document.ProjectName, document.FullName)
-        document.VBProject = project
+        document.VBProject = _vbe.VBProjects.Add(document.ProjectName, document.FullName, Sub(project) LoadProject(appName, document, project))
+    End Sub
+
+    Private Shared Sub LoadProject(appName As String, document As OfficeApps.OfficeDocument, project As VBProject)
         Dim library As Object() = Nothing
         If HostLibraries.TryGetValue(appName, library) Then
             project.References.AddBuiltIn(CStr(library(0)), CStr(library(1)), CInt(library(2)), CInt(library(3)), "")
