@@ -5,7 +5,7 @@ Imports Microsoft.Vbe.Interop
 Public Class MenuButtonTests
     Implements IDisposable
 
-    Private Shared ReadOnly Code As String = String.Join(vbCrLf,
+    Friend Shared ReadOnly Code As String = String.Join(vbCrLf,
         "Sub Main()",
         "    Dim total As Long",
         "    Dim items As Collection",
@@ -19,7 +19,7 @@ Public Class MenuButtonTests
     End Sub
 
     ''' <summary>The editor holding Code, the caret on the empty line of Main.</summary>
-    Private Shared Function StartInMain() As CodeModule
+    Friend Shared Function StartInMain() As CodeModule
         Dim cm = Editor.Start(Code)
         Editor.Caret(5, 5)
         Return cm
