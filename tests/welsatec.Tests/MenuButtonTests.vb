@@ -133,7 +133,8 @@ Public Class MenuButtonTests
 
         Item("Code", "Insert", "MsgBox").PerformClick()
 
-        Assert.Equal({"    Dim answer As VbMsgBoxResult", "    answer = MsgBox()", "End Sub"}, Lines(cm, 5, 3))
+        ' MsgBox's optional arguments make the call name its arguments (preference ExplicitArguments).
+        Assert.Equal({"    Dim answer As VbMsgBoxResult", "    answer = MsgBox(Prompt:=)", "End Sub"}, Lines(cm, 5, 3))
     End Sub
 
     ''' <summary>Clicks Class Module..., types the name into the name box and clicks OK; a name to be refused shows a
