@@ -92,11 +92,12 @@ Public Class LicenseDialogTests
     End Sub
 
     <Fact>
-    Public Sub LicenseDialog_FromTheMenu_RefusesAKeyOfNoKnownKind_AndReportsTheBillingsRefusal()
+    Public Sub LicenseDialog_FromTheMenu_AdvisesOnAnOldKey_RefusesAKeyOfNoKnownKind_AndReportsTheBillingsRefusal()
         Editor.Start()
+        Dim licence = Licensing3.LicenseManager.License
         Dim messages As New List(Of String)
         Editor.Answer(Sub(dialog)
-                          For Each key In {"xyz_123", "sub_1NoSuchSubscription#1"}
+                          For Each key In {"BAA12345", "xyz_123", "sub_1NoSuchSubscription#1"}
                               Editor.Answer(Sub(refusal)
                                                 messages.Add(Editor.Shown(refusal))
                                                 Editor.Click(refusal, "OK")
@@ -110,8 +111,9 @@ Public Class LicenseDialogTests
         Menus.Item("Code", "Help", "License...").PerformClick()
 
         Dim product = Licensing3.LicenseManager.ProductName & ": "
-        Assert.Equal(product & "Unknown key, please contact support.", messages(0))
-        Assert.StartsWith(product & "No such object", messages(1))
-        Assert.IsType(Of Licensing3.TrialLicense)(Licensing3.LicenseManager.License)
+        Assert.Equal(": Version 11 uses a new licensing system. " & vbCrLf & "Please contact us for a new license and supply license email or other reference", messages(0))
+        Assert.Equal(": Unknown key, please contact support.", messages(1))
+        Assert.StartsWith(product & "No such object", messages(2))
+        Assert.Same(licence, Licensing3.LicenseManager.License)
     End Sub
 End Class
