@@ -3,7 +3,8 @@
 '   <Excel><Workbook Name="Book1.xlsm"><Worksheet Name="Data" CodeName="Sheet1"><Cell Address="A1" Value="Id"/>
 '     <ListObject Name="tblData" Range="A1:B3"/></Worksheet><Name Name="Total" RefersTo="=Data!$B$3"/></Workbook></Excel>
 ' Application.InputBox (Type 8 asks for a range address and gives the Range), Application.MacroOptions (a macro's
-' shortcut key and description kept) and Workbooks.Add (the editor opens the new workbook's project).
+' shortcut key and description kept), Workbooks.Add (the editor opens the new workbook's project) and a sheet's
+' OLEObjects.Add (an ActiveX control placed on the sheet).
 Imports System.Text.RegularExpressions
 Imports System.Xml.Linq
 
@@ -48,7 +49,7 @@ Namespace OfficeApps.Excel
 
         Public ReadOnly Property ActiveSheet As Worksheet
             Get
-                Return If(ActiveWorkbook Is Nothing OrElse ActiveWorkbook.Worksheets.Count = 0, Nothing, ActiveWorkbook.Worksheets(1))
+                Return ActiveWorkbook?.ActiveSheet
             End Get
         End Property
 
@@ -157,6 +158,12 @@ Namespace OfficeApps.Excel
             End Get
         End Property
 
+        Public ReadOnly Property ActiveSheet As Worksheet
+            Get
+                Return If(Worksheets.Count = 0, Nothing, Worksheets(1))
+            End Get
+        End Property
+
         Public Overrides Function DocumentModules() As List(Of DocumentModule)
             Dim modules As New List(Of DocumentModule) From {New DocumentModule(CodeName, "Name", Name, "FullName", FullName, "Path", Path)}
             For Each sheet As Worksheet In Worksheets
@@ -177,6 +184,7 @@ Namespace OfficeApps.Excel
             Name = OfficeApplication.Attr(element, "Name", "Sheet" & index)
             CodeName = OfficeApplication.Attr(element, "CodeName", "Sheet" & index)
             ListObjects = New OfficeCollection(Of ListObject) With {.Parent = Me}
+            OLEObjects = New OLEObjects With {.Parent = Me}
             For Each cell In element.Elements("Cell")
                 Dim r = Range(OfficeApplication.Attr(cell, "Address"))
                 r.Value = OfficeApplication.Attr(cell, "Value")
@@ -189,6 +197,7 @@ Namespace OfficeApps.Excel
         Public ReadOnly Property CodeName As String
         Public ReadOnly Property Index As Integer
         Public ReadOnly Property ListObjects As OfficeCollection(Of ListObject)
+        Public ReadOnly Property OLEObjects As OLEObjects
 
         ''' <summary>A range by address ("A1", "$A$1:$C$4", "A:A" not supported).</summary>
         Public Function Range(Cell1 As Object, Optional Cell2 As Object = Nothing) As Range
@@ -356,6 +365,30 @@ Namespace OfficeApps.Excel
         Inherits OfficeItem
 
         Public Property Range As Range
+    End Class
+
+    Public Class OLEObjects
+        Inherits OfficeCollection(Of OLEObject)
+
+        ''' <summary>Places an MSForms control ("Forms.CommandButton.1") on the sheet: CommandButton1, CommandButton2 ...</summary>
+        Public Function Add(Optional ClassType As Object = Nothing) As OLEObject
+            Dim name = CStr(ClassType).Split("."c)(1) & (Count + 1)
+            Return Append(New OLEObject With {.Parent = Parent, .ProgID = CStr(ClassType), .Name = name, .Caption = name})
+        End Function
+    End Class
+
+    ''' <summary>An ActiveX control on a sheet; it is its own Object, the MSForms control with its caption.</summary>
+    Public Class OLEObject
+        Inherits OfficeItem
+
+        Public Property ProgID As String
+        Public Property Caption As String
+
+        Public ReadOnly Property [Object] As OLEObject
+            Get
+                Return Me
+            End Get
+        End Property
     End Class
 
 End Namespace

@@ -146,7 +146,7 @@ Friend Class ExcelApplicationExt
 
     ''' <summary>
     ''' The macro goes into the store's module (a new workbook is added first); its shortcut and description are
-    ''' Excel's macro options.
+    ''' Excel's macro options; a button name puts a button that runs it on the workbook's active sheet.
     ''' </summary>
     Friend Overrides Sub CreateMacro(macroCreator As MacroCreator, macroName As String, macroStore As String, macroHotKey As String, macroDescription As String, macroModifierKeys As List(Of System.Windows.Forms.Keys), Optional buttonName As String = Nothing)
         Dim vbProject As VBProject = Nothing
@@ -169,9 +169,22 @@ Friend Class ExcelApplicationExt
             If Not String.IsNullOrEmpty(macroHotKey) OrElse Not String.IsNullOrEmpty(macroDescription) Then
                 Application.MacroOptions(Macro:="'" & workbook & "'!" & macroName, Description:=macroDescription, ShortcutKey:=macroHotKey)
             End If
+            If Not String.IsNullOrEmpty(buttonName) Then AddSheetButton(buttonName, macroName, DocumentCollection(workbook).ActiveSheet, vbProject)
         Catch ex As Exception
             Helper.ReportError(ex, "There was an error in WelsaTec. This may be due to a programming bug.", "", "The action you requested was not performed.", "")
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Word's document button in Excel: a CommandButton on the sheet, whose Click handler in the sheet's module runs
+    ''' the macro.
+    ''' </summary>
+    Private Sub AddSheetButton(buttonName As String, macroName As String, sheet As Object, project As VBProject)
+        Dim button As Object = sheet.OLEObjects.Add(ClassType:="Forms.CommandButton.1")
+        button.Object.Caption = buttonName
+        button.Name = NormalizeButtonName(buttonName)
+        project.VBComponents.Item(CStr(sheet.CodeName)).CodeModule.AddFromString(
+            "Private Sub " & button.Name & "_Click()" & Environment.NewLine & "   " & macroName & Environment.NewLine & "End Sub")
     End Sub
 
     ''' <summary>The file name (the ListVBProject key) of the workbook a store names.</summary>

@@ -26,10 +26,17 @@ Public Class MacroTests
         Instance.SetValue(Nothing, Nothing)
         CodeContext.Office.ThisApplication = Nothing
         Dim cm = Editor.Start(code, appName)
-        ' The documents' projects as the host opens them; the editor's project is the active document's.
+        ' The documents' projects with their document modules as the host opens them; the editor's project is the active document's.
         For Each document In _application.CodeDocuments()
             document.VBProject = If(document Is _application.ActiveCodeDocument, Editor.Vbe.ActiveVBProject, Editor.Vbe.VBProjects.Add(document.ProjectName))
             document.VBProject.FileName = document.FullName
+            For Each docModule In document.DocumentModules()
+                Dim component = DirectCast(document.VBProject, VBProject).VBComponents.Add(vbext_ComponentType.vbext_ct_Document)
+                component.Name = docModule.CodeName
+                For Each prop In docModule.Properties
+                    component.Properties.Add(prop.Key, prop.Value)
+                Next
+            Next
         Next
         Instance.SetValue(Nothing, Nothing)
         Editor.AsInTheEditor(Sub() CodeContext.Office.ThisApplication = ApplicationExt.GetInstance())
@@ -65,12 +72,13 @@ Public Class MacroTests
     End Sub
 
     <Fact>
-    Public Sub MacroCreator_Word_RefusesAnIllegalName_ThenWritesTheMacroIntoTheDocument_AndBindsItsKeyThere()
+    Public Sub MacroCreator_Word_RefusesAnIllegalName_ThenWritesTheMacroIntoTheDocument_BindsItsKeyThere_AndAddsItsButton()
         Start("Word", <Word><Document Name="Report.docm"/></Word>)
         AnswerMacroCreator("Grand Total", Sub(d)
                                               d.TextBoxName.Text = "Totals"
                                               d.TextBoxDescription.Text = "Sums the columns"
                                               KeyDown(d.TextBoxKey, Keys.Control Or Keys.Shift Or Keys.K)
+                                              d.TextBoxButton.Text = "Sum up"
                                           End Sub)
 
         Item("Code", "Builders", "Macro Creator...").PerformClick()
@@ -78,17 +86,23 @@ Public Class MacroTests
         Assert.Equal(("Normal Template|This Document|New Document", "This Document", "Macro Creator: Name is not valid!", True, ""), Offered())
         Assert.Equal(String.Join(vbCrLf, "Sub Totals()", "'", "' Totals Macro", "' Sums the columns", "'", "' Keyboard Shortcut: Ctrl+Shift+K", "'", vbTab, "End Sub"),
                      Editor.Text(Editor.Vbe.ActiveVBProject.VBComponents.Item("Module1").CodeModule))
-        Dim binding = Assert.Single(DirectCast(_application, OfficeApps.Word.Application).Documents("Report.docm").KeyBindings.Cast(Of OfficeApps.Word.KeyBinding)())
+        Dim document = DirectCast(_application, OfficeApps.Word.Application).Documents("Report.docm")
+        Dim binding = Assert.Single(document.KeyBindings.Cast(Of OfficeApps.Word.KeyBinding)())
         Assert.Equal(("Totals", 512 + 256 + AscW("K"c)), (binding.Command, binding.KeyCode))
+        Dim button = Assert.Single(document.InlineShapes.Cast(Of OfficeApps.Word.InlineShape)()).OLEFormat.Object
+        Assert.Equal(("Sum up", "btnSum_Up"), (button.Caption, button.Name))
+        Assert.Equal(String.Join(vbCrLf, "Private Sub btnSum_Up_Click()", "   Totals", "End Sub"),
+                     Editor.Text(Editor.Vbe.ActiveVBProject.VBComponents.Item("ThisDocument").CodeModule))
     End Sub
 
     <Fact>
-    Public Sub MacroCreator_Excel_RefusesANameInUse_ThenWritesTheMacroIntoThisWorkbook_AndExcelKeepsItsShortcut()
+    Public Sub MacroCreator_Excel_RefusesANameInUse_ThenWritesTheMacroIntoThisWorkbook_ExcelKeepsItsShortcut_AndTheSheetItsButton()
         Const Code = "Sub Totals()" & vbCrLf & "End Sub"
         Dim cm = Start("Excel", <Excel><Workbook Name="Book1.xlsm"/></Excel>, Code)
         AnswerMacroCreator("Totals", Sub(d)
                                          d.TextBoxName.Text = "GrandTotals"
                                          d.TextBoxKey.Text = "k"
+                                         d.TextBoxButton.Text = "Total"
                                      End Sub)
 
         Item("Code", "Builders", "Macro Creator...").PerformClick()
@@ -96,7 +110,12 @@ Public Class MacroTests
         Assert.Equal(("Personal Macro Workbook|This Workbook|New Workbook", "This Workbook", "Macro Creator: Name already in use!", True, Code), Offered())
         Assert.Equal(Code & vbCrLf & String.Join(vbCrLf, "Sub GrandTotals()", "'", "' GrandTotals Macro", "'", "' Keyboard Shortcut: Ctrl+k", "'", vbTab, "End Sub"),
                      Editor.Text(cm))
-        Assert.Equal("'Book1.xlsm'!GrandTotals", DirectCast(_application, OfficeApps.Excel.Application).ShortcutKeys("k"))
+        Dim excel = DirectCast(_application, OfficeApps.Excel.Application)
+        Assert.Equal("'Book1.xlsm'!GrandTotals", excel.ShortcutKeys("k"))
+        Dim button = Assert.Single(excel.ActiveSheet.OLEObjects.Cast(Of OfficeApps.Excel.OLEObject)())
+        Assert.Equal(("Forms.CommandButton.1", "Total", "btnTotal"), (button.ProgID, button.Caption, button.Name))
+        Assert.Equal(String.Join(vbCrLf, "Private Sub btnTotal_Click()", "   GrandTotals", "End Sub"),
+                     Editor.Text(Editor.Vbe.ActiveVBProject.VBComponents.Item("Sheet1").CodeModule))
     End Sub
 
     Private _stores As String(), _store, _refused, _textAfterRefusal As String, _stillOpen As Boolean
