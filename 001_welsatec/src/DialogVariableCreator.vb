@@ -1,9 +1,9 @@
 Option Compare Text
 
 ''' <summary>
-''' Variable builder (OpenBuilder "variable"): name, type and scope. OK writes the declaration
-''' into the current line: a Dim (Public/Private at module level) on an empty line, one more
-''' variable on a declaration line, or an argument in a procedure's declaration.
+''' Variable builder (OpenBuilder "variable"): name, type and scope. OK writes the declaration:
+''' a Dim (Public/Private at module level) on an empty line, or on a line of its own above a line
+''' that holds code; on a procedure's declaration line, an argument.
 ''' </summary>
 Friend Class DialogVariableCreator
 
@@ -16,19 +16,37 @@ Friend Class DialogVariableCreator
     End Sub
 
     ''' <summary>
-    ''' The current line with the declaration; Nothing for an illegal name or outside a module.
+    ''' The current line with the declaration, or the declaration alone where it takes a line of
+    ''' its own; Nothing for an illegal name or outside a module.
     ''' </summary>
     Friend ReadOnly Property Code As String
         Get
             If Not DialogProcedureCreator.IsLegalName(TextBoxName.Text) Then Return Nothing
             Dim dataType As String = If(ComboBoxType.Text.Trim().Length = 0, "Variant", ComboBoxType.Text.Trim())
-            Return VariableDeclarer.DeclareVariable(dataType, RadioButtonPublic.Checked, RadioButtonPrivate.Checked, TextBoxName.Text.Trim())
+            Return VariableDeclarer.DeclareVariable(dataType, RadioButtonPublic.Checked, RadioButtonPrivate.Checked, TextBoxName.Text.Trim(), addToTop:=OwnLine)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The current line holds code other than a procedure's declaration.
+    ''' </summary>
+    Private ReadOnly Property OwnLine As Boolean
+        Get
+            Return CodeContext.CodeContext.HasCurrentModule AndAlso CurrentModule.HasCurrentLine AndAlso
+                Not CodeContext.CurrentLine.IsNewLine AndAlso Not CodeContext.CurrentLine.IsProcedureDeclarationLine
         End Get
     End Property
 
     Friend Sub InsertCode()
         Dim line As String = Code
-        If Not String.IsNullOrEmpty(line) Then CodeContext.CurrentLine.ReplaceLine(line)
+        If String.IsNullOrEmpty(line) Then Return
+        If OwnLine Then
+            Dim inserter As New CodeInserter With {.CodeBlock = New List(Of String) From {line}}
+            inserter.InsertAboveCodeLine()
+            inserter.Execute()
+        Else
+            CodeContext.CurrentLine.ReplaceLine(line)
+        End If
     End Sub
 
     Private Sub TextBoxName_TextChanged(sender As Object, e As EventArgs) Handles TextBoxName.TextChanged

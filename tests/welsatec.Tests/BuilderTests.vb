@@ -90,16 +90,22 @@ Public Class BuilderTests
     End Sub
 
     <Fact>
-    Public Sub VariableBuilder_DeclaresTheVariableOnTheCurrentLine()
+    Public Sub VariableBuilder_DeclaresTheVariableOnTheCurrentLine_OrOnALineOfItsOwnAboveACodeLine()
         Dim cm = StartInMain()
+        Dim fill As Action(Of DialogVariableCreator) = Sub(dialog)
+                                                           dialog.TextBoxName.Text = "count"
+                                                           dialog.ComboBoxType.Text = "Long"
+                                                       End Sub
 
-        Build(Of DialogVariableCreator)({"Code", "Builders", "Variable..."},
-                                        Sub(dialog)
-                                            dialog.TextBoxName.Text = "count"
-                                            dialog.ComboBoxType.Text = "Long"
-                                        End Sub)
+        Build({"Code", "Builders", "Variable..."}, fill)
 
         Assert.Equal("    Dim count As Long", cm.Lines(5, 1))
+
+        cm = Editor.Start(Code)
+        Editor.Caret(4, 10) ' in the middle of "Dim strName As String"
+        Build({"Code", "Builders", "Variable..."}, fill)
+
+        Assert.Equal({"Sub Main()", "    Dim count As Long", "    Dim strName As String", "    "}, Lines(cm).Skip(2).Take(4))
     End Sub
 
     <Fact>
@@ -180,7 +186,9 @@ Public Class BuilderTests
                                         dialog.TextBoxPrompt.Text = "Save?"
                                         dialog.TextBoxTitle.Text = "Shop"
                                         dialog.ComboBoxButtons.Text = "vbYesNo"
-                                        dialog.SelectedIcon = MessageBoxBuilder.MessageBox.vbIcon.vbQuestion
+                                        Editor.Answer(Sub(icons) DirectCast(icons, IconSelection).btnQuestion.PerformClick())
+                                        dialog.ButtonIcon.PerformClick()
+                                        Assert.True(dialog.Enabled, "the builder is enabled again after the icon picker")
                                     End Sub)
 
         Assert.Equal({"    Select Case MsgBox(""Save?"", vbYesNo + vbQuestion, ""Shop"")", "        Case vbYes", "", "        Case vbNo", "", "    End Select", "End Sub"},
@@ -251,20 +259,27 @@ Public Class BuilderTests
     End Sub
 
     <Fact>
-    Public Sub EnumBuilder_WithOneMember_CannotInsert()
-        StartInMain()
+    Public Sub EnumBuilder_FromTheMenu_InsertsOnceASecondMemberIsTypedOnANewLine()
+        Dim cm = Editor.Start(Code)
+        Editor.Caret(1, 16) ' in the declarations
+        Dim oneMemberCanInsert As Boolean = True
 
-        Using dialog As New Enumbuilder()
-            dialog.txtEnumName.Text = "Colour"
-            dialog.txtMembers.Text = "Red"
+        Build(Of Enumbuilder)({"Code", "Builders", "Enum..."},
+                              Sub(dialog)
+                                  dialog.txtEnumName.Text = "Colour"
+                                  dialog.txtMembers.Text = "Red"
+                                  oneMemberCanInsert = dialog.btnInsert.Enabled
+                                  dialog.txtMembers.AppendText(vbLf & "Green") ' Enter ends a line with LF in the text box here (Mono)
+                                  Assert.True(dialog.btnInsert.Enabled, "two members typed, OK enabled")
+                              End Sub)
 
-            Assert.False(dialog.btnInsert.Enabled)
-        End Using
+        Assert.False(oneMemberCanInsert)
+        Assert.Equal({"Option Explicit", "Enum Colour", "Red", "Green", "End Enum", ""}, Lines(cm).Take(6).Select(Function(l) l.Trim()))
     End Sub
 
 #Region "FormConstructor builders"
 
-    ''' <summary>The grid rows as the user types them: name, data type, control type.</summary>
+    ''' <summary>The grid rows as the user types them: name, data type, control type, Get/Set; each Required.</summary>
     Private Shared Sub FillIn(dialog As FormConstructor, name As String, ParamArray rows As String()())
         dialog.txtObjectName.Text = name
         For Each row In rows
@@ -275,7 +290,6 @@ Public Class BuilderTests
             dialog.grdControls.Rows(index).Cells(4).Value = If(row.Length > 3, row(3), "Get&Set")
             dialog.grdControls.Rows(index).Cells(5).Value = True
         Next
-        ClickOk(dialog, dialog.OK_Button)
     End Sub
 
     <Fact>
@@ -285,6 +299,7 @@ Public Class BuilderTests
 
         Using dialog As New FormConstructor(builder)
             FillIn(dialog, "Customer", {"Name", "String"}, {"Age", "Integer"})
+            ClickOk(dialog, dialog.OK_Button)
             Assert.Equal(DialogResult.OK, dialog.DialogResult)
             builder.Name = dialog.ObjectName
             builder.Fields = dialog.BuilderItems
@@ -302,6 +317,7 @@ Public Class BuilderTests
 
         Using dialog As New FormConstructor(builder)
             FillIn(dialog, "Customer", {"Name", "String"}, {"Balance", "Currency", "TextBox", "Get"})
+            ClickOk(dialog, dialog.OK_Button)
             builder.Name = dialog.ObjectName
             builder.Fields = dialog.BuilderItems
         End Using
@@ -317,16 +333,19 @@ Public Class BuilderTests
     End Sub
 
     <Fact>
-    Public Sub UserFormBuilder_AddsTheForm_ItsRecordType_AndTheCallingCodeAtTheCaret()
-        Dim cm = StartInMain()
-        Dim builder As New UserFormBuilder()
+    Public Sub UserFormBuilder_AddsTheForm_ItsRecordType_AndTheCallingCodeAboveTheCaretsLine()
+        Dim cm = Editor.Start(Code)
+        Editor.Caret(6, 5) ' on End Sub
 
-        Using dialog As New FormConstructor(builder)
-            FillIn(dialog, "Order", {"Customer", "String", "ComboBox"}, {"Paid", "Boolean", "CheckBox"})
-            builder.Name = dialog.ObjectName
-            builder.Fields = dialog.BuilderItems
-        End Using
-        builder.Create()
+        Build(Of FormConstructor)({"Code", "Builders", "UserForm..."},
+                                  Sub(dialog)
+                                      FillIn(dialog, "Order", {"Customer", "String", "ComboBox"}, {"Paid", "Boolean", "CheckBox"})
+                                      ' Paid's Required box unticked with a click, its edit still open
+                                      dialog.grdControls.CurrentCell = dialog.grdControls.Rows(1).Cells(5)
+                                      dialog.grdControls.BeginEdit(False)
+                                      DirectCast(dialog.grdControls.CurrentCell, IDataGridViewEditingCell).EditingCellFormattedValue = False
+                                      dialog.grdControls.NotifyCurrentCellDirty(True)
+                                  End Sub)
 
         Dim form = Editor.Vbe.ActiveVBProject.VBComponents.Item("frmOrder")
         Assert.Equal(vbext_ComponentType.vbext_ct_MSForm, form.Type)
@@ -334,18 +353,19 @@ Public Class BuilderTests
         Assert.Contains("Public Sub SetValues(udt As Order)", formCode)
         Assert.Contains("SetValue Me.cboCustomer, .Customer", formCode)
         Assert.Contains(".Paid= GetValue(Me.chkPaid, TypeName(.Paid))", formCode)
-        Assert.Contains("For Each controlName In Array(""cboCustomer"", ""chkPaid"")", formCode)
+        Assert.Contains("For Each controlName In Array(""cboCustomer"")", formCode)
         Assert.Equal({"Option Explicit", "Public Type Order", "Customer As String", "Paid As Boolean", "End Type"}, Lines(cm).Take(5).Select(Function(l) l.Trim()))
-        Assert.Equal({"Dim udtOrder As Order", "With udtOrder", ".Customer = """, ".Paid = True", "End With",
+        Assert.Equal({"Dim udtOrder As Order", "With udtOrder", ".Customer = """"", ".Paid = True", "End With",
                       "frmOrder.FillList ""cboCustomer"", Array(""v1"", ""v2"", ""v3"")",
                       "frmOrder.SetValues udtOrder", "frmOrder.Show", "If Not frmOrder.IsCancelled Then", "frmOrder.GetValues udtOrder"},
-                     Lines(cm).Skip(8).Take(10).Select(Function(l) l.Trim()))
+                     Lines(cm).Skip(9).Take(10).Select(Function(l) l.Trim()))
+        Assert.Equal({"Unload frmOrder", "End Sub"}, Lines(cm).Skip(24))
     End Sub
 
 #End Region
 
     <Fact>
-    Public Sub GoToBuilder_InsertsTheJump_AndPutsTheLabelOnTheClipboard()
+    Public Sub GoToBuilder_InsertsTheJump_OnALineOfItsOwnBesideCode_AndPutsTheLabelOnTheClipboard()
         Dim cm = StartInMain()
 
         Build(Of DialogGoToBuilder)({"Code", "Builders", "GoTo..."}, Sub(dialog) dialog.TextBoxLabel.Text = "Done")
@@ -357,6 +377,12 @@ Public Class BuilderTests
             Application.DoEvents()
         End While
         Assert.Equal("Done:", Clipboard.GetText())
+
+        cm = Editor.Start(Code)
+        Editor.Caret(4, 10) ' in the middle of "Dim strName As String"
+        Build(Of DialogGoToBuilder)({"Code", "Builders", "GoTo..."}, Sub(dialog) dialog.TextBoxLabel.Text = "Done")
+
+        Assert.Equal({"Sub Main()", "    GoTo Done", "    Dim strName As String"}, Lines(cm).Skip(2).Take(3))
     End Sub
 
     <Fact>

@@ -75,6 +75,7 @@ Public Module Editor
                                        reply(box)
                                    Catch ex As Exception
                                        Console.WriteLine(ex) ' the box is closed, so that the test goes on to fail
+                                       box.Enabled = True ' a box left disabled (Mono) does not close
                                        box.Close()
                                    End Try
                                End Sub
