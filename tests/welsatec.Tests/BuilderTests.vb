@@ -17,10 +17,6 @@ Public Class BuilderTests
         Editor.Stop()
     End Sub
 
-    Private Shared Function Lines(cm As CodeModule) As String()
-        Return Editor.Text(cm).Split({vbCrLf}, StringSplitOptions.None)
-    End Function
-
     ''' <summary>Module1 holding Code, with the caret on the empty line inside Main.</summary>
     Private Shared Function StartInMain(Optional text As String = Nothing) As CodeModule
         Dim cm = Editor.Start(If(text, Code))

@@ -19,10 +19,6 @@ Public Class CodeBuilderTests
         _form?.Dispose()
     End Sub
 
-    Private Shared Function Lines(cm As CodeModule) As String()
-        Return Editor.Text(cm).Split({vbCrLf}, StringSplitOptions.None)
-    End Function
-
     ''' <summary>Module1 holding Code; the Code Builder window created and shown on the given tab; the caret at
     ''' line/column, read by the window's 400 ms timer.</summary>
     Private Function StartBuilder(tab As ControlCodeBuilder.TabPageIndex, line As Integer, column As Integer) As ControlCodeBuilder

@@ -93,10 +93,6 @@ Public Class CodeExplorerTests
         Return item
     End Function
 
-    Private Shared Function Lines(cm As CodeModule) As String()
-        Return Editor.Text(cm).Split({vbCrLf}, StringSplitOptions.None)
-    End Function
-
     <Fact>
     Public Sub AddModule_OnTheProjectNode_AddsAModuleAndItsNode()
         StartExplorer()

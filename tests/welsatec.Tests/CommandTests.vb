@@ -24,10 +24,6 @@ Public Class CommandTests
         Editor.Stop()
     End Sub
 
-    Private Shared Function Lines(cm As CodeModule) As String()
-        Return Editor.Text(cm).Split({vbCrLf}, StringSplitOptions.None)
-    End Function
-
     Private Shared Sub SelectLines(firstLine As Integer, lineAfterLast As Integer)
         Editor.Vbe.ActiveCodePane.SetSelection(firstLine, 1, lineAfterLast, 1)
     End Sub

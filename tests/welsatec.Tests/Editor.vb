@@ -118,4 +118,8 @@ Public Module Editor
     Friend Function Text(cm As CodeModule) As String
         Return If(cm.CountOfLines = 0, "", cm.Lines(1, cm.CountOfLines))
     End Function
+
+    Friend Function Lines(cm As CodeModule) As String()
+        Return Text(cm).Split({vbCrLf}, StringSplitOptions.None)
+    End Function
 End Module

@@ -15,10 +15,6 @@ Public Class FragmentTests
         Editor.Stop()
     End Sub
 
-    Private Shared Function Lines(cm As CodeModule) As String()
-        Return Editor.Text(cm).Split({vbCrLf}, StringSplitOptions.None)
-    End Function
-
     <Fact>
     Public Sub FragmentWithATypedMarker_DeclaresItsVariable_AndPutsTheCaretAtTheCursorMarker()
         Dim cm = Editor.Start(Code)

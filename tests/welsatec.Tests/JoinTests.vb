@@ -12,10 +12,6 @@ Public Class JoinTests
         Editor.Stop()
     End Sub
 
-    Private Shared Function Lines(cm As CodeModule) As String()
-        Return Editor.Text(cm).Split({vbCrLf}, StringSplitOptions.None)
-    End Function
-
     ''' <summary>The menus open on the screen (Mono's ToolStripManager keeps every strip).</summary>
     Private Shared Function OpenMenus() As IEnumerable(Of ToolStripDropDown)
         Dim strips = DirectCast(GetType(ToolStripManager).GetField("toolstrips", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing), List(Of WeakReference))
