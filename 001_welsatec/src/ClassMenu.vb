@@ -52,7 +52,7 @@ Friend Class ClassMenu
     Friend Property NoSet As Boolean = False
     Friend Property NoForEach As Boolean = False
     ''' <summary>
-    ''' Only writable properties, as Let/Set entries.
+    ''' Of the properties only the writable ones, as Let/Set entries (a statement starts here).
     ''' </summary>
     Friend Property OnlyLet As Boolean = False
     ''' <summary>
@@ -329,9 +329,7 @@ Friend Class ClassMenu
         If LibraryClass Is Nothing Then Return items
         Dim compact As CompactMenuType = GetCompactMenuType()
 
-        If Not OnlyLet Then
-            AddGroup(items, ClassMethods.MenuItems(Me, compact <> CompactMenuType.Methods AndAlso compact <> CompactMenuType.Both, Nothing))
-        End If
+        AddGroup(items, ClassMethods.MenuItems(Me, compact <> CompactMenuType.Methods AndAlso compact <> CompactMenuType.Both, Nothing))
         AddGroup(items, New ClassProperties(ObjectVariable(), UseWith, UseNewSet).MenuItems(Me))
         If onlyMembers OrElse _procedureNames IsNot Nothing Then Return items
 
