@@ -145,6 +145,8 @@ Friend Class KeyboardHook
             If Not Preferences.PreferenceIsTrue(preference) Then Return False
             Refresh()
             If immediate Then Return Show(Function(menu) menu.ShowImmediateMenuItems())
+            ' The menu is for the caret's line: a selection over several lines has none.
+            If Not CurrentModule.HasCurrentLine Then Return False
             Return Show(Function(menu) menu.ShowSelectedVariableMenuItems(preference))
         End If
         If Not immediate AndAlso (key = Keys.P OrElse key = Keys.F OrElse key = Keys.S) AndAlso (modifiers = Keys.None OrElse modifiers = Keys.Shift) Then
