@@ -45,13 +45,20 @@ Namespace Digitalis.GUI.Controls
             End Set
         End Property
 
-        ''' <summary>Shows content at location (in parent's client coordinates); the stem side faces the point.</summary>
+        ''' <summary>
+        ''' Shows content at location (in parent's client coordinates); the stem side faces the point. The drop-down is made
+        ''' once for a content and kept (its host would dispose the content with it), and it is made visible rather than shown
+        ''' by Show, which would take the keyboard from the editor (Mono keeps it for the strip after Close).
+        ''' </summary>
         Public Sub Show(content As Control, parent As Control, location As Point, stemPosition As StemPosition, duration As Integer)
             Hide()
             _duration = duration
-            Dim host As New ToolStripControlHost(content) With {.AutoSize = False, .Size = content.Size, .Margin = Padding.Empty, .Padding = Padding.Empty}
-            _dropDown = New ToolStripDropDown() With {.AutoClose = False, .Padding = Padding.Empty}
-            _dropDown.Items.Add(host)
+            If _dropDown Is Nothing OrElse DirectCast(_dropDown.Items(0), ToolStripControlHost).Control IsNot content Then
+                _dropDown?.Dispose()
+                _dropDown = New ToolStripDropDown() With {.AutoClose = False, .Padding = Padding.Empty}
+                _dropDown.Items.Add(New ToolStripControlHost(content) With {.AutoSize = False, .Margin = Padding.Empty, .Padding = Padding.Empty})
+            End If
+            _dropDown.Items(0).Size = content.Size
             Dim screenPoint = If(parent IsNot Nothing, parent.PointToScreen(location), location)
             Dim size = content.Size
             Select Case stemPosition
@@ -60,22 +67,16 @@ Namespace Digitalis.GUI.Controls
                 Case StemPosition.Left : screenPoint.Offset(0, -size.Height \ 2)
                 Case StemPosition.Right : screenPoint.Offset(-size.Width, -size.Height \ 2)
             End Select
-            _dropDown.Show(screenPoint)
+            _dropDown.Location = screenPoint
+            _dropDown.Visible = True
             RaiseEvent ToolTipShown(Me, EventArgs.Empty)
             StartTimer()
         End Sub
 
         Public Sub Hide()
             _timer.Stop()
-            If _dropDown Is Nothing Then Return
-            Dim dropDown = _dropDown
-            _dropDown = Nothing
-            ' The content belongs to the caller: take it out before the drop-down goes.
-            For Each host In dropDown.Items.OfType(Of ToolStripControlHost)().ToList()
-                host.Control.Parent = Nothing
-            Next
-            dropDown.Close()
-            dropDown.Dispose()
+            If _dropDown Is Nothing OrElse Not _dropDown.Visible Then Return
+            _dropDown.Visible = False
             RaiseEvent ToolTipHidden(Me, EventArgs.Empty)
         End Sub
 
@@ -93,6 +94,7 @@ Namespace Digitalis.GUI.Controls
         Protected Overrides Sub Dispose(disposing As Boolean)
             If disposing Then
                 Hide()
+                _dropDown?.Dispose()
                 _timer.Dispose()
             End If
             MyBase.Dispose(disposing)
