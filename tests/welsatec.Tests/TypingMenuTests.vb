@@ -23,7 +23,7 @@ Public Class TypingMenuTests
     ''' Types text as the user does: key down, its character (into the code pane, or into the text box that shows
     ''' the active window), key up. While a menu is open, it takes the keys.
     ''' </summary>
-    Private Shared Sub Type(text As String, Optional box As TextBox = Nothing)
+    Friend Shared Sub Type(text As String, Optional box As TextBox = Nothing)
         For Each c In text
             If AppToolbar.OpenedContextMenu.Count > 0 Then Continue For
             Dim key As Keys = If(c = "."c, Keys.OemPeriod, If(c = "="c, Keys.Oemplus, CType(AscW(Char.ToUpper(c)), Keys)))
