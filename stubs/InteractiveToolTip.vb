@@ -3,7 +3,8 @@
 ' hidden after Duration milliseconds unless the mouse is over it. Only the members the add-in calls.
 ' The content stays the caller's: shown in a balloon panel of the drop-down, it leaves it when hidden, as the caller
 ' sizes it by its children's Visible; the drop-down lives as long as the tooltip (Mono's ToolStripControlHost disposes
-' its control with itself and keeps moving it afterwards).
+' its control with itself and keeps moving it afterwards). It is made visible rather than shown by Show, which would
+' take the keyboard from the editor (Mono keeps it for the strip after Close).
 Imports System.ComponentModel
 
 Namespace Digitalis.GUI.Controls
@@ -67,7 +68,8 @@ Namespace Digitalis.GUI.Controls
                 Case StemPosition.Left : screenPoint.Offset(0, -size.Height \ 2)
                 Case StemPosition.Right : screenPoint.Offset(-size.Width, -size.Height \ 2)
             End Select
-            _dropDown.Show(screenPoint)
+            _dropDown.Location = screenPoint
+            _dropDown.Visible = True
             RaiseEvent ToolTipShown(Me, EventArgs.Empty)
             StartTimer()
         End Sub
@@ -75,7 +77,7 @@ Namespace Digitalis.GUI.Controls
         Public Sub Hide()
             _timer.Stop()
             If _balloon.Controls.Count = 0 Then Return
-            _dropDown.Close()
+            _dropDown.Visible = False
             _balloon.Controls.Clear()
             RaiseEvent ToolTipHidden(Me, EventArgs.Empty)
         End Sub
