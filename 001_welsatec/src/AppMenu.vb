@@ -6,7 +6,7 @@ Option Compare Text
 ''' </summary>
 Friend Class AppMenu
     ''' <summary>
-    ''' Class menus are built on background threads too (TopLevelClassesLoader), so writers lock
+    ''' Class menus are also built as TopLevelClassesLoader's workers complete, so writers lock
     ''' the store.
     ''' </summary>
     Friend Shared ClassMenuStore As New Dictionary(Of String, ClassMenu)(StringComparer.OrdinalIgnoreCase)

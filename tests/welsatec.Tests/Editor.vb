@@ -30,8 +30,8 @@ Public Module Editor
         AddIn.OnConnection(Vbe, ext_ConnectMode.ext_cm_Startup, Nothing, {})
         AddIn.OnStartupComplete({})
         StripeBilling.Unpaid.Install()
-        ' The class menus the add-in builds on pool threads at its start are done first: a menu built meanwhile on this
-        ' thread would measure text at the same time, which Mono's text layout (pango) does not survive.
+        ' The workers the add-in starts for its class menus are done first: their menus are then built on this thread as
+        ' soon as it handles its messages.
         Dim until = DateTime.Now.AddSeconds(10)
         While BusyPoolThreads() > busyBefore AndAlso DateTime.Now < until
             Threading.Thread.Sleep(20)
