@@ -53,13 +53,13 @@ Public Class ObjectMenuTests
         Return item
     End Function
 
-    ''' <summary>The Excel button's Workbook menu, opened once the class menus of the start are built.</summary>
-    Private Shared Function WorkbookMenu() As ToolStripItemCollection
-        Pump(5000, Function() welsatec.CodeContext.Office.ThisApplication.TopLevelMenu.ContainsKey("Workbook"))
-        Menus.Item("Excel", "Workbook") ' the class menu takes the place of the item that opens
-        Dim workbook = Find(QuickMenu.LastButtonMenu.MenuStrip.Items, "Workbook")
-        workbook.ShowDropDown()
-        Return workbook.DropDownItems
+    ''' <summary>The Excel button's class menu (Workbook, Range ...), opened once the class menus of the start are built.</summary>
+    Private Shared Function ClassMenu(Optional className As String = "Workbook") As ToolStripItemCollection
+        Pump(5000, Function() welsatec.CodeContext.Office.ThisApplication.TopLevelMenu.ContainsKey(className))
+        Menus.Item("Excel", className) ' the class menu takes the place of the item that opens
+        Dim classItem = Find(QuickMenu.LastButtonMenu.MenuStrip.Items, className)
+        classItem.ShowDropDown()
+        Return classItem.DropDownItems
     End Function
 
     ''' <summary>What the user does in the next box: fill it in, then OK.</summary>
@@ -95,16 +95,19 @@ Public Class ObjectMenuTests
     Public Sub ExcelButton_Method_TakesTheUsersClick_AndInsertsTheCall()
         Dim cm = StartOnTheEmptyLine()
 
-        UserClick(Find(WorkbookMenu(), "Save"))
+        UserClick(Find(ClassMenu(), "Save"))
+        cm.InsertLines(9, "    ")
+        Editor.Caret(9, 5)
+        UserClick(Find(Open(ClassMenu("Range"), "Methods").DropDownItems, "ClearContents"))
 
-        Assert.Equal("    ActiveWorkbook.Save", cm.Lines(8, 1))
+        Assert.Equal({"    ActiveWorkbook.Save", "    ActiveCell.ClearContents"}, cm.Lines(8, 2).Split({vbCrLf}, StringSplitOptions.None))
     End Sub
 
     <Fact>
     Public Sub ExcelButton_MethodBuilder_ShowsThePickedMethod_TheCallGoesOnTheChosenVariable()
         Dim cm = StartOnTheEmptyLine()
         Dim title As String = Nothing
-        Dim items = WorkbookMenu()
+        Dim items = ClassMenu()
         For Each hovered In {"SaveAs...", "Close..."} ' their tooltips show in turn
             DirectCast(Find(items, hovered), welsatec.MenuItem).ShowToolTip()
         Next
