@@ -132,6 +132,15 @@ Public Class ObjectMenuTests
     End Sub
 
     <Fact>
+    Public Sub ExcelButton_SetEntryOfAReadOnlyProperty_SetsANewVariable()
+        Dim cm = StartOnTheEmptyLine()
+
+        UserClick(Find(Open(WorkbookMenu(), "Set").DropDownItems, "Application.ActiveWorkbook"))
+
+        Assert.Equal({"    Dim wbActiveWorkbook As Workbook", "    Set wbActiveWorkbook = ActiveWorkbook"}, cm.Lines(8, 2).Split({vbCrLf}, StringSplitOptions.None))
+    End Sub
+
+    <Fact>
     Public Sub TypingDot_OffersTheMethodsToo_APickInsertsTheCall_AndTheMenuLetsGoOfTheKeyboard()
         Dim cm = StartOnTheEmptyLine()
 
