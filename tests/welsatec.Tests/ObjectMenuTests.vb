@@ -138,7 +138,7 @@ Public Class ObjectMenuTests
     Public Sub ExcelButton_SetEntryOfAReadOnlyProperty_SetsANewVariable()
         Dim cm = StartOnTheEmptyLine()
 
-        UserClick(Find(Open(WorkbookMenu(), "Set").DropDownItems, "Application.ActiveWorkbook"))
+        UserClick(Find(Open(ClassMenu(), "Set").DropDownItems, "Application.ActiveWorkbook"))
 
         Assert.Equal({"    Dim wbActiveWorkbook As Workbook", "    Set wbActiveWorkbook = ActiveWorkbook"}, cm.Lines(8, 2).Split({vbCrLf}, StringSplitOptions.None))
     End Sub
