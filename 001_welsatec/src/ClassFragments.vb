@@ -276,21 +276,18 @@ Friend Class ClassFragments
 
     ''' <summary>
     ''' Starts the snippet editor (vbafragmenteditor.exe beside the add-in) on a folder of the
-    ''' library, created when missing, with the selected code as the new snippet's text (its quotes
-    ''' and line breaks written as CommandBarButtonAddFragment writes them).
+    ''' library, created when missing, with the selected code as the new snippet's text.
     ''' </summary>
     Friend Shared Sub AddFragment(folderOrClassName As String, isClassName As Boolean)
         Dim folder As String = TargetFolder(folderOrClassName, isClassName)
         Dim editor As String = Path.Combine(AppSettings.AppPath(), VBAFragmentEditor)
         Try
             If Not Directory.Exists(folder) Then Directory.CreateDirectory(folder)
-            Dim arguments As String = "/folder """ & folder & """"
             Dim text As String = String.Empty
             If CodeContext.CodeContext.HasCurrentModule AndAlso CurrentModule.HasSelectedLines Then
                 text = CodeContext.SelectedLines.SelectedText
             End If
-            If text.Length > 0 Then arguments &= " /text """ & Regex.Replace(text, "(\\*)""", "$1$1\""").Replace(vbCrLf, "[vbCrLf]") & """"
-            Process.Start(New ProcessStartInfo(editor, arguments) With {.UseShellExecute = False})
+            Process.Start(New ProcessStartInfo(editor, CommandBarButtonAddFragment.EditorArguments(folder, text)) With {.UseShellExecute = False})
         Catch ex As Exception
             MessageBox.Show("The snippet editor '" & editor & "' could not be started: " & ex.Message, AppSettings.AppTitle, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
