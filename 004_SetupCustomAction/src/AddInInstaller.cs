@@ -100,6 +100,7 @@ namespace SetupCustomAction
 
             // Runs after the earlier registration is removed and before the new one is written.
             base.Install(savedState);
+            savedState["NonAdmin"] = _nonAdminInstall;
 
             WriteLogText("End base.Install");
 
@@ -310,8 +311,10 @@ namespace SetupCustomAction
 
             try
             {
-                // _nonAdminInstall is set only in Install, so here it holds what Install left in
-                // this instance, and false otherwise.
+                // _nonAdminInstall is restored from the state that Install saved, and stays false
+                // when that state holds no value.
+                if (savedState != null && savedState.Contains("NonAdmin"))
+                    _nonAdminInstall = (bool)savedState["NonAdmin"];
                 if (_nonAdminInstall)
                     UnRegister();
                 else

@@ -55,11 +55,12 @@ public class AddInInstallerTests : IDisposable
 
     // Installer.Uninstall on .NET Framework calls OnBeforeUninstall first; Mono's Uninstall is empty, and Mono's
     // installutil calls the hook itself, as here.
-    private static void Uninstall(Installer installer)
+    // The host hands on the state that Install saved.
+    private static void Uninstall(Installer installer, IDictionary savedState)
     {
         typeof(Installer).GetMethod("OnBeforeUninstall", BindingFlags.NonPublic | BindingFlags.Instance)
-            .Invoke(installer, new object[] { new Hashtable() });
-        installer.Uninstall(new Hashtable());
+            .Invoke(installer, new object[] { savedState });
+        installer.Uninstall(savedState);
     }
 
     private static object Value(string key, string name = "")
@@ -88,10 +89,12 @@ public class AddInInstallerTests : IDisposable
     [Fact]
     public void Uninstall_RemovesTheAddinsKeys()
     {
-        Setup().Install(new Hashtable());
+        var state = new Hashtable();
+        Setup().Install(state);
 
-        Uninstall(Setup()); // a later run, as installutil /u is
+        Uninstall(Setup(), state); // a later run, as installutil /u is
 
+        Assert.Null(Value(@"Software\Classes\welsatec.Connect\CLSID")); // the per-user registration too
         Assert.Null(Registry.Users.OpenSubKey(Addins + @"\welsatec.Connect"));
         Assert.Null(Registry.Users.OpenSubKey(Addins + @"64\welsatec.Connect"));
         Assert.False(File.Exists(Path.Combine(_target, "welsatecsetuptrace.log")));
