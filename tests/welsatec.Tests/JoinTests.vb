@@ -1,4 +1,4 @@
-' The parts that the program now starts (#26), each reached from its toolbar item or its start: the argument menu, the
+' The parts that the program starts, each reached from its toolbar item or its start: the argument menu, the
 ' code builder dialog, the Select Case from Enum builder, the preferences and experience-level dialogs, localised and
 ' configurable toolbar buttons, indenter tests, the module added to a document's project; and the menu items for
 ' lists, fragment files, collection patterns and procedure calls.
