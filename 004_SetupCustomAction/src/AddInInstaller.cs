@@ -397,9 +397,9 @@ namespace SetupCustomAction
                     userForm.Close();
                 }
 
-                using (RegistryKey localMachine = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry64))
+                using (RegistryKey usersHive = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry64))
                 {
-                    using (RegistryKey clsid = localMachine.OpenSubKey(sid + @"\" + @"SOFTWARE\Classes\CLSID", true))
+                    using (RegistryKey clsid = usersHive.OpenSubKey(sid + @"\" + @"SOFTWARE\Classes\CLSID", true))
                     {
                         RegistryKey cmanagerKey = clsid.CreateSubKey(_welsatec_clsid, true);
                         cmanagerKey.SetValue("", _welsatec_progid);
@@ -438,9 +438,9 @@ namespace SetupCustomAction
                 // Same keys as above in the 32-bit view, except that the shim path now points at
                 // the 32-bit DLL.
                 path = System.IO.Path.Combine(Context.Parameters["TargetDir"].Trim(), "ShimWelsaTec.dll");
-                using (RegistryKey localMachine = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry32))
+                using (RegistryKey usersHive = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry32))
                 {
-                    using (RegistryKey clsid = localMachine.OpenSubKey(sid + @"\" + @"SOFTWARE\Classes\CLSID", true))
+                    using (RegistryKey clsid = usersHive.OpenSubKey(sid + @"\" + @"SOFTWARE\Classes\CLSID", true))
                     {
                         RegistryKey cmanagerKey = clsid.CreateSubKey(_welsatec_clsid, true);
                         cmanagerKey.SetValue("", _welsatec_progid);
@@ -496,17 +496,17 @@ namespace SetupCustomAction
                     hkcu.DeleteSubKeyTree(_welsatec_progid);
                     hkcu.DeleteSubKeyTree(_controlHost_progid);
                 }
-                using (RegistryKey localMachine = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry64))
+                using (RegistryKey usersHive = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry64))
                 {
-                    using (RegistryKey rkey = localMachine.OpenSubKey(sid + @"\" + @"SOFTWARE\Classes\CLSID", true))
+                    using (RegistryKey rkey = usersHive.OpenSubKey(sid + @"\" + @"SOFTWARE\Classes\CLSID", true))
                     {
                         rkey.DeleteSubKeyTree(_welsatec_clsid);
                         rkey.DeleteSubKeyTree(_controlHost_clsid);
                     }
                 }
-                using (RegistryKey localMachine = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry32))
+                using (RegistryKey usersHive = RegistryKey.OpenBaseKey(RegistryHive.Users, RegistryView.Registry32))
                 {
-                    using (RegistryKey rkey = localMachine.OpenSubKey(sid + @"\" + @"SOFTWARE\Classes\CLSID", true))
+                    using (RegistryKey rkey = usersHive.OpenSubKey(sid + @"\" + @"SOFTWARE\Classes\CLSID", true))
                     {
                         rkey.DeleteSubKeyTree(_welsatec_clsid);
                         rkey.DeleteSubKeyTree(_controlHost_clsid);
@@ -564,7 +564,7 @@ namespace SetupCustomAction
                 // read.
                 string processPath = System.IO.Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.Windows) + @"\sysnative", "regsvr32.exe");
                 string fullPath = System.IO.Path.Combine(Context.Parameters["TargetDir"].Trim(), path);
-                var regasmProcess = new System.Diagnostics.Process()
+                var regsvr32Process = new System.Diagnostics.Process()
                 {
                     StartInfo =
                     {
@@ -576,10 +576,10 @@ namespace SetupCustomAction
                     }
                 };
 
-                using (regasmProcess)
+                using (regsvr32Process)
                 {
-                    regasmProcess.Start();
-                    regasmProcess.WaitForExit();
+                    regsvr32Process.Start();
+                    regsvr32Process.WaitForExit();
                 }
             }
             catch (Exception)
@@ -594,7 +594,7 @@ namespace SetupCustomAction
             {
                 string processPath = System.IO.Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.Windows) + @"\sysnative", "regsvr32.exe");
                 string fullPath = System.IO.Path.Combine(Context.Parameters["TargetDir"].Trim(), path);
-                var regasmProcess = new System.Diagnostics.Process()
+                var regsvr32Process = new System.Diagnostics.Process()
                 {
                     StartInfo =
                     {
@@ -606,10 +606,10 @@ namespace SetupCustomAction
                     }
                 };
 
-                using (regasmProcess)
+                using (regsvr32Process)
                 {
-                    regasmProcess.Start();
-                    regasmProcess.WaitForExit();
+                    regsvr32Process.Start();
+                    regsvr32Process.WaitForExit();
                 }
             }
             catch (Exception)
