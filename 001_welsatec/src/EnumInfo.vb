@@ -58,7 +58,7 @@ Public Class EnumInfo
         For Each member As EnumMember In Members
             If String.IsNullOrEmpty(member.Name) OrElse member.Name.Trim().Length = 0 Then Continue For
             Dim line = vbTab & PrefixedName(member)
-            If member.Value IsNot Nothing AndAlso member.Value.ToString().Trim().Length > 0 Then line &= " = " & member.Value.ToString().Trim()
+            If member.Value IsNot Nothing AndAlso member.Value.Trim().Length > 0 Then line &= " = " & member.Value.Trim()
             sb.AppendLine(line)
         Next
         Dim names = MemberNames()
