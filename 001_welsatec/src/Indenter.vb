@@ -119,9 +119,9 @@ Friend Class Indenter
                 result(i) = line
                 Continue For
             End If
-            Dim statement As String = Statement0(line, True)
+            Dim statement As String = StatementText(line, True)
             ' A one-line If keeps its statements behind Then, colons included.
-            Dim wholeLine As String = Statement0(line, False)
+            Dim wholeLine As String = StatementText(line, False)
             Dim lineLevel As Integer = level
             Dim nextLevel As Integer = level
             If BlockEnd.IsMatch(statement) Then
@@ -164,7 +164,7 @@ Friend Class Indenter
     ''' The line without a trailing comment, the continuation mark and surrounding spaces; with
     ''' firstOnly, only its first statement (up to a colon).
     ''' </summary>
-    Private Shared Function Statement0(line As String, firstOnly As Boolean) As String
+    Private Shared Function StatementText(line As String, firstOnly As Boolean) As String
         Dim inString As Boolean = False
         For i As Integer = 0 To line.Length - 1
             Dim c As Char = line(i)
