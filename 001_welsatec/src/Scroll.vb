@@ -4,7 +4,7 @@
 ''' </summary>
 Friend Class Scroll
 
-    Friend Shared Sub ki(tree As TreeView)
+    Friend Shared Sub ScrollWhileDragging(tree As TreeView)
         If tree Is Nothing OrElse tree.Nodes.Count = 0 OrElse tree.TopNode Is Nothing Then Return
         Dim point As Point = tree.PointToClient(Cursor.Position)
         If point.Y < tree.ItemHeight Then
