@@ -118,6 +118,17 @@ Public Class MenuButtonTests
         Assert.Equal("    total", cm.Lines(5, 1))
     End Sub
 
+    ' An argument whose name begins with a keyword's letters keeps its whole name: not ByVal "ue" nor Optional "Note".
+    <Fact>
+    Public Sub DynamicList_OfTheArguments_NamesBeginningWithAKeyword_InsertTheWholeName()
+        Dim cm = Editor.Start(String.Join(vbCrLf, "Sub Report(ByValue As Long, OptionalNote As String)", "    ", "End Sub", ""))
+        Editor.Caret(2, 5)
+
+        Item("Code", "Insert", "Variable Name", "OptionalNote").PerformClick()
+
+        Assert.Equal("    OptionalNote", cm.Lines(2, 1))
+    End Sub
+
     <Fact>
     Public Sub CollectionPattern_ForEach_LoopsOverTheLastCollection()
         Dim cm = StartInMain()
