@@ -52,4 +52,22 @@ Public Class BindingTests
                      Editor.Text(cm).Split({vbCrLf}, StringSplitOptions.None).Take(5))
         Assert.Throws(Of IndexOutOfRangeException)(Function() Editor.Vbe.ActiveVBProject.References.Item("Scripting"))
     End Sub
+
+    ' A module whose only line above its procedures is the late-binding marker (no Option Explicit): the marker still
+    ' keeps the library late, so its fragment declares As Object and no reference is added (ChoseEarlyLateBinding off).
+    <Fact>
+    Public Sub LateBindingMarker_AloneAboveTheProcedures_KeepsTheFragmentLate()
+        Dim cm = Editor.Start(String.Join(vbCrLf, "'<LateBinding:Scripting>", "Sub Main()", "    ", "End Sub"))
+        Editor.Caret(3, 5)
+        Try
+            Item("Code", "Library", "Scripting", "File System Object").PerformClick()
+        Finally
+            CodeContext.Office.GetLibraryExt("Scripting").IsReferenced = False
+            Automation.LateBindings.Clear()
+        End Try
+
+        Assert.Equal({"    Dim fso As Object", "    Set fso = CreateObject(""Scripting.FileSystemObject"")"},
+                     Editor.Text(cm).Split({vbCrLf}, StringSplitOptions.None).Skip(2).Take(2))
+        Assert.Throws(Of IndexOutOfRangeException)(Function() Editor.Vbe.ActiveVBProject.References.Item("Scripting"))
+    End Sub
 End Class
