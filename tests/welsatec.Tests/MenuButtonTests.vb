@@ -228,6 +228,17 @@ Public Class MenuButtonTests
     End Sub
 
     <Fact>
+    Public Sub ForEach_InAWithBlock_KeepsALoopVariableNamedLikeTheWithVariable()
+        Dim cm = Editor.Start(String.Join(vbCrLf, "Sub Main()", "    Dim ws As Worksheet", "    With ws", "        ", "    End With", "End Sub", ""))
+        Editor.Caret(4, 9)
+
+        Item("Code", "Insert", "For Each Worksheet In ActiveWorkbook.Worksheets", "Name").PerformClick()
+
+        Assert.Equal({"        Dim ws1 As Worksheet", "        For Each ws1 In ActiveWorkbook.Worksheets", "            Debug.Print ws1.Name", "        Next ws1", "    End With"},
+                     Lines(cm, 4, 5))
+    End Sub
+
+    <Fact>
     Public Sub ProjectMenu_ListsTheProjectsProcedures_AndInsertsTheCall()
         Dim cm = Editor.Start(Code & String.Join(vbCrLf, "", "Sub Other()", "    ", "End Sub", ""))
         Editor.Caret(9, 5)
