@@ -69,6 +69,24 @@ Public Class OfficeApplicationTests
     End Sub
 
     <Fact>
+    Public Sub Access_GenerateClass_AFieldNamedRecordset_KeepsTheClassRecordset_AndUpdateStaysOnTheWrittenRecord()
+        Start("Access", <Access Name="Shop.accdb">
+                            <Table Name="Customers"><Field Name="ID" Type="4" Attributes="17"/><Field Name="Recordset" Type="10"/></Table>
+                        </Access>, "Option Compare Database")
+
+        Item("Code", "Insert", "Data Class for a Table").PerformClick()
+
+        ' The field's property gets a suffix; Recordset stays the class's own recordset.
+        Dim lines = Editor.Text(Editor.Vbe.ActiveVBProject.VBComponents.Item("Customers").CodeModule).Split({vbCrLf}, StringSplitOptions.None)
+        Assert.Contains("Public Property Get Recordset1() As String", lines)
+        Assert.Contains("Private Property Get Recordset() As Recordset", lines)
+        ' After DAO's AddNew and Update the new record is made current, so the next Update edits it.
+        Dim update = Array.IndexOf(lines, "Public Sub Update()")
+        Dim written = Array.IndexOf(lines, "        .Update", update)
+        Assert.Equal("        .Bookmark = .LastModified", lines(written + 1))
+    End Sub
+
+    <Fact>
     Public Sub Access_ClosingTheEditor_DisconnectsTheAccessAddInToItsEnd()
         Start("Access", <Access Name="Shop.accdb"/>)
         File.WriteAllText(AppSettings.TraceClosingFileFlag(), "")
