@@ -97,6 +97,16 @@ Public Class MenuButtonTests
     End Sub
 
     <Fact>
+    Public Sub InsertWith_InAProcedureWithoutAnObject_InsertsNothing()
+        Dim cm = Editor.Start(String.Join(vbCrLf, "Sub Main()", "    Dim total As Long", "    ", "End Sub", ""))
+        Editor.Caret(3, 5)
+
+        Item("Code", "Insert", "With").PerformClick()
+
+        Assert.Equal({"    Dim total As Long", "    ", "End Sub"}, Lines(cm, 2, 3))
+    End Sub
+
+    <Fact>
     Public Sub InsertName_CurrentProcedureAndModule_GoInQuoted()
         Dim cm = StartInMain()
 
