@@ -50,6 +50,26 @@ Public Class MenuButtonTests
     End Sub
 
     <Fact>
+    Public Sub DeclareConstant_OnALineOfOnlyASignal_WithTheCaretBeforeIt_ReplacesTheSignal()
+        Dim cm = Editor.Start(String.Join(vbCrLf, "Sub Main()", "    dim", "End Sub", ""))
+        Editor.Caret(2, 5)
+
+        Item("Code", "Declare", "Constant").PerformClick()
+
+        Assert.Equal("    Const cstr As String = """"", cm.Lines(2, 1))
+    End Sub
+
+    <Fact>
+    Public Sub DeclareConstant_OnAConstantLine_KeepsTheSpacesInsideItsString()
+        Dim cm = Editor.Start(String.Join(vbCrLf, "Sub Main()", "    Const cstrGap As String = ""a  b""", "End Sub", ""))
+        Editor.Caret(2, 37)
+
+        Item("Code", "Declare", "Constant").PerformClick()
+
+        Assert.Equal("    Const cstrGap As String = ""a  b"", cstr As String = """"", cm.Lines(2, 1))
+    End Sub
+
+    <Fact>
     Public Sub DeclareProcedure_BelowAProcedure_InsertsASubThere()
         Dim cm = Editor.Start(Code)
         Preferences.SetPreference("QuickProcedureSkipNameInputbox", True)
