@@ -50,10 +50,8 @@ Public Class FragmentTests
         Assert.Equal({"Module1", "ErrorLog"}, Enumerable.Range(1, components.Count).Select(Function(i) components.Item(i).Name))
     End Sub
 
-    ' A double-click on a lesson in the pane's tree (the user's mouse raises NodeMouseDoubleClick).
-    <Fact>
-    Public Sub LearnVBA_DoubleClickOnALesson_ImportsItsModuleIntoTheProject_AndActivatesIt()
-        ' The lessons where the installer unpacks vbalearn.zip: Documents\VBA Learn.
+    ''' <summary>The shipped lessons where the installer unpacks vbalearn.zip: Documents\VBA Learn, returned.</summary>
+    Private Shared Function InstallLessons() As String
         Dim lessons = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "VBA Learn")
         Dim shipped = Path.Combine(AppSettings.AppPath, "VBA Learn")
         For Each file In Directory.GetFiles(shipped, "*", SearchOption.AllDirectories)
@@ -61,6 +59,13 @@ Public Class FragmentTests
             Directory.CreateDirectory(Path.GetDirectoryName(target))
             IO.File.Copy(file, target, True)
         Next
+        Return lessons
+    End Function
+
+    ' A double-click on a lesson in the pane's tree (the user's mouse raises NodeMouseDoubleClick).
+    <Fact>
+    Public Sub LearnVBA_DoubleClickOnALesson_ImportsItsModuleIntoTheProject_AndActivatesIt()
+        Dim lessons = InstallLessons()
         Editor.Start(Code)
         Dim shown = Preferences.PreferenceIsTrue(Preferences.ShowLearnVBA)
         Try
@@ -76,6 +81,37 @@ Public Class FragmentTests
             Assert.Equal("FirstMacro", active.Parent.Name)
             Assert.Contains("Public Sub HelloWorld()", Editor.Text(active))
             Assert.Equal(2, Editor.Vbe.ActiveVBProject.VBComponents.Count)
+        Finally
+            Preferences.SetPreference(Preferences.ShowLearnVBA, shown)
+            Directory.Delete(lessons, True)
+        End Try
+    End Sub
+
+    ' A lesson in a folder selected, then a lesson placed at the top of the lessons folder: Exercises imports the one
+    ' selected last.
+    <Fact>
+    Public Sub LearnVBA_ExercisesOfALessonAtTheTop_AfterOneInAFolder_ImportsTheLessonSelectedLast()
+        Dim lessons = InstallLessons()
+        IO.File.WriteAllText(Path.Combine(lessons, "Extra Lesson.bas"), String.Join(vbCrLf, "Attribute VB_Name = ""ExtraLesson""",
+            "Option Explicit", "", "Public Sub Extra()", "End Sub", ""))
+        Editor.Start(Code)
+        Dim shown = Preferences.PreferenceIsTrue(Preferences.ShowLearnVBA)
+        Try
+            Preferences.SetPreference(Preferences.ShowLearnVBA, True)
+            Dim pane = Connect.LearnVBA
+            Dim tree = pane.TreeViewContentsExplorer
+            ' The user's clicks (the pane is not on screen here): the tree's AfterSelect and the button's Click raised as
+            ' they raise them.
+            Dim selectNode = Sub(node As TreeNode) GetType(TreeView).GetMethod("OnAfterSelect", BindingFlags.NonPublic Or BindingFlags.Instance).
+                Invoke(tree, {New TreeViewEventArgs(node, TreeViewAction.ByMouse)})
+            selectNode(tree.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "01 First Macro").
+                Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "First Macro"))
+            selectNode(tree.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Extra Lesson"))
+
+            GetType(Button).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(pane.ButtonExcercises, {EventArgs.Empty})
+
+            Assert.Equal("ExtraLesson", Editor.Vbe.ActiveCodePane.CodeModule.Parent.Name)
+            Assert.Equal({"Module1", "ExtraLesson"}, Editor.Vbe.ActiveVBProject.VBComponents.Cast(Of VBComponent).Select(Function(c) c.Name))
         Finally
             Preferences.SetPreference(Preferences.ShowLearnVBA, shown)
             Directory.Delete(lessons, True)
