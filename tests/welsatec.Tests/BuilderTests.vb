@@ -306,6 +306,28 @@ Public Class BuilderTests
                      Lines(cm).Take(7).Select(Function(l) l.Trim()))
     End Sub
 
+    ''' <summary>A type whose name starts another type's name (Customer beside CustomerRecord) is no duplicate: it goes
+    ''' in.</summary>
+    <Fact>
+    Public Sub TypeBuilder_InsertsAType_WhoseNameStartsTheNameOfATypeInTheModule()
+        Dim cm = StartInMain(String.Join(vbCrLf, "Option Explicit", "Public Type CustomerRecord", "    Name As String", "End Type",
+                                         "", "Sub Main()", "    ", "End Sub"))
+        Dim builder As New TypeBuilder()
+
+        Using dialog As New FormConstructor(builder)
+            FillIn(dialog, "Customer", {"Name", "String"})
+            ClickOk(dialog, dialog.OK_Button)
+            builder.Name = dialog.ObjectName
+            builder.Fields = dialog.BuilderItems
+        End Using
+        Using Editor.Answer(Sub(box) box.Close()) ' the "already exist" warning, were it shown
+            builder.Insert()
+        End Using
+
+        Assert.Equal({"Option Explicit", "Public Type Customer", "Name As String", "End Type", "Public Type CustomerRecord"},
+                     Lines(cm).Take(5).Select(Function(l) l.Trim()))
+    End Sub
+
     <Fact>
     Public Sub ClassBuilder_AddsAClassModuleWithAPropertyForEachRow()
         StartInMain()
