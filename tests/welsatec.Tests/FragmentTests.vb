@@ -30,6 +30,20 @@ Public Class FragmentTests
         Assert.Equal({4, 27}, {startLine, startColumn})
     End Sub
 
+    ' A call on the host's root class (<Excel.Application>.Union) whose arguments go on past a line continuation: the call
+    ' is written bare, as on one line.
+    <Fact>
+    Public Sub FragmentCallingTheRootClassOverTwoLines_WritesTheCallBare()
+        Dim cm = Editor.Start(Code)
+        Menus.CaretAndCodeMenu(2, 5)
+        Dim item As New MenuItem("Union") With {.Type = MenuItem.MenuItemType.FragmentCode,
+            .Fragment = "Set rngAll = <Excel.Application>.Union(rngA, _" & vbCrLf & "    rngB)<cursor>"}
+
+        Editor.AsInTheEditor(Sub() ClassFragments.InsertFragmentCode(item.Fragment, item, Nothing, False))
+
+        Assert.Equal({"Sub Main()", "    Set rngAll = Union(rngA, _", "        rngB)"}, Lines(cm).Take(3))
+    End Sub
+
     <Fact>
     Public Sub LibraryFragmentWithAnInclude_ImportsTheIncludedModuleOnce_AndWrapsTheProcedure()
         Dim cm = Editor.Start(Code & String.Join(vbCrLf, "Sub Other()", "    ", "End Sub", ""))
