@@ -232,6 +232,23 @@ Public Class BuilderTests
         Assert.Equal({"    strName = ""Dear """"Sir"""","" & vbNewLine & _", "              ""thanks.""", "End Sub"}, Lines(cm).Skip(4))
     End Sub
 
+    ' Add pressed by its access key (Alt+A) while the caret is still in the text: the variable goes in at the caret, and
+    ' the text typed before it stays.
+    <Fact>
+    Public Sub MultilineStringBuilder_AddByItsAccessKey_PutsTheVariableAtTheCaret()
+        Dim cm = StartInMain()
+
+        Build(Of MultilineStringbuilder)({"Code", "Builders", "String..."},
+                                         Sub(dialog)
+                                             dialog.txtString.Focus()
+                                             dialog.txtString.Text = "Dear "
+                                             dialog.txtString.SelectionStart = 5
+                                             GetType(Control).GetMethod("ProcessMnemonic", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dialog, {"a"c})
+                                         End Sub)
+
+        Assert.Equal("    ""Dear "" & strName", cm.Lines(5, 1))
+    End Sub
+
 #End Region
 
     <Fact>
