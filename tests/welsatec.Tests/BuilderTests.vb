@@ -486,6 +486,23 @@ Public Class AccessBuilderTests
     End Sub
 
     <Fact>
+    Public Sub RecordsetBuilder_UnderARecordsetOpenedAbove_OpensItNoSecondTime()
+        _module.InsertLines(4, "    Dim rs As DAO.Recordset" & vbCrLf & "    Set rs = CurrentDb.OpenRecordset(""Customers"", dbOpenSnapshot)")
+        Editor.Caret(6, 5)
+
+        Build(Of DialogRecordsetBuilder)({"Code", "Builders", "Recordset..."},
+                                         Sub(dialog)
+                                             dialog.rbtnRead.Checked = True
+                                             dialog.cbxTables.SelectedItem = "Customers"
+                                             dialog.lstFields.SetItemChecked(2, False)
+                                         End Sub)
+
+        Assert.Equal({"Sub Main()", "Dim rs As DAO.Recordset", "Set rs = CurrentDb.OpenRecordset(""Customers"", dbOpenSnapshot)", "With rs",
+                      "If Not .EOF Then", "Debug.Print ![ID], ![Name]", "End If", "End With", "rs.Close", "Set rs = Nothing", "End Sub"},
+                     Editor.Text(_module).Split({vbCrLf}, StringSplitOptions.None).Skip(2).Select(Function(l) l.Trim()).Where(Function(l) l <> ""))
+    End Sub
+
+    <Fact>
     Public Sub RecordsetBuilder_ForAdo_InsertsCodeThatEditsTheCheckedFieldsThroughTheProjectsConnection()
         Build(Of DialogRecordsetBuilder)({"Code", "Builders", "Recordset (ADO)..."},
                                          Sub(dialog)
