@@ -472,6 +472,16 @@ Public Class AccessBuilderTests
     End Sub
 
     <Fact>
+    Public Sub SqlBuilder_TypedSqlOnSeveralLines_KeepsNamesEndingInAKeyword_AndASpaceForEachLineBreak()
+        Build(Of SQLBuilder)({"Code", "Builders", "SQL..."},
+                             Sub(dialog) dialog.txtSource.Text = String.Join(vbCrLf, "SELECT Name, ValidFrom FROM Customers", "WHERE Active = True", "AND ValidFrom < Date()"))
+
+        Assert.Equal({"Sub Main()", "Dim strSQL As String", "strSQL = ""SELECT Name, ValidFrom""", "strSQL = strSQL & "" FROM Customers""",
+                      "strSQL = strSQL & "" WHERE Active = True AND ValidFrom < Date()""", "End Sub"},
+                     Editor.Text(_module).Split({vbCrLf}, StringSplitOptions.None).Skip(2).Select(Function(l) l.Trim()).Where(Function(l) l <> ""))
+    End Sub
+
+    <Fact>
     Public Sub RecordsetBuilder_InsertsDaoCodeThatReadsTheCheckedFieldsOfTheTable()
         Build(Of DialogRecordsetBuilder)({"Code", "Builders", "Recordset..."},
                                          Sub(dialog)
