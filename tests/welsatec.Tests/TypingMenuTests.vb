@@ -72,6 +72,24 @@ Public Class TypingMenuTests
     End Sub
 
     <Fact>
+    Public Sub TypingEquals_AfterABooleanVariable_WhenTheVariablesEndTheMenu_ShowsNotAfterThem()
+        ' PowerPoint's active objects offer no Boolean member here, so the Boolean variables are the menu's last items.
+        Editor.Start(String.Join(vbCrLf, "Sub Main()", "    Dim b As Boolean", "    Dim c As Boolean", "    ", "End Sub"), "PowerPoint")
+        Dim previousApplication = CodeContext.Office.ThisApplication
+        CodeContext.Office.ThisApplication = New PowerPointApplicationExt()
+        Try
+            Editor.Caret(4, 5)
+
+            Type("b = ")
+
+            Dim items = ShownMenu()
+            Assert.Equal({"b", "c", "Not"}, items.SkipWhile(Function(i) i <> "b").Take(3))
+        Finally
+            CodeContext.Office.ThisApplication = previousApplication
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TypingASignalWordAloneOnALine_OpensItsMenu()
         Editor.Start(Code)
         Editor.Caret(4, 5)
