@@ -172,9 +172,9 @@ Public Class BuilderTests
     Public Sub MessageBoxBuilder_WritesAMsgBox_OrASelectCaseOverTheAnswers()
         Dim cm = StartInMain()
 
-        Build(Of MessageBoxBuilder)({"Code", "Builders", "MsgBox..."}, Sub(dialog) dialog.TextBoxPrompt.Text = "Done" & vbCrLf & "Bye")
+        Build(Of MessageBoxBuilder)({"Code", "Builders", "MsgBox..."}, Sub(dialog) dialog.TextBoxPrompt.Text = "All  done" & vbCrLf & "Bye")
 
-        Assert.Equal("    MsgBox ""Done"" & vbNewLine & ""Bye""", cm.Lines(5, 1))
+        Assert.Equal("    MsgBox ""All  done"" & vbNewLine & ""Bye""", cm.Lines(5, 1))
 
         cm = StartInMain()
         Build(Of MessageBoxBuilder)({"Code", "Builders", "MsgBox..."},
