@@ -481,18 +481,23 @@ Public Class AccessBuilderTests
                      Editor.Text(_module).Split({vbCrLf}, StringSplitOptions.None).Skip(2).Select(Function(l) l.Trim()).Where(Function(l) l <> ""))
     End Sub
 
-    <Fact>
-    Public Sub RecordsetBuilder_InsertsDaoCodeThatReadsTheCheckedFieldsOfTheTable()
+    Private ReadOnly _daoReadCode As String() = {"Sub Main()", "Dim rs As DAO.Recordset", "Set rs = CurrentDb.OpenRecordset(""Customers"", dbOpenSnapshot)", "With rs",
+                                                 "If Not .EOF Then", "Debug.Print ![ID], ![Name]", "End If", "End With", "rs.Close", "Set rs = Nothing", "End Sub"}
+
+    ''' <summary>The recordset builder reading ID and Name of Customers with DAO; gives the module's lines from Main on, trimmed.</summary>
+    Private Function BuildDaoRead() As IEnumerable(Of String)
         Build(Of DialogRecordsetBuilder)({"Code", "Builders", "Recordset..."},
                                          Sub(dialog)
                                              dialog.rbtnRead.Checked = True
                                              dialog.cbxTables.SelectedItem = "Customers"
                                              dialog.lstFields.SetItemChecked(2, False)
                                          End Sub)
+        Return Editor.Text(_module).Split({vbCrLf}, StringSplitOptions.None).Skip(2).Select(Function(l) l.Trim()).Where(Function(l) l <> "")
+    End Function
 
-        Assert.Equal({"Sub Main()", "Dim rs As DAO.Recordset", "Set rs = CurrentDb.OpenRecordset(""Customers"", dbOpenSnapshot)", "With rs",
-                      "If Not .EOF Then", "Debug.Print ![ID], ![Name]", "End If", "End With", "rs.Close", "Set rs = Nothing", "End Sub"},
-                     Editor.Text(_module).Split({vbCrLf}, StringSplitOptions.None).Skip(2).Select(Function(l) l.Trim()).Where(Function(l) l <> ""))
+    <Fact>
+    Public Sub RecordsetBuilder_InsertsDaoCodeThatReadsTheCheckedFieldsOfTheTable()
+        Assert.Equal(_daoReadCode, BuildDaoRead())
     End Sub
 
     <Fact>
@@ -500,16 +505,7 @@ Public Class AccessBuilderTests
         _module.InsertLines(4, "    Dim rs As DAO.Recordset" & vbCrLf & "    Set rs = CurrentDb.OpenRecordset(""Customers"", dbOpenSnapshot)")
         Editor.Caret(6, 5)
 
-        Build(Of DialogRecordsetBuilder)({"Code", "Builders", "Recordset..."},
-                                         Sub(dialog)
-                                             dialog.rbtnRead.Checked = True
-                                             dialog.cbxTables.SelectedItem = "Customers"
-                                             dialog.lstFields.SetItemChecked(2, False)
-                                         End Sub)
-
-        Assert.Equal({"Sub Main()", "Dim rs As DAO.Recordset", "Set rs = CurrentDb.OpenRecordset(""Customers"", dbOpenSnapshot)", "With rs",
-                      "If Not .EOF Then", "Debug.Print ![ID], ![Name]", "End If", "End With", "rs.Close", "Set rs = Nothing", "End Sub"},
-                     Editor.Text(_module).Split({vbCrLf}, StringSplitOptions.None).Skip(2).Select(Function(l) l.Trim()).Where(Function(l) l <> ""))
+        Assert.Equal(_daoReadCode, BuildDaoRead())
     End Sub
 
     <Fact>
