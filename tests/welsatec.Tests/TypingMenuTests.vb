@@ -72,6 +72,20 @@ Public Class TypingMenuTests
     End Sub
 
     <Fact>
+    Public Sub TypingEquals_AfterANamedArgumentOfAVariablePropertyMethodCall_OffersTheArgumentsValues()
+        Dim cm = Editor.Start(Code)
+        cm.ReplaceLine(4, "    ws.UsedRange.Find MatchCase:")
+        Editor.Caret(4, 33)
+
+        Type("=")
+
+        ' MatchCase is a Boolean argument of Range.Find, the class that UsedRange of the Worksheet returns.
+        Dim items = ShownMenu()
+        Assert.Contains("True", items)
+        Assert.Contains("False", items)
+    End Sub
+
+    <Fact>
     Public Sub TypingEquals_AfterABooleanVariable_WhenTheVariablesEndTheMenu_ShowsNotAfterThem()
         ' PowerPoint's active objects offer no Boolean member here, so the Boolean variables are the menu's last items.
         Editor.Start(String.Join(vbCrLf, "Sub Main()", "    Dim b As Boolean", "    Dim c As Boolean", "    ", "End Sub"), "PowerPoint")
