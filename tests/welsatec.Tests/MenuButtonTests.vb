@@ -139,6 +139,17 @@ Public Class MenuButtonTests
         Assert.Equal("    ""Module1""", cm.Lines(5, 1))
     End Sub
 
+    ''' <summary>The Connection String item asks for its string only when clicked: hovering it previews no code.</summary>
+    <Fact>
+    Public Sub InsertName_HoveringConnectionString_PreviewsNoCode()
+        StartInMain()
+
+        GetType(ToolStripItem).GetMethod("OnMouseHover", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+            Invoke(Item("Code", "Insert", "Name", "Connection String..."), {EventArgs.Empty}) ' the mouse rests on the item
+
+        Assert.Equal("", AppToolbar.MenuToolTip.Code)
+    End Sub
+
     <Fact>
     Public Sub DynamicList_OfTheVariablesAbove_InsertsThePickedName()
         Dim cm = StartInMain()
