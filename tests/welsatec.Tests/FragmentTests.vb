@@ -64,6 +64,20 @@ Public Class FragmentTests
         Assert.Equal({"Module1", "ErrorLog"}, Enumerable.Range(1, components.Count).Select(Function(i) components.Item(i).Name))
     End Sub
 
+    ' A fragment with <top> and <bottom>: its lines between them go in at the caret, and its variable is declared.
+    <Fact>
+    Public Sub FragmentWithTopAndBottom_InsertsTheMiddleAtTheCaret_AndDeclaresItsVariable()
+        Dim cm = Editor.Start(Code)
+        Menus.CaretAndCodeMenu(2, 5)
+        Dim item As New MenuItem("Timing") With {.Type = MenuItem.MenuItemType.FragmentCode,
+            .Fragment = String.Join(vbCrLf, "<Double:Started> = Timer", "<top>", "Debug.Print ""Working""<cursor>", "<bottom>", "Debug.Print Timer - <Double:Started>")}
+
+        Editor.AsInTheEditor(Sub() ClassFragments.InsertFragmentCode(item.Fragment, item, Nothing, False))
+
+        Assert.Equal({"Sub Main()", "    Dim dblStarted As Double", "    dblStarted = Timer", "    Debug.Print ""Working""", "    Debug.Print Timer - dblStarted", "End Sub"},
+                     Lines(cm).Where(Function(l) l.Trim().Length > 0))
+    End Sub
+
     ''' <summary>The shipped lessons where the installer unpacks vbalearn.zip: Documents\VBA Learn, returned.</summary>
     Private Shared Function InstallLessons() As String
         Dim lessons = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "VBA Learn")
