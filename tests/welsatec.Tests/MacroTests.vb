@@ -131,6 +131,23 @@ Public Class MacroTests
                      Editor.Text(Editor.Vbe.ActiveVBProject.VBComponents.Item("Sheet1").CodeModule))
     End Sub
 
+    ''' <summary>A key typed in uppercase, then replaced by its lowercase letter: Ctrl alone, as the label shows.</summary>
+    <Fact>
+    Public Sub MacroCreator_Excel_AKeyChangedToLowercase_IsCtrlAndTheKey()
+        Dim cm = Start("Excel", <Excel><Workbook Name="Book1.xlsm"/></Excel>)
+        Editor.Answer(Sub(box)
+                          Dim d = DirectCast(box, DialogMacroCreator)
+                          d.TextBoxName.Text = "Totals"
+                          d.TextBoxKey.Text = "K"
+                          d.TextBoxKey.Text = "k"
+                          Editor.Click(d, "OK")
+                      End Sub)
+
+        Item("Code", "Builders", "Macro Creator...").PerformClick()
+
+        Assert.Contains("' Keyboard Shortcut: Ctrl+k" & vbCrLf, Editor.Text(cm))
+    End Sub
+
     Private _stores As String(), _store, _refused, _textAfterRefusal As String, _stillOpen As Boolean
 
     ''' <summary>The stores offered, the one chosen, the refusal shown, the dialog still open then, the code then.</summary>
