@@ -108,6 +108,26 @@ Public Class MacroTests
                      Editor.Text(Editor.Vbe.ActiveVBProject.VBComponents.Item("ThisDocument").CodeModule))
     End Sub
 
+    ''' <summary>Ctrl+Shift or Alt+Ctrl with a letter, as the keyboard sends them: the key, then its control character.</summary>
+    <Fact>
+    Public Sub MacroCreator_Word_CtrlShiftOrAltCtrlWithALetter_ShowsTheseModifiers()
+        Start("Word", <Word><Document Name="Report.docm"/></Word>)
+        Dim shown As New List(Of String)
+        Editor.Answer(Sub(box)
+                          Dim d = DirectCast(box, DialogMacroCreator)
+                          For Each modifiers In {Keys.Control Or Keys.Shift, Keys.Alt Or Keys.Control}
+                              KeyDown(d.TextBoxKey, modifiers Or Keys.K)
+                              KeyPress(d.TextBoxKey, ChrW(11))
+                              shown.Add(d.LabelCtrlKey.Text & d.TextBoxKey.Text)
+                          Next
+                          Editor.Click(d, "Cancel")
+                      End Sub)
+
+        Item("Code", "Builders", "Macro Creator...").PerformClick()
+
+        Assert.Equal({"Ctrl+Shift+K", "Alt+Ctrl+K"}, shown)
+    End Sub
+
     <Fact>
     Public Sub MacroCreator_Excel_RefusesANameInUse_ThenWritesTheMacroIntoThisWorkbook_ExcelKeepsItsShortcut_AndTheSheetItsButton()
         Const Code = "Sub Totals()" & vbCrLf & "End Sub"
@@ -180,5 +200,10 @@ Public Class MacroTests
     ''' <summary>A key pressed in the control, as the user presses it.</summary>
     Private Shared Sub KeyDown(control As Control, keyData As Keys)
         GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(control, {New KeyEventArgs(keyData)})
+    End Sub
+
+    ''' <summary>The character that a key pressed in the control gives.</summary>
+    Private Shared Sub KeyPress(control As Control, keyChar As Char)
+        GetType(Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(control, {New KeyPressEventArgs(keyChar)})
     End Sub
 End Class
