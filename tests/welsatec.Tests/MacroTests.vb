@@ -128,6 +128,27 @@ Public Class MacroTests
         Assert.Equal({"Ctrl+Shift+K", "Alt+Ctrl+K"}, shown)
     End Sub
 
+    ''' <summary>A letter typed alone is shown as Ctrl and the letter, and bound so.</summary>
+    <Fact>
+    Public Sub MacroCreator_Word_ALetterTypedAlone_IsBoundWithCtrl_AsTheLabelShows()
+        Start("Word", <Word><Document Name="Report.docm"/></Word>)
+        Dim shown As String = Nothing
+        Editor.Answer(Sub(box)
+                          Dim d = DirectCast(box, DialogMacroCreator)
+                          d.TextBoxName.Text = "Totals"
+                          KeyDown(d.TextBoxKey, Keys.K)
+                          KeyPress(d.TextBoxKey, "k"c)
+                          d.TextBoxKey.Text = "k"
+                          shown = d.LabelCtrlKey.Text & d.TextBoxKey.Text
+                          Editor.Click(d, "OK")
+                      End Sub)
+
+        Item("Code", "Builders", "Macro Creator...").PerformClick()
+
+        Dim binding = Assert.Single(DirectCast(_application, OfficeApps.Word.Application).Documents("Report.docm").KeyBindings.Cast(Of OfficeApps.Word.KeyBinding)())
+        Assert.Equal(("Ctrl+k", "Totals", 512 + AscW("K"c)), (shown, binding.Command, binding.KeyCode))
+    End Sub
+
     <Fact>
     Public Sub MacroCreator_Excel_RefusesANameInUse_ThenWritesTheMacroIntoThisWorkbook_ExcelKeepsItsShortcut_AndTheSheetItsButton()
         Const Code = "Sub Totals()" & vbCrLf & "End Sub"
