@@ -108,6 +108,26 @@ Public Class MacroTests
                      Editor.Text(Editor.Vbe.ActiveVBProject.VBComponents.Item("ThisDocument").CodeModule))
     End Sub
 
+    ''' <summary>The Normal template chosen as the store: the macro goes into a module of the template.</summary>
+    <Fact>
+    Public Sub MacroCreator_Word_NormalTemplate_WritesTheMacroIntoTheTemplate()
+        Start("Word", <Word><Document Name="Report.docm"/></Word>)
+        Dim warning As IDisposable = Nothing
+        Editor.Answer(Sub(box)
+                          Dim d = DirectCast(box, DialogMacroCreator)
+                          d.TextBoxName.Text = "Totals"
+                          d.ComboBoxStore.SelectedIndex = 0
+                          warning = Editor.Answer(Sub(message) message.Close()) ' the "Can't get VBProject" warning, were it shown
+                          Editor.Click(d, "OK")
+                      End Sub)
+
+        Item("Code", "Builders", "Macro Creator...").PerformClick()
+        warning.Dispose()
+
+        Dim normal = Editor.Vbe.VBProjects.Cast(Of VBProject)().Single(Function(p) p.Name = "Normal")
+        Assert.Contains(normal.VBComponents.Cast(Of VBComponent)(), Function(c) Editor.Text(c.CodeModule).StartsWith("Sub Totals()"))
+    End Sub
+
     ''' <summary>Ctrl+Shift or Alt+Ctrl with a letter, as the keyboard sends them: the key, then its control character.</summary>
     <Fact>
     Public Sub MacroCreator_Word_CtrlShiftOrAltCtrlWithALetter_ShowsTheseModifiers()
