@@ -128,6 +128,24 @@ Public Class MacroTests
         Assert.Contains(normal.VBComponents.Cast(Of VBComponent)(), Function(c) Editor.Text(c.CodeModule).StartsWith("Sub Totals()"))
     End Sub
 
+    ''' <summary>Two documents open, each offered by its file name: the key is bound in the one chosen.</summary>
+    <Fact>
+    Public Sub MacroCreator_Word_TwoDocuments_BindsTheKeyInTheChosenOne()
+        Start("Word", <Word><Document Name="A.docm"/><Document Name="B.docm"/></Word>)
+        Editor.Answer(Sub(box)
+                          Dim d = DirectCast(box, DialogMacroCreator)
+                          d.TextBoxName.Text = "Totals"
+                          d.ComboBoxStore.Text = "A.docm"
+                          KeyDown(d.TextBoxKey, Keys.Control Or Keys.Shift Or Keys.K)
+                          Editor.Click(d, "OK")
+                      End Sub)
+
+        Item("Code", "Builders", "Macro Creator...").PerformClick()
+
+        Dim document = DirectCast(_application, OfficeApps.Word.Application).Documents("A.docm")
+        Assert.Equal("Totals", Assert.Single(document.KeyBindings.Cast(Of OfficeApps.Word.KeyBinding)()).Command)
+    End Sub
+
     ''' <summary>Ctrl+Shift or Alt+Ctrl with a letter, as the keyboard sends them: the key, then its control character.</summary>
     <Fact>
     Public Sub MacroCreator_Word_CtrlShiftOrAltCtrlWithALetter_ShowsTheseModifiers()
