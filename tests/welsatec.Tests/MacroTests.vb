@@ -113,15 +113,11 @@ Public Class MacroTests
     Public Sub MacroCreator_Word_NormalTemplate_WritesTheMacroIntoTheTemplate()
         Start("Word", <Word><Document Name="Report.docm"/></Word>)
         Dim warning As IDisposable = Nothing
-        Editor.Answer(Sub(box)
-                          Dim d = DirectCast(box, DialogMacroCreator)
-                          d.TextBoxName.Text = "Totals"
-                          d.ComboBoxStore.SelectedIndex = 0
-                          warning = Editor.Answer(Sub(message) message.Close()) ' the "Can't get VBProject" warning, were it shown
-                          Editor.Click(d, "OK")
-                      End Sub)
 
-        Item("Code", "Builders", "Macro Creator...").PerformClick()
+        CreateTotals(Sub(d)
+                         d.ComboBoxStore.SelectedIndex = 0
+                         warning = Editor.Answer(Sub(message) message.Close()) ' the "Can't get VBProject" warning, were it shown
+                     End Sub)
         warning.Dispose()
 
         Dim normal = Editor.Vbe.VBProjects.Cast(Of VBProject)().Single(Function(p) p.Name = "Normal")
@@ -132,15 +128,11 @@ Public Class MacroTests
     <Fact>
     Public Sub MacroCreator_Word_TwoDocuments_BindsTheKeyInTheChosenOne()
         Start("Word", <Word><Document Name="A.docm"/><Document Name="B.docm"/></Word>)
-        Editor.Answer(Sub(box)
-                          Dim d = DirectCast(box, DialogMacroCreator)
-                          d.TextBoxName.Text = "Totals"
-                          d.ComboBoxStore.Text = "A.docm"
-                          KeyDown(d.TextBoxKey, Keys.Control Or Keys.Shift Or Keys.K)
-                          Editor.Click(d, "OK")
-                      End Sub)
 
-        Item("Code", "Builders", "Macro Creator...").PerformClick()
+        CreateTotals(Sub(d)
+                         d.ComboBoxStore.Text = "A.docm"
+                         KeyDown(d.TextBoxKey, Keys.Control Or Keys.Shift Or Keys.K)
+                     End Sub)
 
         Dim document = DirectCast(_application, OfficeApps.Word.Application).Documents("A.docm")
         Assert.Equal("Totals", Assert.Single(document.KeyBindings.Cast(Of OfficeApps.Word.KeyBinding)()).Command)
@@ -171,17 +163,13 @@ Public Class MacroTests
     Public Sub MacroCreator_Word_ALetterTypedAlone_IsBoundWithCtrl_AsTheLabelShows()
         Start("Word", <Word><Document Name="Report.docm"/></Word>)
         Dim shown As String = Nothing
-        Editor.Answer(Sub(box)
-                          Dim d = DirectCast(box, DialogMacroCreator)
-                          d.TextBoxName.Text = "Totals"
-                          KeyDown(d.TextBoxKey, Keys.K)
-                          KeyPress(d.TextBoxKey, "k"c)
-                          d.TextBoxKey.Text = "k"
-                          shown = d.LabelCtrlKey.Text & d.TextBoxKey.Text
-                          Editor.Click(d, "OK")
-                      End Sub)
 
-        Item("Code", "Builders", "Macro Creator...").PerformClick()
+        CreateTotals(Sub(d)
+                         KeyDown(d.TextBoxKey, Keys.K)
+                         KeyPress(d.TextBoxKey, "k"c)
+                         d.TextBoxKey.Text = "k"
+                         shown = d.LabelCtrlKey.Text & d.TextBoxKey.Text
+                     End Sub)
 
         Dim binding = Assert.Single(DirectCast(_application, OfficeApps.Word.Application).Documents("Report.docm").KeyBindings.Cast(Of OfficeApps.Word.KeyBinding)())
         Assert.Equal(("Ctrl+k", "Totals", 512 + AscW("K"c)), (shown, binding.Command, binding.KeyCode))
@@ -214,15 +202,11 @@ Public Class MacroTests
     <Fact>
     Public Sub MacroCreator_Excel_AKeyChangedToLowercase_IsCtrlAndTheKey()
         Dim cm = Start("Excel", <Excel><Workbook Name="Book1.xlsm"/></Excel>)
-        Editor.Answer(Sub(box)
-                          Dim d = DirectCast(box, DialogMacroCreator)
-                          d.TextBoxName.Text = "Totals"
-                          d.TextBoxKey.Text = "K"
-                          d.TextBoxKey.Text = "k"
-                          Editor.Click(d, "OK")
-                      End Sub)
 
-        Item("Code", "Builders", "Macro Creator...").PerformClick()
+        CreateTotals(Sub(d)
+                         d.TextBoxKey.Text = "K"
+                         d.TextBoxKey.Text = "k"
+                     End Sub)
 
         Assert.Contains("' Keyboard Shortcut: Ctrl+k" & vbCrLf, Editor.Text(cm))
     End Sub
@@ -254,6 +238,17 @@ Public Class MacroTests
                           fill(d)
                           Editor.Click(d, "OK")
                       End Sub)
+    End Sub
+
+    ''' <summary>The Macro Creator run and answered: the name Totals, the entries that fill makes, and OK.</summary>
+    Private Sub CreateTotals(fill As Action(Of DialogMacroCreator))
+        Editor.Answer(Sub(box)
+                          Dim d = DirectCast(box, DialogMacroCreator)
+                          d.TextBoxName.Text = "Totals"
+                          fill(d)
+                          Editor.Click(d, "OK")
+                      End Sub)
+        Item("Code", "Builders", "Macro Creator...").PerformClick()
     End Sub
 
     ''' <summary>A key pressed in the control, as the user presses it.</summary>
