@@ -122,6 +122,26 @@ Public Class CodeBuilderTests
                      Lines(cm).Skip(2))
     End Sub
 
+    ' A Collection with no name, added at the end of a declaration line: its Set statement names the new variable. On a
+    ' line of only "Friend" (a scope word the tab takes, but no line it declares on) it writes nothing.
+    <Fact>
+    Public Sub VariableTab_ACollection_IsTheVariableItsSetNames_AndLeavesALineItCannotDeclareOn()
+        Dim pane = StartBuilder(ControlCodeBuilder.TabPageIndex.TabPageVariable, 5, 5).PaneCodeBuilder
+        Dim cm = Editor.Vbe.ActiveCodePane.CodeModule
+        cm.ReplaceLine(5, "    Friend")
+
+        For Each line In {4, 5}
+            CaretRead(line, cm.Lines(line, 1).Length + 1)
+            pane.txtName.Text = If(line = 4, "", "items")
+            pane.txtType.Text = "Collection"
+            pane.chkAddToTop.Checked = False
+            pane.RefreshPane()
+            pane.btnInsert.PerformClick()
+        Next
+
+        Assert.Equal({"    Dim strName As String, col As Collection: Set col= New Collection", "    Friend"}, Lines(cm).Skip(3).Take(2))
+    End Sub
+
     <Fact>
     Public Sub IfTab_InsertsAnIfElseIfBlock_WithTheConditionFromTheList()
         Dim builder = StartBuilder(ControlCodeBuilder.TabPageIndex.TabPageIf, 5, 5)
