@@ -51,6 +51,26 @@ Public Class JoinTests
         Assert.Equal({"End Sub", "Sub Greet()", "", "End Sub"}, Lines(cm).Skip(5).Take(4))
     End Sub
 
+    ' Code Builder > Variable... on a procedure's header, Optional ticked: after an argument it follows the comma; after
+    ' the parentheses of a Function whose arguments are Optional (the box then stays ticked), the return type has none.
+    <Fact>
+    Public Sub CodeBuilderDialog_AnOptionalArgument_GoesAfterTheComma_AndNotBeforeTheReturnType()
+        Dim cm = Editor.Start(String.Join(vbCrLf, "Sub Main(a As Long)", "End Sub", "Function Twice(Optional a As Long)", "End Function", ""))
+        For Each column In {19, 35}
+            Editor.Caret(If(column = 19, 1, 3), column)
+            Editor.Answer(Sub(box)
+                              Dim pane = DirectCast(box, DialogCodeBuilder).PaneCodeBuilder
+                              pane.chkOptional.Checked = True
+                              pane.txtName.Text = "b"
+                              pane.lbxTypes.Text = "Long"
+                              pane.btnInsertClose.PerformClick()
+                          End Sub)
+            Item("Code", "Builders", "Code Builder", "Variable...").PerformClick()
+        Next
+
+        Assert.Equal({"Sub Main(a As Long, Optional b As Long)", "Function Twice(Optional a As Long) As Long"}, {cm.Lines(1, 1), cm.Lines(3, 1)})
+    End Sub
+
     <Fact>
     Public Sub IndentTestFlag_WritesAnIndenterTestOfEachIndenting()
         Dim flag = Path.Combine(AppSettings.AppDataFolder, AppSettings.IndentUnitTestFileName)
