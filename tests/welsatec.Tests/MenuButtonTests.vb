@@ -259,6 +259,14 @@ Public Class MenuButtonTests
     End Sub
 
     <Fact>
+    Public Sub VariablesMenu_WithAWordSelectedOnALineWithAString_ListsTheVariables()
+        Editor.Start(String.Join(vbCrLf, "Sub Main()", "    Dim rng As Range", "    MsgBox ""Total""", "End Sub", ""))
+        Editor.Vbe.ActiveCodePane.SetSelection(3, 5, 3, 11)
+
+        Assert.Contains("Range", Captions(Item("Code", "Insert", "Variables").DropDownItems))
+    End Sub
+
+    <Fact>
     Public Sub ForEach_OverACollection_LoopsWithAVariableOfItsItemType()
         Dim cm = StartInMain()
 
